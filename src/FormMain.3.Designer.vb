@@ -1,0 +1,52 @@
+Partial Class FormMain
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents TabPage1 As TabPage
+    Friend WithEvents TabPage2 As TabPage
+    Friend WithEvents TabControl2 As TabControl
+    Friend WithEvents TabToolCount As TabPage
+    Friend WithEvents TabToolArea As TabPage
+    Friend WithEvents Panel1 As Panel
+    Friend WithEvents RadioButtonC4 As RadioButton
+    Friend WithEvents RadioButtonC3 As RadioButton
+    Friend WithEvents RadioButtonC2 As RadioButton
+    Friend WithEvents RadioButtonC1 As RadioButton
+    Friend WithEvents Panel2 As Panel
+    Friend WithEvents RadioButtonCRemove As RadioButton
+    Friend WithEvents RadioButtonCAdd As RadioButton
+    Friend WithEvents LabelC1 As Label
+    Friend WithEvents ButtonC1 As Button
+    Friend WithEvents ButtonRemoveSpotsAll As Button
+    Friend WithEvents ButtonRemoveSpotsFrame As Button
+    Friend WithEvents ButtonC4 As Button
+    Friend WithEvents ButtonC3 As Button
+    Friend WithEvents ButtonC2 As Button
+    Friend WithEvents LabelC4 As Label
+    Friend WithEvents LabelC3 As Label
+    Friend WithEvents LabelC2 As Label
+    Friend WithEvents ChartCount As DataVisualization.Charting.Chart
+    Friend WithEvents CheckBoxCAccumulated As CheckBox
+    Friend WithEvents CheckBoxViewCounts As CheckBox
+    Friend WithEvents CheckBoxCrop As CheckBox
+    Friend WithEvents ButtonCopyCounts As Button
+    Friend WithEvents ContextMenuStrip2 As ContextMenuStrip
+    Friend WithEvents OriginalToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents GreyToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents PictureBoxLUT1 As PictureBox
+    Friend WithEvents PictureBoxLUT4 As PictureBox
+    Friend WithEvents PictureBoxLUT3 As PictureBox
+    Friend WithEvents PictureBoxLUT2 As PictureBox
+    Friend WithEvents RedToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents BlueToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents GreenToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents CyanToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents MagentaToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents YellowToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents FireToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents IceToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents RedHotToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents PictureBoxBrush As PictureBox
+    Friend WithEvents NumericUpDownBrushSize As NumericUpDown
+    Friend WithEvents ButtonRemoveAreaAll As Button
+    Friend WithEvents ButtonRemoveAreaFrame As Button
+End Class

@@ -1,0 +1,53 @@
+Partial Class FormMain
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents TreeView1 As System.Windows.Forms.TreeView
+    Friend WithEvents cmbMovieSize As System.Windows.Forms.ComboBox
+    Friend WithEvents Label7 As System.Windows.Forms.Label
+    Friend WithEvents NumericUpDownExportMovie2 As System.Windows.Forms.NumericUpDown
+    Friend WithEvents NumericUpDownExportMovie1 As System.Windows.Forms.NumericUpDown
+    Friend WithEvents RadioButtonMovieRange As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButtonMovieFull As System.Windows.Forms.RadioButton
+    Friend WithEvents NumericUpDownMovieFPS As System.Windows.Forms.NumericUpDown
+    Friend WithEvents Label8 As System.Windows.Forms.Label
+    Friend WithEvents CheckBoxViewArea As System.Windows.Forms.CheckBox
+    Friend WithEvents TrackBarZ As System.Windows.Forms.TrackBar
+    Friend WithEvents CheckBoxProjectionZ As System.Windows.Forms.CheckBox
+    Friend WithEvents RadioButtonProjMax As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButtonProjVar As System.Windows.Forms.RadioButton
+    Friend WithEvents ToolStripDropDownButton3 As System.Windows.Forms.ToolStripDropDownButton
+    Friend WithEvents HelpToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator5 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents AboutToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents TabPage4 As System.Windows.Forms.TabPage
+    Friend WithEvents ComboBoxPlugins As System.Windows.Forms.ComboBox
+    Friend WithEvents LabelPluginTitle As System.Windows.Forms.Label
+    Friend WithEvents ButtonPluginRun As System.Windows.Forms.Button
+    Friend WithEvents Label9 As System.Windows.Forms.Label
+    Friend WithEvents TextBoxPluginLog As System.Windows.Forms.TextBox
+    Friend WithEvents PictureBoxProgress As System.Windows.Forms.PictureBox
+    Friend WithEvents ContextMenuStrip3 As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents ToolStripComboBoxROIWidth As System.Windows.Forms.ToolStripComboBox
+    Friend WithEvents ToolStripMenuItemSetROI As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripComboBoxRoiHeight As System.Windows.Forms.ToolStripComboBox
+    Friend WithEvents ToolStripDropDownButton4 As System.Windows.Forms.ToolStripDropDownButton
+    Friend WithEvents ToolStripMenuItem3 As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripComboBoxBlurCh1 As System.Windows.Forms.ToolStripComboBox
+    Friend WithEvents ToolStripComboBoxBlurCh2 As System.Windows.Forms.ToolStripComboBox
+    Friend WithEvents ToolStripComboBoxBlurCh3 As System.Windows.Forms.ToolStripComboBox
+    Friend WithEvents ToolStripComboBoxBlurCh4 As System.Windows.Forms.ToolStripComboBox
+    Friend WithEvents ToolStripComboBoxBlurCh5 As System.Windows.Forms.ToolStripComboBox
+    Friend WithEvents ToolStripComboBoxBlurCh6 As System.Windows.Forms.ToolStripComboBox
+    Friend WithEvents CheckBoxScriptsUseT As System.Windows.Forms.CheckBox
+    Friend WithEvents Button3D As System.Windows.Forms.Button
+    Friend WithEvents BGWorker2 As System.ComponentModel.BackgroundWorker
+    Friend WithEvents TabPageMeasure As System.Windows.Forms.TabPage
+    Friend WithEvents CheckBoxViewMeasurements As System.Windows.Forms.CheckBox
+    Friend WithEvents ButtonRemoveMeasurementsAll As System.Windows.Forms.Button
+    Friend WithEvents ButtonRemoveMeasurementsFrame As System.Windows.Forms.Button
+    Friend WithEvents ButtonGridMeasure As System.Windows.Forms.Button
+    Friend WithEvents ButtonCopyMeasurements As System.Windows.Forms.Button
+    Friend WithEvents ToolStripM As System.Windows.Forms.ToolStrip
+    Friend WithEvents ToolStripButtonMSelect As System.Windows.Forms.ToolStripButton
+End Class
