@@ -482,8 +482,8 @@ Module Database
         Dim oDR As OleDbDataReader
         Dim nAantal, nLen As Integer
         Dim i As Integer
-        ' Every frame except nr, which is the opposite of GetSpotsXY.
-        oleDBCmd = New OleDbCommand("Select count(*) As Tel From imSpots where Nr<>" & nr & " And sClass=" & sClass, cn)
+        ' Every frame up to and including nr: the running total, as in CountAccSpots.
+        oleDBCmd = New OleDbCommand("Select count(*) As Tel From imSpots where Nr<=" & nr & " And sClass=" & sClass, cn)
         oDR = oleDBCmd.ExecuteReader()
 
         oDR.Read()
@@ -492,7 +492,7 @@ Module Database
         If nAantal > 0 Then
             nLen = nAantal
             ReDim xyList(nAantal - 1)
-            oleDBCmd.CommandText = "Select x, y From imSpots where Nr<>" & nr & " And sClass=" & sClass
+            oleDBCmd.CommandText = "Select x, y From imSpots where Nr<=" & nr & " And sClass=" & sClass
             oDR = oleDBCmd.ExecuteReader()
 
             For i = 0 To nAantal - 1

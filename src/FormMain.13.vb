@@ -149,7 +149,7 @@ L0:
             ShowImages()
             Application.DoEvents()
             ' The "0000" format must match the %04d mask passed to MovieCreate below.
-            sTempname = Path.GetTempPath() & "ffmpegTemp" & Format(i, "0000") & ".tif"
+            sTempname = Path.GetTempPath() & "ffmpegTemp" & Strings.Format(i, "0000") & ".tif"
             If imInfo.Channels > 1 Then
                imX.Save(sTempname, ftTIFF, False)
             Else

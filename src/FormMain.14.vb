@@ -194,7 +194,7 @@ Partial Public Class FormMain
             ExportToTIFF(exportDir, saveOverlays = MsgBoxResult.Yes)
         Next i
 
-        CurExport = "None"
+        CurExport = "none"
     End Sub
 
     <System.Diagnostics.DebuggerNonUserCode()>

@@ -272,12 +272,12 @@ Partial Public Class FormMain
         ToolStripStatusLabelStatus.Text = "Gamma Channel4 value set to: 1"
         Redraw(True)
     End Sub
-    Private Sub ButtonGamma5_Click(sender As Object, e As EventArgs) Handles ButtonGamma4.Click
+    Private Sub ButtonGamma5_Click(sender As Object, e As EventArgs) Handles ButtonGamma5.Click
         TrackBarGammaCh5.Value = 100
         ToolStripStatusLabelStatus.Text = "Gamma Channel5 value set to: 1"
         Redraw(True)
     End Sub
-    Private Sub ButtonGamma6_Click(sender As Object, e As EventArgs) Handles ButtonGamma4.Click
+    Private Sub ButtonGamma6_Click(sender As Object, e As EventArgs) Handles ButtonGamma6.Click
         TrackBarGammaCh6.Value = 100
         ToolStripStatusLabelStatus.Text = "Gamma Channel6 value set to: 1"
         Redraw(True)
@@ -327,7 +327,7 @@ Partial Public Class FormMain
         ' The frame number is zero-padded to four digits, so CurPos 7 gives area_0007_C1.tif.
         ' Frames above 9999 produce more digits.
         Dim ch1Str As String = DataStoragePath & "Area_" & imInfo.ParentName & "_" & imInfo.Name & "\" & "area_" &
-                Format(CurPos, "0000") & "_C1.tif"
+                Strings.Format(CurPos, "0000") & "_C1.tif"
         If MsgBox("Do you want to remove the area measurement from this frame?", MsgBoxStyle.YesNo) = vbYes Then
             ' imXS is unloaded before its file may be deleted and the frame's area rows removed.
             imXS.Unload()

@@ -71,7 +71,7 @@ Partial Public Class FormMain
                     If CheckBoxProjectionZ.Checked And bStack And numZ > 1 Then
                         For i = 1 To 6
                             If vbChecked(i - 1).Checked Then
-                                If RadioButtonProjMax.Checked Then DoLoadImageProjectionMax(i, imInfo.Channel(i).Resolution, xsize, YSize, CurPos, numZ)
+                                If RadioButtonProjMax.Checked Then DoLoadImageICSProjectionMax(i, imInfo.Channel(i).Resolution, xsize, YSize, CurPos, numZ)
                             End If
                         Next
                     Else

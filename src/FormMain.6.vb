@@ -74,6 +74,7 @@ Partial Public Class FormMain
                                         k = k + 1
                                     End If
                                 Next
+                                j = j + 1
                             Else
                                 tvNode.Nodes(i).Nodes(j).Tag = Path.GetDirectoryName(sFile) & "\" & tvNode.Nodes(i).Text & "\metadata\" & Path.GetFileName(xmlName2)
                                 tvNode.Nodes(i).Nodes(j).ImageKey = "image"
@@ -207,6 +208,7 @@ Partial Public Class FormMain
                                             l = l + 1
                                         End If
                                     Next
+                                    k = k + 1
                                 Else
                                     If LCase(xmlName3) <> "iomanagerconfiguation" And InStr(LCase(xmlName3), "environmentalgraph") = 0 Then
                                         tvNode.Nodes(i).Nodes(j).Nodes(k).Tag = Child3.InnerXml
@@ -218,6 +220,7 @@ Partial Public Class FormMain
                                     End If
                                 End If
                             Next
+                            j = j + 1
                         Else
                             If LCase(xmlName2) <> "iomanagerconfiguation" And InStr(LCase(xmlName2), "environmentalgraph") = 0 Then
                                 tvNode.Nodes(i).Nodes(j).Tag = Child2.InnerXml

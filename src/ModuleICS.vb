@@ -245,7 +245,7 @@ Module ModuleICS
                             ' the "order" line came earlier in the file.
                             Select Case sICSInfo.Order(ch)
                                 Case "bits"
-                                    sICSInfo.SignificantBits = CLng(Val(pp(2 + ch)))
+                                    sICSInfo.Bits = CLng(Val(pp(2 + ch)))
                                 Case "ch"
                                     sICSInfo.CHs = CLng(Val(pp(2 + ch)))
                                 Case "x"
@@ -281,7 +281,7 @@ Module ModuleICS
                         Next ch
 
                     Case "significant_bits"
-                        sICSInfo.Bits = CLng(Val(pp(3)))
+                        sICSInfo.SignificantBits = CLng(Val(pp(3)))
 
                     Case "format"
                         sICSInfo.Format = pp(3)

@@ -312,8 +312,8 @@ Module ModuleImageProcessing
         bottom = crop.Size.Bottom
         width = crop.Size.Width
 
-        For j = top To bottom
-            ' Rows from top through bottom inclusive are packed in place toward the start of imOp
+        For j = top To bottom - 1
+            ' Rows from top up to bottom (exclusive) are packed in place toward the start of imOp
             ' with a stride of width. Array.Copy handles overlap within one array, and while width
             ' <= w each destination offset stays at or before its source. For example, left 10,
             ' width 100, top 5 and w 640 copy offset 3210 to 0. Elements past the packed rows keep
@@ -333,7 +333,7 @@ Module ModuleImageProcessing
         bottom = crop.Size.Bottom
         width = crop.Size.Width
 
-        For j = top To bottom
+        For j = top To bottom - 1
             ' Same in-place packing as opCrop8, for 16-bit data.
             System.Array.Copy(imOp, w * j + left, imOp, ww, width)
             ww += width
@@ -348,7 +348,7 @@ Module ModuleImageProcessing
         ' Crop coordinates are scaled by xScale and yScale first. The Double results are rounded
         ' to whole pixels when converted for the loop bounds and for Array.Copy.
         For j = crop.Size.Top * yScale To crop.Size.Bottom * yScale
-            System.Array.Copy(imOp, w * j + crop.Size.X * xScale, imOp, ww, crop.Size.Width * xScale)
+            System.Array.Copy(imOp, CLng(w * j + crop.Size.X * xScale), imOp, ww, CLng(crop.Size.Width * xScale))
             ww += crop.Size.Width * xScale
         Next j
     End Sub
@@ -386,23 +386,23 @@ Module ModuleImageProcessing
                     Case 1
                         Dim pixels As Byte() = {imIn(wwh - w), imIn(wwh - 1), imIn(wwh), imIn(wwh + 1), imIn(wwh + w)}
                         System.Array.Sort(pixels)
-                        imOut(www + y * w) = pixels(3)
+                        imOut(www + y * w) = pixels(2)
 
                     Case 2
-                        Dim pixels As Byte() = {imIn(wwh - w - 1), imIn(wwh - w), imIn(1 + wwh - w + 1),
+                        Dim pixels As Byte() = {imIn(wwh - w - 1), imIn(wwh - w), imIn(wwh - w + 1),
                                                 imIn(wwh - 1), imIn(wwh), imIn(wwh + 1),
-                                                imIn(wwh + w - 1), imIn(wwh + w), imIn(wwh + w - 1)}
+                                                imIn(wwh + w - 1), imIn(wwh + w), imIn(wwh + w + 1)}
                         System.Array.Sort(pixels)
-                        imOut(www + y * w) = pixels(5)
+                        imOut(www + y * w) = pixels(4)
 
                     Case 3
-                        Dim pixels As Byte() = {imIn(wwh - 2 * w - 1), imIn(wwh - 2 * w), imIn(1 + wwh - 2 * w + 1),
-                                                imIn(wwh - w - 2), imIn(wwh - w - 1), imIn(1 + wwh - w), imIn(wwh - w + 1), imIn(wwh - w + 2),
-                                                imIn(wwh - 2), imIn(wwh - 1), imIn(1 + wwh), imIn(wwh + 1), imIn(wwh + 2),
-                                                imIn(wwh + w - 2), imIn(wwh + w - 1), imIn(1 + wwh + w), imIn(wwh + w + 1), imIn(wwh + w + 2),
-                                                imIn(wwh + 2 * w - 1), imIn(wwh + 2 * w), imIn(1 + wwh + 2 * w + 1)}
+                        Dim pixels As Byte() = {imIn(wwh - 2 * w - 1), imIn(wwh - 2 * w), imIn(wwh - 2 * w + 1),
+                                                imIn(wwh - w - 2), imIn(wwh - w - 1), imIn(wwh - w), imIn(wwh - w + 1), imIn(wwh - w + 2),
+                                                imIn(wwh - 2), imIn(wwh - 1), imIn(wwh), imIn(wwh + 1), imIn(wwh + 2),
+                                                imIn(wwh + w - 2), imIn(wwh + w - 1), imIn(wwh + w), imIn(wwh + w + 1), imIn(wwh + w + 2),
+                                                imIn(wwh + 2 * w - 1), imIn(wwh + 2 * w), imIn(wwh + 2 * w + 1)}
                         System.Array.Sort(pixels)
-                        imOut(www + y * w) = pixels(5)
+                        imOut(www + y * w) = pixels(10)
                 End Select
             Next
         End Sub)
@@ -437,23 +437,23 @@ Module ModuleImageProcessing
                     Case 1
                         Dim pixels As UInt16() = {imIn(wwh - w), imIn(wwh - 1), imIn(wwh), imIn(wwh + 1), imIn(wwh + w)}
                         System.Array.Sort(pixels)
-                        imOut(www + y * w) = pixels(3)
+                        imOut(www + y * w) = pixels(2)
 
                     Case 2
-                        Dim pixels As UInt16() = {imIn(wwh - w - 1), imIn(wwh - w), imIn(1 + wwh - w + 1),
+                        Dim pixels As UInt16() = {imIn(wwh - w - 1), imIn(wwh - w), imIn(wwh - w + 1),
                                          imIn(wwh - 1), imIn(wwh), imIn(wwh + 1),
-                                         imIn(wwh + w - 1), imIn(wwh + w), imIn(wwh + w - 1)}
+                                         imIn(wwh + w - 1), imIn(wwh + w), imIn(wwh + w + 1)}
                         System.Array.Sort(pixels)
-                        imOut(www + y * w) = pixels(5)
+                        imOut(www + y * w) = pixels(4)
 
                     Case 3
-                        Dim pixels As UInt16() = {imIn(wwh - 2 * w - 1), imIn(wwh - 2 * w), imIn(1 + wwh - 2 * w + 1),
-                                                imIn(wwh - w - 2), imIn(wwh - w - 1), imIn(1 + wwh - w), imIn(wwh - w + 1), imIn(wwh - w + 2),
-                                                imIn(wwh - 2), imIn(wwh - 1), imIn(1 + wwh), imIn(wwh + 1), imIn(wwh + 2),
-                                                imIn(wwh + w - 2), imIn(wwh + w - 1), imIn(1 + wwh + w), imIn(wwh + w + 1), imIn(wwh + w + 2),
-                                                imIn(wwh + 2 * w - 1), imIn(wwh + 2 * w), imIn(1 + wwh + 2 * w + 1)}
+                        Dim pixels As UInt16() = {imIn(wwh - 2 * w - 1), imIn(wwh - 2 * w), imIn(wwh - 2 * w + 1),
+                                                imIn(wwh - w - 2), imIn(wwh - w - 1), imIn(wwh - w), imIn(wwh - w + 1), imIn(wwh - w + 2),
+                                                imIn(wwh - 2), imIn(wwh - 1), imIn(wwh), imIn(wwh + 1), imIn(wwh + 2),
+                                                imIn(wwh + w - 2), imIn(wwh + w - 1), imIn(wwh + w), imIn(wwh + w + 1), imIn(wwh + w + 2),
+                                                imIn(wwh + 2 * w - 1), imIn(wwh + 2 * w), imIn(wwh + 2 * w + 1)}
                         System.Array.Sort(pixels)
-                        imOut(www + y * w) = pixels(5)
+                        imOut(www + y * w) = pixels(10)
                 End Select
             Next
         End Sub)
@@ -494,11 +494,8 @@ Module ModuleImageProcessing
                     dLevel(1, 0) * imIn(www - 1 + y * w) +
                     dLevel(1, 2) * imIn(www + 1 + y * w)
 
-                    ' The centre weight becomes 5, so the nine weights total 17 against a divisor
-                    ' of 16. A flat area of 240 returns 255 per pass, and flat 255 gives about
-                    ' 271, which the clamp below catches.
                     d = d +
-                    imIn(www + y * w) * (dLevel(1, 1) + 1)
+                    imIn(www + y * w) * dLevel(1, 1)
 
                     d = d +
                     dLevel(2, 0) * imIn(www - 1 + (y + 1) * w) +
@@ -553,10 +550,8 @@ Module ModuleImageProcessing
                     dLevel(1, 0) * imIn(www - 1 + y * w) +
                     dLevel(1, 2) * imIn(www + 1 + y * w)
 
-                    ' Same 17/16 weighting as opBlur8; a flat 65535 exceeds the 16-bit range and
-                    ' is clamped.
                     d = d +
-                    imIn(www + y * w) * (dLevel(1, 1) + 1)
+                    imIn(www + y * w) * dLevel(1, 1)
 
                     d = d +
                     dLevel(2, 0) * imIn(www - 1 + (y + 1) * w) +
@@ -714,7 +709,7 @@ Module ModuleImageProcessing
         Dim ipPart As OrderablePartitioner(Of Tuple(Of Integer, Integer))
 
         ipPart = Partitioner.Create(0, imS16Channel1.Length)
-        minx = 0
+        minx = imOp(0)
         maxx = imOp(0)
 
         Parallel.ForEach(ipPart, _
@@ -739,7 +734,7 @@ Module ModuleImageProcessing
         Dim ipPart As OrderablePartitioner(Of Tuple(Of Integer, Integer))
 
         ipPart = Partitioner.Create(0, imSChannel1.Length)
-        minx = 0
+        minx = imOp(0)
         maxx = imOp(0)
 
         Parallel.ForEach(ipPart, _

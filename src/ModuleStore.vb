@@ -91,7 +91,7 @@ Module ModuleStore
                 Case 4
                     Buffer.BlockCopy(imTemp16, 0, imS16Channel4, 0, imReadInBytes.Count)
                 Case 5
-                    Buffer.BlockCopy(imTemp16, 0, imS16Channel4, 0, imReadInBytes.Count)
+                    Buffer.BlockCopy(imTemp16, 0, imS16Channel5, 0, imReadInBytes.Count)
                 Case 6
                     Buffer.BlockCopy(imTemp16, 0, imS16Channel6, 0, imReadInBytes.Count)
 
@@ -128,7 +128,7 @@ Module ModuleStore
                 Case 4
                     Buffer.BlockCopy(imReadInBytes, 0, imSChannel4, 0, imReadInBytes.Count)
                 Case 5
-                    Buffer.BlockCopy(imReadInBytes, 0, imSChannel4, 0, imReadInBytes.Count)
+                    Buffer.BlockCopy(imReadInBytes, 0, imSChannel5, 0, imReadInBytes.Count)
                 Case 6
                     Buffer.BlockCopy(imReadInBytes, 0, imSChannel6, 0, imReadInBytes.Count)
 
@@ -148,7 +148,7 @@ Module ModuleStore
                 Case 4
                     Buffer.BlockCopy(imReadInBytes, 0, imS16Channel4, 0, imReadInBytes.Count)
                 Case 5
-                    Buffer.BlockCopy(imReadInBytes, 0, imS16Channel4, 0, imReadInBytes.Count)
+                    Buffer.BlockCopy(imReadInBytes, 0, imS16Channel5, 0, imReadInBytes.Count)
                 Case 6
                     Buffer.BlockCopy(imReadInBytes, 0, imS16Channel6, 0, imReadInBytes.Count)
 
@@ -228,6 +228,8 @@ Module ModuleStore
                     Buffer.BlockCopy(imReadInBytes, 0, imProjTemp, 0, imReadInBytes.Count)
                 ElseIf Resolution = 16 Then
                     Buffer.BlockCopy(imReadInBytes, 0, imProjTemp16, 0, imReadInBytes.Count)
+                Else
+                    Buffer.BlockCopy(imTemp16, 0, imProjTemp16, 0, imTemp16.Count * 2)
                 End If
             Else
                 If Resolution = 16 Then
@@ -280,7 +282,7 @@ Module ModuleStore
                 Case 4
                     Buffer.BlockCopy(imProjTemp16, 0, imS16Channel4, 0, imProjTemp16.Count * 2)
                 Case 5
-                    Buffer.BlockCopy(imProjTemp16, 0, imS16Channel4, 0, imProjTemp16.Count * 2)
+                    Buffer.BlockCopy(imProjTemp16, 0, imS16Channel5, 0, imProjTemp16.Count * 2)
                 Case 6
                     Buffer.BlockCopy(imProjTemp16, 0, imS16Channel6, 0, imProjTemp16.Count * 2)
 
@@ -297,7 +299,7 @@ Module ModuleStore
                 Case 4
                     Buffer.BlockCopy(imProjTemp, 0, imSChannel4, 0, imProjTemp.Count)
                 Case 5
-                    Buffer.BlockCopy(imProjTemp, 0, imSChannel4, 0, imProjTemp.Count)
+                    Buffer.BlockCopy(imProjTemp, 0, imSChannel5, 0, imProjTemp.Count)
                 Case 6
                     Buffer.BlockCopy(imProjTemp, 0, imSChannel6, 0, imProjTemp.Count)
 
@@ -398,7 +400,7 @@ Module ModuleStore
                 Case 4
                     Buffer.BlockCopy(imReadInBytes, 0, imSChannel4, 0, imReadInBytes.Count)
                 Case 5
-                    Buffer.BlockCopy(imReadInBytes, 0, imSChannel4, 0, imReadInBytes.Count)
+                    Buffer.BlockCopy(imReadInBytes, 0, imSChannel5, 0, imReadInBytes.Count)
                 Case 6
                     Buffer.BlockCopy(imReadInBytes, 0, imSChannel6, 0, imReadInBytes.Count)
 
@@ -415,7 +417,7 @@ Module ModuleStore
                 Case 4
                     Buffer.BlockCopy(imReadInBytes, 0, imS16Channel4, 0, imReadInBytes.Count)
                 Case 5
-                    Buffer.BlockCopy(imReadInBytes, 0, imS16Channel4, 0, imReadInBytes.Count)
+                    Buffer.BlockCopy(imReadInBytes, 0, imS16Channel5, 0, imReadInBytes.Count)
                 Case 6
                     Buffer.BlockCopy(imReadInBytes, 0, imS16Channel6, 0, imReadInBytes.Count)
 
@@ -455,7 +457,7 @@ Module ModuleStore
                 Case 4
                     Buffer.BlockCopy(imReadInBytes, 0, imSChannel4, 0, imReadInBytes.Count)
                 Case 5
-                    Buffer.BlockCopy(imReadInBytes, 0, imSChannel4, 0, imReadInBytes.Count)
+                    Buffer.BlockCopy(imReadInBytes, 0, imSChannel5, 0, imReadInBytes.Count)
                 Case 6
                     Buffer.BlockCopy(imReadInBytes, 0, imSChannel6, 0, imReadInBytes.Count)
 
@@ -472,7 +474,7 @@ Module ModuleStore
                 Case 4
                     Buffer.BlockCopy(imReadInBytes, 0, imS16Channel4, 0, imReadInBytes.Count)
                 Case 5
-                    Buffer.BlockCopy(imReadInBytes, 0, imS16Channel4, 0, imReadInBytes.Count)
+                    Buffer.BlockCopy(imReadInBytes, 0, imS16Channel5, 0, imReadInBytes.Count)
                 Case 6
                     Buffer.BlockCopy(imReadInBytes, 0, imS16Channel6, 0, imReadInBytes.Count)
 
@@ -502,7 +504,7 @@ Module ModuleStore
                 Case 4
                     Buffer.BlockCopy(imSChannel4, 0, imReadInBytes, 0, imReadInBytes.Count)
                 Case 5
-                    Buffer.BlockCopy(imSChannel4, 0, imReadInBytes, 0, imReadInBytes.Count)
+                    Buffer.BlockCopy(imSChannel5, 0, imReadInBytes, 0, imReadInBytes.Count)
                 Case 6
                     Buffer.BlockCopy(imSChannel6, 0, imReadInBytes, 0, imReadInBytes.Count)
 
@@ -519,7 +521,7 @@ Module ModuleStore
                 Case 4
                     Buffer.BlockCopy(imS16Channel4, 0, imReadInBytes, 0, imReadInBytes.Count)
                 Case 5
-                    Buffer.BlockCopy(imS16Channel4, 0, imReadInBytes, 0, imReadInBytes.Count)
+                    Buffer.BlockCopy(imS16Channel5, 0, imReadInBytes, 0, imReadInBytes.Count)
                 Case 6
                     Buffer.BlockCopy(imS16Channel6, 0, imReadInBytes, 0, imReadInBytes.Count)
 
@@ -670,7 +672,7 @@ Module ModuleStore
                 Case 4
                     Buffer.BlockCopy(imProjTemp, 0, imSChannel4, 0, imProjTemp.Count)
                 Case 5
-                    Buffer.BlockCopy(imProjTemp, 0, imSChannel4, 0, imProjTemp.Count)
+                    Buffer.BlockCopy(imProjTemp, 0, imSChannel5, 0, imProjTemp.Count)
                 Case 6
                     Buffer.BlockCopy(imProjTemp, 0, imSChannel6, 0, imProjTemp.Count)
 
@@ -687,7 +689,7 @@ Module ModuleStore
                 Case 4
                     Buffer.BlockCopy(imProjTemp16, 0, imS16Channel4, 0, imProjTemp16.Count * 2)
                 Case 5
-                    Buffer.BlockCopy(imProjTemp16, 0, imS16Channel4, 0, imProjTemp16.Count * 2)
+                    Buffer.BlockCopy(imProjTemp16, 0, imS16Channel5, 0, imProjTemp16.Count * 2)
                 Case 6
                     Buffer.BlockCopy(imProjTemp16, 0, imS16Channel6, 0, imProjTemp16.Count * 2)
 
@@ -792,7 +794,7 @@ Module ModuleStore
                                                       ' belongs to that column only. Parallel columns
                                                       ' therefore never write the same element.
                                                       Dim p As Integer = CInt(ww + c * lw)
-                                                      Dim px As UShort() = {imProjTemp16(p - lw - 1), imProjTemp16(p - lw), imProjTemp16(1 + p - lw + 1), imProjTemp16(p - 1), imProjTemp16(p), imProjTemp16(p + 1), imProjTemp16(p + lw - 1), imProjTemp16(p + lw), imProjTemp16(p + lw - 1)}
+                                                      Dim px As UShort() = {imProjTemp16(p - lw - 1), imProjTemp16(p - lw), imProjTemp16(p - lw + 1), imProjTemp16(p - 1), imProjTemp16(p), imProjTemp16(p + 1), imProjTemp16(p + lw - 1), imProjTemp16(p + lw), imProjTemp16(p + lw + 1)}
                                                       Dim avg As UShort = (px(0) + px(1) + px(2) + px(3) + px(4) + px(5) + px(6) + px(7) + px(8)) \ 9
                                                       Dim variance As UShort = (px(0) - avg) * (px(0) - avg) + (px(1) - avg) * (px(1) - avg) + (px(2) - avg) * (px(2) - avg) + (px(3) - avg) * (px(3) - avg) + (px(4) - avg) * (px(4) - avg) + (px(5) - avg) * (px(5) - avg) + (px(6) - avg) * (px(6) - avg) + (px(7) - avg) * (px(7) - avg) + (px(8) - avg) * (px(8) - avg)
                                                       ' On slice 0 every visited pixel is written
@@ -812,7 +814,7 @@ Module ModuleStore
                 Parallel.For(1, CInt(lw - 2), Sub(ww As Integer)
                                                   For c As Integer = 1 To CInt(lh - 2)
                                                       Dim p As Integer = CInt(ww + c * lw)
-                                                      Dim px As Byte() = {imReadInBytes(p - lw - 1), imReadInBytes(p - lw), imReadInBytes(1 + p - lw + 1), imReadInBytes(p - 1), imReadInBytes(p), imReadInBytes(p + 1), imReadInBytes(p + lw - 1), imReadInBytes(p + lw), imReadInBytes(p + lw - 1)}
+                                                      Dim px As UShort() = {imReadInBytes(p - lw - 1), imReadInBytes(p - lw), imReadInBytes(p - lw + 1), imReadInBytes(p - 1), imReadInBytes(p), imReadInBytes(p + 1), imReadInBytes(p + lw - 1), imReadInBytes(p + lw), imReadInBytes(p + lw + 1)}
                                                       Dim avg As UShort = (px(0) + px(1) + px(2) + px(3) + px(4) + px(5) + px(6) + px(7) + px(8)) \ 9
                                                       Dim variance As UShort = (px(0) - avg) * (px(0) - avg) + (px(1) - avg) * (px(1) - avg) + (px(2) - avg) * (px(2) - avg) + (px(3) - avg) * (px(3) - avg) + (px(4) - avg) * (px(4) - avg) + (px(5) - avg) * (px(5) - avg) + (px(6) - avg) * (px(6) - avg) + (px(7) - avg) * (px(7) - avg) + (px(8) - avg) * (px(8) - avg)
                                                       If iZ = 0 OrElse variance > imVarTemp16(p) Then
@@ -839,7 +841,7 @@ Module ModuleStore
                 Case 4
                     Buffer.BlockCopy(imProjTemp, 0, imSChannel4, 0, imProjTemp.Count)
                 Case 5
-                    Buffer.BlockCopy(imProjTemp, 0, imSChannel4, 0, imProjTemp.Count)
+                    Buffer.BlockCopy(imProjTemp, 0, imSChannel5, 0, imProjTemp.Count)
                 Case 6
                     Buffer.BlockCopy(imProjTemp, 0, imSChannel6, 0, imProjTemp.Count)
 
@@ -858,7 +860,7 @@ Module ModuleStore
                 Case 4
                     Buffer.BlockCopy(imTemp16, 0, imS16Channel4, 0, imTemp16.Count * 2)
                 Case 5
-                    Buffer.BlockCopy(imTemp16, 0, imS16Channel4, 0, imTemp16.Count * 2)
+                    Buffer.BlockCopy(imTemp16, 0, imS16Channel5, 0, imTemp16.Count * 2)
                 Case 6
                     Buffer.BlockCopy(imTemp16, 0, imS16Channel6, 0, imTemp16.Count * 2)
 
@@ -899,7 +901,7 @@ Module ModuleStore
             Case 4
                 Buffer.BlockCopy(imReadInBytes, 0, imSChannel4, 0, imReadInBytes.Count)
             Case 5
-                Buffer.BlockCopy(imReadInBytes, 0, imSChannel4, 0, imReadInBytes.Count)
+                Buffer.BlockCopy(imReadInBytes, 0, imSChannel5, 0, imReadInBytes.Count)
             Case 6
                 Buffer.BlockCopy(imReadInBytes, 0, imSChannel6, 0, imReadInBytes.Count)
 
@@ -1267,7 +1269,7 @@ Module ModuleStore
                                                ' Each ww writes only pixels in its own column, so
                                                ' parallel iterations never write the same element.
                                                Dim p As Integer = ww + c * w
-                                               Dim px As UShort() = {imReadInBytes(p - w - 1), imReadInBytes(p - w), imReadInBytes(1 + p - w + 1), imReadInBytes(p - 1), imReadInBytes(p), imReadInBytes(p + 1), imReadInBytes(p + w - 1), imReadInBytes(p + w), imReadInBytes(p + w - 1)}
+                                               Dim px As UShort() = {imReadInBytes(p - w - 1), imReadInBytes(p - w), imReadInBytes(p - w + 1), imReadInBytes(p - 1), imReadInBytes(p), imReadInBytes(p + 1), imReadInBytes(p + w - 1), imReadInBytes(p + w), imReadInBytes(p + w + 1)}
                                                Dim avg As UShort = (px(0) + px(1) + px(2) + px(3) + px(4) + px(5) + px(6) + px(7) + px(8)) \ 9
                                                Dim variance As UShort = (px(0) - avg) * (px(0) - avg) + (px(1) - avg) * (px(1) - avg) + (px(2) - avg) * (px(2) - avg) + (px(3) - avg) * (px(3) - avg) + (px(4) - avg) * (px(4) - avg) + (px(5) - avg) * (px(5) - avg) + (px(6) - avg) * (px(6) - avg) + (px(7) - avg) * (px(7) - avg) + (px(8) - avg) * (px(8) - avg)
                                                ' Page 0 writes every visited pixel, which
@@ -1286,7 +1288,7 @@ Module ModuleStore
                 Parallel.For(1, w - 2, Sub(ww As Integer)
                                            For c As Integer = 1 To h - 2
                                                Dim p As Integer = ww + c * w
-                                               Dim px As UShort() = {imTemp16(p - w - 1), imTemp16(p - w), imTemp16(1 + p - w + 1), imTemp16(p - 1), imTemp16(p), imTemp16(p + 1), imTemp16(p + w - 1), imTemp16(p + w), imTemp16(p + w - 1)}
+                                               Dim px As UShort() = {imTemp16(p - w - 1), imTemp16(p - w), imTemp16(p - w + 1), imTemp16(p - 1), imTemp16(p), imTemp16(p + 1), imTemp16(p + w - 1), imTemp16(p + w), imTemp16(p + w + 1)}
                                                Dim avg As UShort = (px(0) + px(1) + px(2) + px(3) + px(4) + px(5) + px(6) + px(7) + px(8)) \ 9
                                                Dim variance As UShort = (px(0) - avg) * (px(0) - avg) + (px(1) - avg) * (px(1) - avg) + (px(2) - avg) * (px(2) - avg) + (px(3) - avg) * (px(3) - avg) + (px(4) - avg) * (px(4) - avg) + (px(5) - avg) * (px(5) - avg) + (px(6) - avg) * (px(6) - avg) + (px(7) - avg) * (px(7) - avg) + (px(8) - avg) * (px(8) - avg)
                                                If iZ = 0 OrElse variance > imTempMask(p) Then
@@ -1304,7 +1306,7 @@ Module ModuleStore
                     Parallel.For(1, w - 2, Sub(ww As Integer)
                                                For c As Integer = 1 To h - 2
                                                    Dim p As Integer = ww + c * w
-                                                   Dim px As UShort() = {imReadInBytes(p - w - 1), imReadInBytes(p - w), imReadInBytes(1 + p - w + 1), imReadInBytes(p - 1), imReadInBytes(p), imReadInBytes(p + 1), imReadInBytes(p + w - 1), imReadInBytes(p + w), imReadInBytes(p + w - 1)}
+                                                   Dim px As UShort() = {imReadInBytes(p - w - 1), imReadInBytes(p - w), imReadInBytes(p - w + 1), imReadInBytes(p - 1), imReadInBytes(p), imReadInBytes(p + 1), imReadInBytes(p + w - 1), imReadInBytes(p + w), imReadInBytes(p + w + 1)}
                                                    Dim avg As UShort = (px(0) + px(1) + px(2) + px(3) + px(4) + px(5) + px(6) + px(7) + px(8)) \ 9
                                                    Dim variance As UShort = (px(0) - avg) * (px(0) - avg) + (px(1) - avg) * (px(1) - avg) + (px(2) - avg) * (px(2) - avg) + (px(3) - avg) * (px(3) - avg) + (px(4) - avg) * (px(4) - avg) + (px(5) - avg) * (px(5) - avg) + (px(6) - avg) * (px(6) - avg) + (px(7) - avg) * (px(7) - avg) + (px(8) - avg) * (px(8) - avg)
                                                    If iZ = 0 OrElse variance > imTempMask(p) Then
@@ -1318,7 +1320,7 @@ Module ModuleStore
                     Parallel.For(1, w - 2, Sub(ww As Integer)
                                                For c As Integer = 1 To h - 2
                                                    Dim p As Integer = ww + c * w
-                                                   Dim px As UShort() = {imTemp16(p - w - 1), imTemp16(p - w), imTemp16(1 + p - w + 1), imTemp16(p - 1), imTemp16(p), imTemp16(p + 1), imTemp16(p + w - 1), imTemp16(p + w), imTemp16(p + w - 1)}
+                                                   Dim px As UShort() = {imTemp16(p - w - 1), imTemp16(p - w), imTemp16(p - w + 1), imTemp16(p - 1), imTemp16(p), imTemp16(p + 1), imTemp16(p + w - 1), imTemp16(p + w), imTemp16(p + w + 1)}
                                                    Dim avg As UShort = (px(0) + px(1) + px(2) + px(3) + px(4) + px(5) + px(6) + px(7) + px(8)) \ 9
                                                    Dim variance As UShort = (px(0) - avg) * (px(0) - avg) + (px(1) - avg) * (px(1) - avg) + (px(2) - avg) * (px(2) - avg) + (px(3) - avg) * (px(3) - avg) + (px(4) - avg) * (px(4) - avg) + (px(5) - avg) * (px(5) - avg) + (px(6) - avg) * (px(6) - avg) + (px(7) - avg) * (px(7) - avg) + (px(8) - avg) * (px(8) - avg)
                                                    If iZ = 0 OrElse variance > imTempMask(p) Then
@@ -1333,7 +1335,7 @@ Module ModuleStore
                     Parallel.For(1, w - 2, Sub(ww As Integer)
                                                For c As Integer = 1 To h - 2
                                                    Dim p As Integer = ww + c * w
-                                                   Dim px As UShort() = {imReadInBytes(p - w - 1), imReadInBytes(p - w), imReadInBytes(1 + p - w + 1), imReadInBytes(p - 1), imReadInBytes(p), imReadInBytes(p + 1), imReadInBytes(p + w - 1), imReadInBytes(p + w), imReadInBytes(p + w - 1)}
+                                                   Dim px As UShort() = {imReadInBytes(p - w - 1), imReadInBytes(p - w), imReadInBytes(p - w + 1), imReadInBytes(p - 1), imReadInBytes(p), imReadInBytes(p + 1), imReadInBytes(p + w - 1), imReadInBytes(p + w), imReadInBytes(p + w + 1)}
                                                    Dim avg As UShort = (px(0) + px(1) + px(2) + px(3) + px(4) + px(5) + px(6) + px(7) + px(8)) \ 9
                                                    Dim variance As UShort = (px(0) - avg) * (px(0) - avg) + (px(1) - avg) * (px(1) - avg) + (px(2) - avg) * (px(2) - avg) + (px(3) - avg) * (px(3) - avg) + (px(4) - avg) * (px(4) - avg) + (px(5) - avg) * (px(5) - avg) + (px(6) - avg) * (px(6) - avg) + (px(7) - avg) * (px(7) - avg) + (px(8) - avg) * (px(8) - avg)
                                                    If iZ = 0 OrElse variance > imTempMask(p) Then
@@ -1347,7 +1349,7 @@ Module ModuleStore
                     Parallel.For(1, w - 2, Sub(ww As Integer)
                                                For c As Integer = 1 To h - 2
                                                    Dim p As Integer = ww + c * w
-                                                   Dim px As UShort() = {imTemp16(p - w - 1), imTemp16(p - w), imTemp16(1 + p - w + 1), imTemp16(p - 1), imTemp16(p), imTemp16(p + 1), imTemp16(p + w - 1), imTemp16(p + w), imTemp16(p + w - 1)}
+                                                   Dim px As UShort() = {imTemp16(p - w - 1), imTemp16(p - w), imTemp16(p - w + 1), imTemp16(p - 1), imTemp16(p), imTemp16(p + 1), imTemp16(p + w - 1), imTemp16(p + w), imTemp16(p + w + 1)}
                                                    Dim avg As UShort = (px(0) + px(1) + px(2) + px(3) + px(4) + px(5) + px(6) + px(7) + px(8)) \ 9
                                                    Dim variance As UShort = (px(0) - avg) * (px(0) - avg) + (px(1) - avg) * (px(1) - avg) + (px(2) - avg) * (px(2) - avg) + (px(3) - avg) * (px(3) - avg) + (px(4) - avg) * (px(4) - avg) + (px(5) - avg) * (px(5) - avg) + (px(6) - avg) * (px(6) - avg) + (px(7) - avg) * (px(7) - avg) + (px(8) - avg) * (px(8) - avg)
                                                    If iZ = 0 OrElse variance > imTempMask(p) Then
@@ -1510,7 +1512,7 @@ Module ModuleStore
                 Case 4
                     Buffer.BlockCopy(imReadInBytes, 0, imSChannel4, 0, imReadInBytes.Count)
                 Case 5
-                    Buffer.BlockCopy(imReadInBytes, 0, imSChannel4, 0, imReadInBytes.Count)
+                    Buffer.BlockCopy(imReadInBytes, 0, imSChannel5, 0, imReadInBytes.Count)
                 Case 6
                     Buffer.BlockCopy(imReadInBytes, 0, imSChannel6, 0, imReadInBytes.Count)
 
@@ -1734,7 +1736,7 @@ Module ModuleStore
                 Case 4
                     Buffer.BlockCopy(imReadInBytes, 0, imSChannel4, 0, imReadInBytes.Count)
                 Case 5
-                    Buffer.BlockCopy(imReadInBytes, 0, imSChannel4, 0, imReadInBytes.Count)
+                    Buffer.BlockCopy(imReadInBytes, 0, imSChannel5, 0, imReadInBytes.Count)
                 Case 6
                     Buffer.BlockCopy(imReadInBytes, 0, imSChannel6, 0, imReadInBytes.Count)
 
@@ -1751,7 +1753,7 @@ Module ModuleStore
                 Case 4
                     Buffer.BlockCopy(imTemp16, 0, imS16Channel4, 0, imTemp16.Count * 2)
                 Case 5
-                    Buffer.BlockCopy(imTemp16, 0, imS16Channel4, 0, imTemp16.Count * 2)
+                    Buffer.BlockCopy(imTemp16, 0, imS16Channel5, 0, imTemp16.Count * 2)
                 Case 6
                     Buffer.BlockCopy(imTemp16, 0, imS16Channel6, 0, imTemp16.Count * 2)
 
@@ -1867,7 +1869,7 @@ Module ModuleStore
                 Parallel.For(1, CInt(lw - 2), Sub(ww As Integer)
                                                   For c As Integer = 1 To CInt(lh - 2)
                                                       Dim p As Integer = CInt(ww + c * lw)
-                                                      Dim px As UShort() = {imProjTemp16(p - lw - 1), imProjTemp16(p - lw), imProjTemp16(1 + p - lw + 1), imProjTemp16(p - 1), imProjTemp16(p), imProjTemp16(p + 1), imProjTemp16(p + lw - 1), imProjTemp16(p + lw), imProjTemp16(p + lw - 1)}
+                                                      Dim px As UShort() = {imProjTemp16(p - lw - 1), imProjTemp16(p - lw), imProjTemp16(p - lw + 1), imProjTemp16(p - 1), imProjTemp16(p), imProjTemp16(p + 1), imProjTemp16(p + lw - 1), imProjTemp16(p + lw), imProjTemp16(p + lw + 1)}
                                                       Dim avg As UShort = (px(0) + px(1) + px(2) + px(3) + px(4) + px(5) + px(6) + px(7) + px(8)) \ 9
                                                       Dim variance As UShort = (px(0) - avg) * (px(0) - avg) + (px(1) - avg) * (px(1) - avg) + (px(2) - avg) * (px(2) - avg) + (px(3) - avg) * (px(3) - avg) + (px(4) - avg) * (px(4) - avg) + (px(5) - avg) * (px(5) - avg) + (px(6) - avg) * (px(6) - avg) + (px(7) - avg) * (px(7) - avg) + (px(8) - avg) * (px(8) - avg)
                                                       ' Slice 0 writes every visited pixel. Later slices
@@ -1885,7 +1887,7 @@ Module ModuleStore
                 Parallel.For(1, CInt(lw - 2), Sub(ww As Integer)
                                                   For c As Integer = 1 To CInt(lh - 2)
                                                       Dim p As Integer = CInt(ww + c * lw)
-                                                      Dim px As Byte() = {imProjTemp(p - lw - 1), imProjTemp(p - lw), imProjTemp(1 + p - lw + 1), imProjTemp(p - 1), imProjTemp(p), imProjTemp(p + 1), imProjTemp(p + lw - 1), imProjTemp(p + lw), imProjTemp(p + lw - 1)}
+                                                      Dim px As UShort() = {imProjTemp(p - lw - 1), imProjTemp(p - lw), imProjTemp(p - lw + 1), imProjTemp(p - 1), imProjTemp(p), imProjTemp(p + 1), imProjTemp(p + lw - 1), imProjTemp(p + lw), imProjTemp(p + lw + 1)}
                                                       Dim avg As UShort = (px(0) + px(1) + px(2) + px(3) + px(4) + px(5) + px(6) + px(7) + px(8)) \ 9
                                                       Dim variance As UShort = (px(0) - avg) * (px(0) - avg) + (px(1) - avg) * (px(1) - avg) + (px(2) - avg) * (px(2) - avg) + (px(3) - avg) * (px(3) - avg) + (px(4) - avg) * (px(4) - avg) + (px(5) - avg) * (px(5) - avg) + (px(6) - avg) * (px(6) - avg) + (px(7) - avg) * (px(7) - avg) + (px(8) - avg) * (px(8) - avg)
                                                       If iZ = 0 OrElse variance > imVarTemp16(p) Then
@@ -1919,7 +1921,7 @@ Module ModuleStore
                 Case 4
                     Buffer.BlockCopy(imReadInBytes, 0, imSChannel4, 0, imReadInBytes.Count)
                 Case 5
-                    Buffer.BlockCopy(imReadInBytes, 0, imSChannel4, 0, imReadInBytes.Count)
+                    Buffer.BlockCopy(imReadInBytes, 0, imSChannel5, 0, imReadInBytes.Count)
                 Case 6
                     Buffer.BlockCopy(imReadInBytes, 0, imSChannel6, 0, imReadInBytes.Count)
 
@@ -1936,7 +1938,7 @@ Module ModuleStore
                 Case 4
                     Buffer.BlockCopy(imTemp16, 0, imS16Channel4, 0, imTemp16.Count * 2)
                 Case 5
-                    Buffer.BlockCopy(imTemp16, 0, imS16Channel4, 0, imTemp16.Count * 2)
+                    Buffer.BlockCopy(imTemp16, 0, imS16Channel5, 0, imTemp16.Count * 2)
                 Case 6
                     Buffer.BlockCopy(imTemp16, 0, imS16Channel6, 0, imTemp16.Count * 2)
 

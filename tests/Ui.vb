@@ -1,0 +1,82 @@
+Imports System.Reflection
+Imports System.Threading
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Runs test code on one long-lived UI thread (Mono's Windows Forms wants its controls used from the
+''' thread that made them) and opens FormMain as the program does: My.Forms' default instance, shown.
+''' </summary>
+Public Module Ui
+    Private ReadOnly Work As New System.Collections.Concurrent.BlockingCollection(Of Action)
+    Private UiThread As Thread
+
+    ''' <summary>Runs body on the UI thread and hands back its exception, if any.</summary>
+    Public Sub Run(body As Action)
+        If UiThread Is Nothing Then
+            UiThread = New Thread(Sub()
+                                      For Each a In Work.GetConsumingEnumerable()
+                                          a()
+                                      Next
+                                  End Sub)
+            UiThread.IsBackground = True
+            UiThread.SetApartmentState(ApartmentState.STA)
+            UiThread.Start()
+        End If
+        Dim failure As Exception = Nothing
+        Dim done As New ManualResetEventSlim(False)
+        Work.Add(Sub()
+                     Try
+                         body()
+                     Catch ex As Exception
+                         failure = ex
+                     Finally
+                         done.Set()
+                     End Try
+                 End Sub)
+        done.Wait()
+        If failure IsNot Nothing Then Throw New Exception(failure.ToString(), failure)
+    End Sub
+
+    ''' <summary>Opens a fresh main window (closing the last one), shown and loaded.</summary>
+    Public Function OpenMain() As FormMain
+        If My.Forms.FormMain IsNot Nothing AndAlso My.Forms.FormMain.Visible Then My.Forms.FormMain.Close()
+        My.Forms.FormMain = Nothing
+        Dim f = My.Forms.FormMain
+        f.Show()
+        Pump()
+        Return f
+    End Function
+
+    ''' <summary>Lets queued window messages, timers and paints run.</summary>
+    Public Sub Pump(Optional milliseconds As Integer = 50)
+        Dim until = DateTime.Now.AddMilliseconds(milliseconds)
+        Do
+            Application.DoEvents()
+            Thread.Sleep(5)
+        Loop While DateTime.Now < until
+    End Sub
+
+    ''' <summary>Calls a member of the form (or any object) by name, private ones included.</summary>
+    Public Function CallMember(target As Object, name As String, ParamArray args() As Object) As Object
+        Dim m = target.GetType().GetMethods(BindingFlags.Instance Or BindingFlags.Static Or BindingFlags.Public Or BindingFlags.NonPublic).
+            First(Function(x) x.Name = name AndAlso x.GetParameters().Length = args.Length)
+        Try
+            Return m.Invoke(target, args)
+        Catch ex As TargetInvocationException
+            Throw ex.InnerException
+        End Try
+    End Function
+
+    ''' <summary>Reads a field of the form (or any object) by name, private ones included.</summary>
+    Public Function GetField(target As Object, name As String) As Object
+        Return target.GetType().GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(target)
+    End Function
+
+    ''' <summary>A new empty folder under the system's temporary folder.</summary>
+    Public Function NewFolder() As String
+        Dim d = Path.Combine(Path.GetTempPath(), "sybedex-test-" & Guid.NewGuid().ToString("N").Substring(0, 8))
+        Directory.CreateDirectory(d)
+        Return d
+    End Function
+End Module
