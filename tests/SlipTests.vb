@@ -1,0 +1,143 @@
+''' <summary>Rules of the image filters, ranges, crop, ICS header and LIF tree (issue 13).</summary>
+Public Class SlipTests
+
+    ' The median of the window at (x, y) given by offsets, worked out plainly.
+    Private Shared Function PlainMedian(im() As Byte, w As Integer, x As Integer, y As Integer, offsets As Point()) As Byte
+        Dim v = offsets.Select(Function(o) im(x + o.X + (y + o.Y) * w)).OrderBy(Function(b) b).ToArray()
+        Return v(v.Length \ 2)
+    End Function
+
+    <Fact>
+    Public Sub MedianFilterGivesTheMedianOfEachWindow()
+        Dim w = 9, h = 8, rnd As New Random(7)
+        Dim src(w * h - 1) As Byte
+        rnd.NextBytes(src)
+        Dim cross = {New Point(0, -1), New Point(-1, 0), New Point(0, 0), New Point(1, 0), New Point(0, 1)}
+        Dim square = (From dy In {-1, 0, 1} From dx In {-1, 0, 1} Select New Point(dx, dy)).ToArray()
+        Dim round = (From dy In {-2, -1, 0, 1, 2} From dx In {-2, -1, 0, 1, 2}
+                     Where Not (Math.Abs(dx) = 2 And Math.Abs(dy) = 2) Select New Point(dx, dy)).ToArray()
+        Assert.Equal(21, round.Length)
+        For Each c In {(1, cross, 1), (2, square, 1), (3, round, 2)}
+            Dim im = CType(src.Clone(), Byte())
+            Dim im16 = src.Select(Function(b) CUShort(b) * 100US).ToArray()
+            opMedian8(im, w, h, c.Item1)
+            opMedian16(im16, w, h, c.Item1)
+            For y = c.Item3 To h - 1 - c.Item3
+                For x = c.Item3 To w - 2 - c.Item3
+                    Dim m = PlainMedian(src, w, x, y, c.Item2)
+                    Assert.Equal(m, im(x + y * w))
+                    Assert.Equal(m * 100, CInt(im16(x + y * w)))
+                Next
+            Next
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub BlurKeepsAFlatImage()
+        Dim im = Enumerable.Repeat(CByte(240), 36).ToArray()
+        Dim im16 = Enumerable.Repeat(CUShort(60000), 36).ToArray()
+        opBlur8(im, 6, 6, 2)
+        opBlur16(im16, 6, 6, 2)
+        Assert.All(im, Sub(v) Assert.Equal(240, CInt(v)))
+        Assert.All(im16, Sub(v) Assert.Equal(60000, CInt(v)))
+    End Sub
+
+    <Fact>
+    Public Sub MinMaxFindsTheLowestValue()
+        Dim cmin, cmax As UShort
+        imSChannel1 = {50, 90, 70, 60}
+        CalcMinMax(imSChannel1, cmin, cmax)
+        Assert.Equal({50, 90}, {CInt(cmin), CInt(cmax)})
+        imS16Channel1 = {500, 900, 700, 600}
+        CalcMinMax(imS16Channel1, cmin, cmax)
+        Assert.Equal({500, 900}, {CInt(cmin), CInt(cmax)})
+    End Sub
+
+    <Fact>
+    Public Sub CropToTheLastRowPacksOnlyTheCropRows()
+        Dim crop As CropStructure
+        crop.Size = New Rectangle(1, 2, 2, 2)
+        Dim im = Enumerable.Range(0, 16).Select(Function(i) CByte(i)).ToArray()
+        Dim im16 = Enumerable.Range(0, 16).Select(Function(i) CUShort(i)).ToArray()
+        opCrop8(im, crop, 4, 4)
+        opCrop16(im16, crop, 4, 4)
+        Assert.Equal(New Byte() {9, 10, 13, 14}, im.Take(4).ToArray())
+        Assert.Equal(New UShort() {9, 10, 13, 14}, im16.Take(4).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub IcsHeaderKeepsStoredAndSignificantBitsApart()
+        Dim f = Path.Combine(Ui.NewFolder(), "a.ics")
+        File.WriteAllText(f, vbTab & vbLf & "ics_version" & vbTab & "1.0" & vbLf &
+                          "layout" & vbTab & "order" & vbTab & "bits" & vbTab & "x" & vbTab & "y" & vbLf &
+                          "layout" & vbTab & "sizes" & vbTab & "16" & vbTab & "4" & vbTab & "3" & vbLf &
+                          "layout" & vbTab & "significant_bits" & vbTab & "12" & vbLf)
+        Dim info As New ModuleICS.ICSInfoType
+        ReadICS(info, f)
+        Assert.Equal(16L, info.Bits)
+        Assert.Equal(12L, info.SignificantBits)
+        Assert.Equal(4L, info.Xs)
+    End Sub
+
+    ' A LIF file (version 2) holding the given XML tree and one empty memory block for the
+    ' header and for every folder and image under it, as TreeAddLIF reads it.
+    Private Shared Sub WriteLif(file As String, xml As String, blocks As Integer)
+        Using bw As New BinaryWriter(IO.File.Create(file))
+            Dim xmlBytes = Text.Encoding.Unicode.GetBytes(xml)
+            bw.Write(112) : bw.Write(xmlBytes.Length + 5) : bw.Write(CByte(42))
+            bw.Write(xml.Length) : bw.Write(xmlBytes)
+            For b = 1 To blocks
+                Dim id = Text.Encoding.Unicode.GetBytes("MemBlock_" & b)
+                bw.Write(112) : bw.Write(0) : bw.Write(CByte(42)) : bw.Write(0L) : bw.Write(CByte(42))
+                bw.Write(id.Length \ 2) : bw.Write(id)
+            Next
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub LifCollectionsKeepTheirOwnChildren()
+        Dim el = Function(name As String, inner As String) "<Element Name=""" & name & """><Children>" & inner & "</Children></Element>"
+        Dim xml = "<LMSDataContainerHeader Version=""2"">" & el("root", el("Coll",
+                  el("SubA", el("X", el("X1", "")) & el("Y", el("Y1", ""))) & el("SubB", el("B1", "")))) & "</LMSDataContainerHeader>"
+        Dim f = Path.Combine(Ui.NewFolder(), "nested.lif")
+        WriteLif(f, xml, 9)
+        Ui.Run(Sub()
+                   Dim form = Ui.OpenMain()
+                   Dim node As New TreeNode("nested")
+                   Ui.CallMember(form, "TreeAddLIF", f, node)
+                   Dim coll = node.Nodes(0)
+                   Assert.Equal({"SubA", "SubB"}, coll.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text).ToArray())
+                   Assert.Equal({"X", "Y"}, coll.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text).ToArray())
+                   Assert.Equal("Y1", coll.Nodes(0).Nodes(1).Nodes(0).Text)
+                   Assert.Equal("B1", coll.Nodes(1).Nodes(0).Text)
+                   Assert.Equal("2|" & f, coll.Nodes(1).Nodes(0).Name)
+                   form.Close()
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub EachGammaButtonResetsItsOwnChannel()
+        Ui.Run(Sub()
+                   Dim form = Ui.OpenMain()
+                   Dim bars = {form.TrackBarGammaCh4, form.TrackBarGammaCh5, form.TrackBarGammaCh6}
+                   For Each b In bars : b.Value = 150 : Next
+                   form.ButtonGamma5.PerformClick()
+                   Assert.Equal({150, 100, 150}, bars.Select(Function(b) b.Value).ToArray())
+                   form.ButtonGamma6.PerformClick()
+                   form.ButtonGamma4.PerformClick()
+                   Assert.Equal({100, 100, 100}, bars.Select(Function(b) b.Value).ToArray())
+                   form.Close()
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub SettingsOkTurnsAZeroLostTimeIntervalIntoAnHour()
+        Ui.Run(Sub()
+                   Dim settings As New FormSettings
+                   settings.Show()
+                   My.Settings.LostTimeInterval = TimeSpan.Zero
+                   settings.ButtonOK.PerformClick()
+                   Assert.Equal(3600.0, My.Settings.LostTimeInterval.TotalSeconds)
+               End Sub)
+    End Sub
+End Class

@@ -1,0 +1,146 @@
+Imports AxPolyImageProLib
+
+''' <summary>
+''' The count and area tools and the crop, used with the mouse on a two-frame time series through
+''' FormMain's own handlers (issue 8). The box's mouse events carry pixels of the shown image.
+''' </summary>
+Public Class ToolTests
+
+    ' A 64x48 greyscale JPEG, every pixel 102 (System.Drawing writes colour JPEGs only).
+    Private Const GreyJpeg As String = "/9j/4AAQSkZJRgABAQAAAQABAAD/2wBDAAMCAgMCAgMDAwMEAwMEBQgFBQQEBQoHBwYIDAoMDAsKCwsNDhIQDQ4RDgsLEBYQERMUFRUVDA8XGBYUGBIUFRT/wAALCAAwAEABAREA/8QAFQABAQAAAAAAAAAAAAAAAAAAAAf/xAAUEAEAAAAAAAAAAAAAAAAAAAAA/9oACAEBAAA/AJ0AAAAAAAAAAAAAAAD/2Q=="
+
+    ' Waits for the background load and the display that follows it.
+    Private Shared Sub Wait(f As FormMain)
+        Do
+            Ui.Pump(20)
+        Loop While f.BGWorker1.IsBusy
+    End Sub
+
+    ''' <summary>
+    ''' Writes a CI experiment folder with two frames and opens it as the folder button does once the
+    ''' dialog returns it.
+    ''' </summary>
+    Private Shared Function OpenSeries() As FormMain
+        Dim d = Ui.NewFolder()
+        Directory.CreateDirectory(d & "/log")
+        Directory.CreateDirectory(d & "/images")
+        Directory.CreateDirectory(d & "/reduced/ImageA")
+        Dim log = Enumerable.Repeat("", 13).ToArray()
+        log(5) = "Time interval: 30 min 0 sec"
+        log(10) = "Objective:"
+        log(12) = "10x"
+        IO.File.WriteAllLines(d & "/log/ImageA_P.log", log)
+        For Each n In {"0001", "0002"}
+            IO.File.WriteAllBytes(d & "/reduced/ImageA/ImageA_P_" & n & ".jpg", Convert.FromBase64String(GreyJpeg))
+        Next
+        Dim f = Ui.OpenMain()
+        CurFolder = d
+        Ui.CallMember(f, "GetCurFolder")
+        Wait(f)
+        Assert.Equal(1, f.TrackBarTime.Maximum)
+        Return f
+    End Function
+
+    ' Picks a tool as a user does: its tab on TabControl2, then a click on the Tools tab.
+    Private Shared Sub UseTool(f As FormMain, tool As String)
+        f.TabControl2.SelectedTab = f.TabControl2.TabPages.Cast(Of TabPage)().First(Function(p) p.Text.ToLower = tool)
+        f.TabControl1.SelectedTab = f.TabControl1.TabPages.Cast(Of TabPage)().First(Function(p) p.Text = "Tools")
+        Ui.CallMember(f, "TabControl1_MouseClick", f.TabControl1, New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0))
+        Wait(f)
+    End Sub
+
+    ' A left click on the box: its MouseDownEvent and MouseUpEvent as FormMain handles them.
+    Private Shared Sub Click(f As FormMain, box As AxImageBox2, x As Integer, y As Integer)
+        Ui.CallMember(f, box.Name & "_MouseDownEvent", box, New _IImageBox2Events_MouseDownEvent(1, 0, x, y))
+        Ui.CallMember(f, box.Name & "_MouseUpEvent", box, New _IImageBox2Events_MouseUpEvent(1, 0, x, y))
+        Wait(f)
+    End Sub
+
+    <Fact>
+    Public Sub CountTwoClassesOnTwoFramesAndRemoveOne()
+        Ui.Run(Sub()
+                   Dim f = OpenSeries()
+                   UseTool(f, "count")
+                   Click(f, f.imCh1, 10, 10)
+                   Click(f, f.imCh1, 40, 30)
+                   f.RadioButtonC2.Checked = True
+                   Click(f, f.imCh1, 20, 35)
+                   Assert.Equal({"2", "1"}, {f.LabelC1.Text, f.LabelC2.Text})
+                   Assert.Equal(1, CountSpots(0, 2))
+
+                   f.StepForward.PerformClick()
+                   Wait(f)
+                   Click(f, f.imCh1, 30, 20)
+                   Assert.Equal({"0", "1"}, {f.LabelC1.Text, f.LabelC2.Text})
+                   ' The graph has a point per frame for class 2.
+                   f.CheckBoxCLiveGraph.Checked = True
+                   Ui.CallMember(f, "CheckBoxCLiveGraph_Click", f.CheckBoxCLiveGraph, EventArgs.Empty)
+                   Assert.Equal(2, f.ChartCount.Series(1).Points.Count)
+
+                   ' Remove takes the spot of the chosen class near the click, and only that one.
+                   f.RadioButtonCRemove.Checked = True
+                   Click(f, f.imCh1, 31, 21)
+                   Assert.Equal("0", f.LabelC2.Text)
+                   Assert.Equal(0, CountSpots(1, 2))
+                   Assert.Equal(2, CountSpots(0, 1))
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AreaPaintedInOverlayIsSavedAndErasingLowersIt()
+        Ui.Run(Sub()
+                   Dim f = OpenSeries()
+                   f.CheckBoxOverlay.Checked = True
+                   Wait(f)
+                   UseTool(f, "area")
+                   f.CheckBoxALiveGraph.Checked = True
+                   f.NumericUpDownBrushSize.Value = 10
+                   ' A stroke: press, two moves; TimerMouseUp ends it once the button is up.
+                   Ui.CallMember(f, "imX_MouseDownEvent", f.imX, New _IImageBox2Events_MouseDownEvent(1, 0, 10, 10))
+                   Ui.CallMember(f, "imX_MouseMoveEvent", f.imX, New _IImageBox2Events_MouseMoveEvent(1, 0, 20, 10))
+                   Ui.CallMember(f, "imX_MouseMoveEvent", f.imX, New _IImageBox2Events_MouseMoveEvent(1, 0, 30, 10))
+                   Ui.Pump(200)
+                   Wait(f)
+                   Assert.False(CBool(Ui.GetField(f, "mDown")))
+                   Dim file = DataStoragePath & "Area_" & imInfo.ParentName & "_" & imInfo.Name & "/area_0000_C1.tif"
+                   Assert.True(IO.File.Exists(file))
+                   Dim painted = GetAreaArray(3)(0, 0)
+                   ' About 10 by 30 pixels of the 64x48 image.
+                   Assert.InRange(painted, 200, 400)
+                   Assert.Equal(100.0, f.ChartArea.Series(0).Points(0).YValues(0))
+
+                   f.RadioButtonARemove.Checked = True
+                   Click(f, f.imX, 20, 10)
+                   Ui.Pump(200)
+                   Wait(f)
+                   Assert.InRange(GetAreaArray(3)(0, 0), 1, painted - 50)
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub SpotsInACropAreStoredInFullFramePixels()
+        Ui.Run(Sub()
+                   Dim f = OpenSeries()
+                   ' A dragged selection and a double-click crop the view to it.
+                   f.imCh1.SetOpRectangle(16, 8, 48, 40)
+                   Ui.CallMember(f, "imCh1_DblClick", f.imCh1, New _IImageBox2Events_DblClickEvent(1, 0, 20, 20))
+                   Wait(f)
+                   Assert.True(CurCrop.Enabled)
+                   Assert.Equal(32, f.imCh1.ImageWidth)
+                   UseTool(f, "count")
+                   Click(f, f.imCh1, 4, 2)
+                   Dim pt() As Point = Nothing
+                   Assert.Equal(1, GetSpotsXY(0, 1, pt))
+                   Assert.Equal(New Point(20, 10), pt(0))
+                   ' With no tool a second double-click undoes the crop.
+                   f.TabControl1.SelectedIndex = 0
+                   Ui.CallMember(f, "TabControl1_MouseClick", f.TabControl1, New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0))
+                   Wait(f)
+                   Ui.CallMember(f, "imCh1_DblClick", f.imCh1, New _IImageBox2Events_DblClickEvent(1, 0, 20, 20))
+                   Wait(f)
+                   Assert.False(CurCrop.Enabled)
+                   Assert.Equal(64, f.imCh1.ImageWidth)
+               End Sub)
+    End Sub
+
+End Class
