@@ -361,7 +361,7 @@ Partial Public Class FormMain
             Dim position As Integer = CInt(ChartArea.Series(0).Points(result.PointIndex).XValue)
             CurStep = 0
             CurPos = position - 1
-            Redraw(True, True)
+            Redraw(False, True)
 
         End If
     End Sub
@@ -372,7 +372,7 @@ Partial Public Class FormMain
             result.Series.Points(result.PointIndex).Color = Color.Red
             CurStep = 0
             CurPos = position - 1
-            Redraw(True, True)
+            Redraw(False, True)
         End If
     End Sub
     Private Sub CheckBoxALiveGraph_Click(sender As Object, e As EventArgs) Handles CheckBoxALiveGraph.Click

@@ -386,7 +386,7 @@ Partial Public Class FormMain
 
                 Dim Document As New Xml.XmlDocument
 
-                directories = Directory.GetDirectories(CurFolder & "\Reduced")
+                directories = Directory.GetDirectories(CurFolder & "\reduced")
                 Array.Sort(directories)
 
                 For Each foundFile As String In directories

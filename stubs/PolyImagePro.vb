@@ -220,7 +220,7 @@ Namespace PolyImageProLib
         End Sub
 
         Private Function LoadPicture(FileName As String) As Boolean
-            Using bmp As New Bitmap(FileName)
+            Using bmp As Bitmap = OpenPicture(FileName)
                 Dim w As Integer = bmp.Width, h As Integer = bmp.Height
                 If bmp.PixelFormat = PixelFormat.Format8bppIndexed Then
                     ' Grey JPEGs come as 8-bit indexed with a grey palette.
@@ -259,6 +259,11 @@ Namespace PolyImageProLib
                 End If
             End Using
             Return True
+        End Function
+
+        ' Read through File, which MONO_IOMAP maps (backslashes), unlike System.Drawing's own open.
+        Friend Shared Function OpenPicture(FileName As String) As Bitmap
+            Return New Bitmap(New MemoryStream(File.ReadAllBytes(FileName)))
         End Function
 
         ''' <summary>The pixels as one array in the held layout: Byte() or UShort(), grey or BGR.</summary>
@@ -532,8 +537,8 @@ Namespace PolyImageProLib
             If Not ImageIsValid Then Return False
             Try
                 If Format = FormatType.JPEG Then
-                    Using bmp As Bitmap = ToBitmap()
-                        bmp.Save(FileName, ImageFormat.Jpeg)
+                    Using bmp As Bitmap = ToBitmap(), fs As New FileStream(FileName, FileMode.Create)
+                        bmp.Save(fs, ImageFormat.Jpeg)
                     End Using
                     Return True
                 End If
@@ -730,7 +735,7 @@ Namespace PolyImageProLib
                         Xml = If(desc Is Nothing, "", desc(0).ToString())
                     End Using
                 Else
-                    Using bmp As New Bitmap(FileName)
+                    Using bmp As Bitmap = ImageBox2.OpenPicture(FileName)
                         Format = FormatType.JPEG
                         Width = bmp.Width
                         Height = bmp.Height

@@ -22,9 +22,13 @@ Public Class ExportTests
         Loop While f.BGWorker1.IsBusy
     End Sub
 
-    ' What the folder button does once the dialog returns the folder.
-    Private Shared Function OpenFolder(folder As String) As FormMain
-        Dim f = Ui.OpenMain()
+    ' What the folder button does once the dialog returns the folder, in a new main window or
+    ' in f. (A new window redraws the shown image while it is made, so no image is left valid.)
+    Private Shared Function OpenFolder(folder As String, Optional f As FormMain = Nothing) As FormMain
+        If f Is Nothing Then
+            imInfo.Valid = False
+            f = Ui.OpenMain()
+        End If
         CurFolder = folder
         Ui.CallMember(f, "GetCurFolder")
         Wait(f)
@@ -59,14 +63,14 @@ Public Class ExportTests
 
                    ' The red, green and blue channel boxes are the file's three pages, each an
                    ' RGB picture of the box's size.
-                   f = OpenFolder(o)
+                   OpenFolder(o, f)
                    Assert.Equal(3L, imInfo.Channels)
                    Assert.Equal(3, numZ)
                    Assert.Equal(6L, imInfo.Dimension(1).NumberOfElements)
                    Assert.Equal(4L, imInfo.Dimension(2).NumberOfElements)
-                   For z = 0 To 2
+                   For z As Integer = 0 To 2
                        LoadPlane(f, 0, z)
-                       For i = 0 To 23
+                       For i As Integer = 0 To 23
                            Assert.Equal(shown(z)(3 * i + 2), imSChannel1(i))
                            Assert.Equal(shown(z)(3 * i + 1), imSChannel2(i))
                            Assert.Equal(shown(z)(3 * i), imSChannel3(i))
@@ -80,7 +84,7 @@ Public Class ExportTests
         Dim t As New Timer With {.Interval = 100}
         AddHandler t.Tick, Sub()
                                For Each frm In Application.OpenForms.Cast(Of Form)().Where(Function(x) x IsNot main).ToArray()
-                                   Dim b = Buttons(frm).FirstOrDefault(Function(x) x.DialogResult = DialogResult.OK Or x.DialogResult = DialogResult.Yes)
+                                   Dim b = Buttons(frm).FirstOrDefault(Function(x) {"OK", "Yes"}.Contains(x.Text.Replace("&", "")))
                                    If b IsNot Nothing Then b.PerformClick()
                                Next
                            End Sub
@@ -115,7 +119,7 @@ Public Class ExportTests
 
                    Assert.Equal({"a_t0000_ch1.tif", "a_t0000_overlay.tif", "b_t0000_ch1.tif", "b_t0000_overlay.tif"},
                                 Directory.GetFiles(o).Select(Function(x) Path.GetFileName(x)).OrderBy(Function(x) x).ToArray())
-                   f = OpenFolder(o)
+                   OpenFolder(o, f)
                    Assert.Equal(4, f.TreeView1.Nodes(0).Nodes.Count)
                    SelectImage(f, "a_t0000_ch1")
                    Assert.Equal(3L, imInfo.Channels)
@@ -128,6 +132,33 @@ Public Class ExportTests
                    SelectImage(f, "b_t0000_overlay")
                    Assert.Equal(16L, imInfo.Channel(1).Resolution)
                    Assert.Equal(4L, imInfo.Dimension(1).NumberOfElements)
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ExportToTiffInOverlayModeWritesEachChannelAsItsBoxWouldShowIt()
+        Ui.Run(Sub()
+                   Dim d = Ui.NewFolder(), o = Ui.NewFolder()
+                   Dim rgb = Enumerable.Range(0, 5 * 3 * 3).Select(Function(i) CByte((i * 53) Mod 256)).ToArray()
+                   WriteTiff(d & "/colour.tif", rgb, 5, 3, False)
+                   Dim f = OpenFolder(d)
+                   Dim boxes = {f.imCh1, f.imCh2, f.imCh3}.Select(Function(b) CType(b.GetImage16, Byte())).ToArray()
+                   ' In overlay mode the channel boxes are empty.
+                   f.CheckBoxOverlay.Checked = True
+                   Wait(f)
+                   Assert.False(f.imCh1.ImageIsValid)
+
+                   f.GetType().GetField("CurExport", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(f, "TIFF")
+                   Ui.CallMember(f, "ExportToTIFF", o, False)
+                   Assert.Equal({"colour_t0000_ch1.tif", "colour_t0000_ch2.tif", "colour_t0000_ch3.tif"},
+                                Directory.GetFiles(o).Select(Function(x) Path.GetFileName(x)).OrderBy(Function(x) x).ToArray())
+                   OpenFolder(o, f)
+                   For c As Integer = 0 To 2
+                       SelectImage(f, "colour_t0000_ch" & (c + 1))
+                       Assert.Equal(Enumerable.Range(0, 15).Select(Function(i) boxes(c)(3 * i + 2)).ToArray(), imSChannel1)
+                       Assert.Equal(Enumerable.Range(0, 15).Select(Function(i) boxes(c)(3 * i + 1)).ToArray(), imSChannel2)
+                       Assert.Equal(Enumerable.Range(0, 15).Select(Function(i) boxes(c)(3 * i)).ToArray(), imSChannel3)
+                   Next
                End Sub)
     End Sub
 
@@ -164,6 +195,7 @@ Public Class ExportTests
                        Next
                    End Using
 
+                   imInfo.Valid = False
                    Dim f = Ui.OpenMain()
                    f.OpenFileDialog1.FileName = d & "/exp.lif"
                    Ui.CallMember(f, "OpenFileDialog1_FileOk", f.OpenFileDialog1, New CancelEventArgs())
@@ -172,7 +204,6 @@ Public Class ExportTests
                    f.SaveFileDialog2.FileName = d & "/copy.lif"
                    Ui.CallMember(f, "SaveFileDialog2_FileOk", f.SaveFileDialog2, New CancelEventArgs())
 
-                   f = Ui.OpenMain()
                    f.OpenFileDialog1.FileName = d & "/copy.lif"
                    Ui.CallMember(f, "OpenFileDialog1_FileOk", f.OpenFileDialog1, New CancelEventArgs())
                    Wait(f)
@@ -183,9 +214,9 @@ Public Class ExportTests
                    Assert.Equal({3L, 2L}, {imInfo.Dimension(1).NumberOfElements, imInfo.Dimension(2).NumberOfElements})
                    Assert.Equal(2, f.TrackBarTime.Maximum)
                    Assert.Equal(1.0, imInfo.RelativeTimeStampHours(2), 6)
-                   For t = 0 To 2
+                   For t As Integer = 0 To 2
                        LoadPlane(f, t, 0)
-                       For i = 0 To 5
+                       For i As Integer = 0 To 5
                            Assert.Equal(LifValue(t, 0, i), imS16Channel1(i))
                            Assert.Equal(LifValue(t, 1, i), imS16Channel2(i))
                        Next

@@ -39,13 +39,22 @@ Friend Module XlefStack
         Next
         IO.File.WriteAllBytes(d & "/Stack.lof", data.ToArray())
 
-        imInfo.Valid = False
-        Dim f = Ui.OpenMain()
+        Dim f = NewMain()
         f.OpenFileDialog1.FileName = d & "/project.xlef"
         Ui.CallMember(f, "OpenFileDialog1_FileOk", f.OpenFileDialog1, New CancelEventArgs())
         Wait(f)
         Assert.Equal(CurTypeTag.XLEF, CurType)
         Return f
+    End Function
+
+    ' A fresh main window as at the program's start: no image (the image state is module-wide) and
+    ' no grid or properties window of an earlier main window, which OpenForms would find first.
+    Public Function NewMain() As FormMain
+        imInfo.Valid = False
+        For Each old In Application.OpenForms.Cast(Of Form)().Where(Function(x) TypeOf x Is FormGrid Or TypeOf x Is DialogProperties).ToList()
+            old.Dispose()
+        Next
+        Return Ui.OpenMain()
     End Function
 
     ' Waits for the background load and the display that follows it.
@@ -56,14 +65,12 @@ Friend Module XlefStack
     End Sub
 
     ' Runs step on every tick of a timer while a modal dialog runs, until step returns True; an
-    ' exception ends the ticks too and is thrown here once the dialog is gone.
+    ' exception ends the ticks too and is thrown here once the dialog is gone. A step that opens a
+    ' dialog of its own gets the ticks that come while that dialog runs.
     Public Sub WhileModal(showModal As Action, stepTick As Func(Of Boolean))
         Dim failure As Exception = Nothing
-        Dim busy As Boolean = False
         Using tmr As New Timer With {.Interval = 100}
             AddHandler tmr.Tick, Sub()
-                                     If busy Then Return
-                                     busy = True
                                      Try
                                          If stepTick() Then tmr.Stop()
                                      Catch ex As Exception
@@ -73,7 +80,6 @@ Friend Module XlefStack
                                              dlg.Close()
                                          Next
                                      End Try
-                                     busy = False
                                  End Sub
             tmr.Start()
             showModal()
@@ -89,9 +95,9 @@ Public Class FormsTests
     <Fact>
     Public Sub SettingsButtonListsThirteenSettingsAndOkSavesThem()
         Ui.Run(Sub()
-                   Dim f = Ui.OpenMain()
+                   Dim f = XlefStack.NewMain()
                    Dim shown As String() = Nothing
-                   Global.SybeDex.My.Settings.ShiftArrowStepSize = 7
+                   My.Settings.ShiftArrowStepSize = 7
                    XlefStack.WhileModal(Sub() f.ToolStripButton2.PerformClick(),
                                         Function()
                                             Dim dlg = Application.OpenForms.OfType(Of FormSettings)().FirstOrDefault()
@@ -105,11 +111,11 @@ Public Class FormsTests
                    Assert.Equal(13, shown.Length)
                    Assert.Contains("LostTimeInterval", shown)
                    ' Reload reads back what was saved.
-                   Global.SybeDex.My.Settings.ShiftArrowStepSize = 3
-                   Global.SybeDex.My.Settings.Reload()
-                   Assert.Equal(7, Global.SybeDex.My.Settings.ShiftArrowStepSize)
-                   Global.SybeDex.My.Settings.ShiftArrowStepSize = 5
-                   Global.SybeDex.My.Settings.Save()
+                   My.Settings.ShiftArrowStepSize = 3
+                   My.Settings.Reload()
+                   Assert.Equal(7, My.Settings.ShiftArrowStepSize)
+                   My.Settings.ShiftArrowStepSize = 5
+                   My.Settings.Save()
                End Sub)
     End Sub
 
@@ -166,35 +172,33 @@ Public Class FormsTests
     <Fact>
     Public Sub AboutShowsTheVersionAndItsPictureStartsTheGame()
         Ui.Run(Sub()
-                   Dim f = Ui.OpenMain()
+                   Dim f = XlefStack.NewMain()
                    Dim texts As String() = Nothing
                    Dim paddleX As Integer = -1, bricksLeft As Integer = -1, gameOpenAfterEsc As Boolean = True
-                   Dim started As Boolean = False
                    XlefStack.WhileModal(Sub() f.AboutToolStripMenuItem.PerformClick(),
                        Function()
                            Dim about = Application.OpenForms.OfType(Of AboutBox)().FirstOrDefault()
                            If about Is Nothing OrElse Not about.Visible Then Return False
-                           If Not started Then
-                               started = True
-                               texts = {about.LabelProductName.Text, about.LabelVersion.Text}
-                               ' The click runs the game as a dialog of its own; these ticks go on in it.
-                               Ui.CallMember(about, "LogoPictureBox_Click", about.LogoPictureBox, EventArgs.Empty)
-                               gameOpenAfterEsc = Application.OpenForms.OfType(Of gameMain)().Any()
-                               about.OKButton.PerformClick()
-                               Return True
-                           End If
-                           Dim game = Application.OpenForms.OfType(Of gameMain)().FirstOrDefault()
-                           If game Is Nothing OrElse Not game.Visible Then Return False
-                           Ui.CallMember(game, "gameMain_MouseMove", game, New MouseEventArgs(MouseButtons.None, 0, 200, 300, 0))
-                           paddleX = CType(Ui.GetField(game, "gamePaddle"), Rectangle).X
-                           Ui.CallMember(game, "gameMain_MouseClick", game, New MouseEventArgs(MouseButtons.Left, 1, 200, 300, 0))
-                           For i = 1 To 200
-                               Ui.CallMember(game, "tmrGame_Tick", game, EventArgs.Empty)
-                               If game.getBrickCount() < 36 Then Exit For
-                           Next
-                           bricksLeft = game.getBrickCount()
-                           Ui.CallMember(game, "gameMain_KeyDown", game, New KeyEventArgs(Keys.Escape))
-                           Return False
+                           texts = {about.LabelProductName.Text, about.LabelVersion.Text}
+                           ' A click on the picture runs the game as a dialog of its own.
+                           XlefStack.WhileModal(Sub() Ui.CallMember(about, "LogoPictureBox_Click", about.LogoPictureBox, EventArgs.Empty),
+                               Function()
+                                   Dim game = Application.OpenForms.OfType(Of gameMain)().FirstOrDefault()
+                                   If game Is Nothing OrElse Not game.Visible Then Return False
+                                   Ui.CallMember(game, "gameMain_MouseMove", game, New MouseEventArgs(MouseButtons.None, 0, 200, 300, 0))
+                                   paddleX = CType(Ui.GetField(game, "gamePaddle"), Rectangle).X
+                                   Ui.CallMember(game, "gameMain_MouseClick", game, New MouseEventArgs(MouseButtons.Left, 1, 200, 300, 0))
+                                   For i = 1 To 200
+                                       Ui.CallMember(game, "tmrGame_Tick", game, EventArgs.Empty)
+                                       If game.getBrickCount() < 36 Then Exit For
+                                   Next
+                                   bricksLeft = game.getBrickCount()
+                                   Ui.CallMember(game, "gameMain_KeyDown", game, New KeyEventArgs(Keys.Escape))
+                                   Return True
+                               End Function)
+                           gameOpenAfterEsc = Application.OpenForms.OfType(Of gameMain)().Any()
+                           about.OKButton.PerformClick()
+                           Return True
                        End Function)
                    Assert.Equal({"SybeDex", "Version " & GetType(FormMain).Assembly.GetName().Version.ToString()}, texts)
                    Assert.Equal(200, paddleX)
@@ -207,15 +211,15 @@ Public Class FormsTests
     <Fact>
     Public Sub HelpShowsTheKeysWithTheStepSizes()
         Ui.Run(Sub()
-                   Dim f = Ui.OpenMain()
-                   Global.SybeDex.My.Settings.CtrlArrowStepSize = 25
+                   Dim f = XlefStack.NewMain()
+                   My.Settings.CtrlArrowStepSize = 25
                    f.HelpToolStripMenuItem.PerformClick()
                    Ui.Pump()
                    Dim help = Application.OpenForms.OfType(Of DialogHelp)().Single()
                    Assert.Contains("Ctrl+Right     25 images forward", help.LabelKeys.Text)
                    Assert.Contains("PageUp", help.LabelKeys.Text)
                    help.Close()
-                   Global.SybeDex.My.Settings.Reload()
+                   My.Settings.Reload()
                End Sub)
     End Sub
 End Class

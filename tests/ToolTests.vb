@@ -6,9 +6,6 @@ Imports AxPolyImageProLib
 ''' </summary>
 Public Class ToolTests
 
-    ' A 64x48 greyscale JPEG, every pixel 102 (System.Drawing writes colour JPEGs only).
-    Private Const GreyJpeg As String = "/9j/4AAQSkZJRgABAQAAAQABAAD/2wBDAAMCAgMCAgMDAwMEAwMEBQgFBQQEBQoHBwYIDAoMDAsKCwsNDhIQDQ4RDgsLEBYQERMUFRUVDA8XGBYUGBIUFRT/wAALCAAwAEABAREA/8QAFQABAQAAAAAAAAAAAAAAAAAAAAf/xAAUEAEAAAAAAAAAAAAAAAAAAAAA/9oACAEBAAA/AJ0AAAAAAAAAAAAAAAD/2Q=="
-
     ' Waits for the background load and the display that follows it.
     Private Shared Sub Wait(f As FormMain)
         Do
@@ -17,22 +14,28 @@ Public Class ToolTests
     End Sub
 
     ''' <summary>
-    ''' Writes a CI experiment folder with two frames and opens it as the folder button does once the
+    ''' Writes an exported series of two 64x48 8-bit frames a minute apart (the reader keeps one time
+    ''' point less than the metadata lists) and opens its folder as the folder button does once the
     ''' dialog returns it.
     ''' </summary>
     Private Shared Function OpenSeries() As FormMain
         Dim d = Ui.NewFolder()
-        Directory.CreateDirectory(d & "/log")
-        Directory.CreateDirectory(d & "/images")
-        Directory.CreateDirectory(d & "/reduced/ImageA")
-        Dim log = Enumerable.Repeat("", 13).ToArray()
-        log(5) = "Time interval: 30 min 0 sec"
-        log(10) = "Objective:"
-        log(12) = "10x"
-        IO.File.WriteAllLines(d & "/log/ImageA_P.log", log)
-        For Each n In {"0001", "0002"}
-            IO.File.WriteAllBytes(d & "/reduced/ImageA/ImageA_P_" & n & ".jpg", Convert.FromBase64String(GreyJpeg))
-        Next
+        Directory.CreateDirectory(d & "/MetaData")
+        IO.File.WriteAllText(d & "/MetaData/LeicaLogo.jpg", "")
+        Directory.CreateDirectory(d & "/Pos1/metadata")
+        Dim stamps = String.Join(" ", {0, 1, 2}.Select(Function(m) Hex(132223104000000000L + m * 600000000L)))
+        IO.File.WriteAllText(d & "/Pos1/metadata/Pos1.xml", "<Data><Image><ImageDescription><Channels>" &
+            "<ChannelDescription Min=""0"" LUTName=""Gray"" BytesInc=""0""/></Channels><Dimensions>" &
+            "<DimensionDescription DimID=""1"" NumberOfElements=""64"" Length=""64e-6"" Unit=""m"" BytesInc=""1""/>" &
+            "<DimensionDescription DimID=""2"" NumberOfElements=""48"" Length=""48e-6"" Unit=""m"" BytesInc=""64""/>" &
+            "<DimensionDescription DimID=""4"" NumberOfElements=""3"" Length=""120"" Unit=""s"" BytesInc=""3072""/>" &
+            "</Dimensions></ImageDescription><TimeStampList>" & stamps & "</TimeStampList></Image></Data>")
+        Dim frame As New PolyImageProLib.ImageBox2Class
+        frame.NewImage(64, 48, 8, &H666666)
+        frame.Save(d & "/Pos1/Pos1_t0_z00_ch00.tif")
+        frame.Save(d & "/Pos1/Pos1_t1_z00_ch00.tif")
+        ' The image state is the program's (module) state; the new window starts without an image.
+        imInfo.Valid = False
         Dim f = Ui.OpenMain()
         CurFolder = d
         Ui.CallMember(f, "GetCurFolder")
@@ -140,6 +143,22 @@ Public Class ToolTests
                    Wait(f)
                    Assert.False(CurCrop.Enabled)
                    Assert.Equal(64, f.imCh1.ImageWidth)
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub StoredMeasurementsAreDrawnWhenShown()
+        Ui.Run(Sub()
+                   Dim f = OpenSeries()
+                   ' A red line (Win32 colour &HFF) across frame 0, as the measure tool stores it.
+                   InsertM(0, CStr(CInt(PolyImageProLib.ObjectModeType.LineMode)), 5, 20, 60, 20, &HFF)
+                   f.CheckBoxViewMeasurements.Checked = True
+                   Ui.CallMember(f, "Redraw", True, True)
+                   Wait(f)
+                   Dim shown = CType(f.imCh1.GetImage16(), Byte())
+                   Dim i = (20 * 64 + 30) * 3
+                   Assert.Equal({0, 0, 255}, {CInt(shown(i)), CInt(shown(i + 1)), CInt(shown(i + 2))})
+                   Assert.Equal(102, CInt(shown(i + 64 * 3 * 2)))
                End Sub)
     End Sub
 

@@ -11,8 +11,14 @@ Public Module Ui
     Private ReadOnly Work As New System.Collections.Concurrent.BlockingCollection(Of Action)
     Private UiThread As Thread
 
-    ''' <summary>Runs body on the UI thread and hands back its exception, if any.</summary>
+    Private Stuck As Boolean
+
+    ''' <summary>
+    ''' Runs body on the UI thread and hands back its exception, if any. A body still running after
+    ''' three minutes (a modal message box waiting for a click, say) fails its test and every later one.
+    ''' </summary>
     Public Sub Run(body As Action)
+        If Stuck Then Throw New Exception("The UI thread is still held by an earlier test.")
         If UiThread Is Nothing Then
             UiThread = New Thread(Sub()
                                       For Each a In Work.GetConsumingEnumerable()
@@ -34,14 +40,22 @@ Public Module Ui
                          done.Set()
                      End Try
                  End Sub)
-        done.Wait()
+        If Not done.Wait(TimeSpan.FromMinutes(3)) Then
+            Stuck = True
+            Throw New TimeoutException("The test did not end within three minutes; open windows: " &
+                                       String.Join(", ", Application.OpenForms.Cast(Of Form).Select(Function(f) f.Name & " " & f.Text)))
+        End If
         If failure IsNot Nothing Then Throw New Exception(failure.ToString(), failure)
     End Sub
 
-    ''' <summary>Opens a fresh main window (closing the last one), shown and loaded.</summary>
+    ''' <summary>
+    ''' Opens a fresh main window (closing the last one), shown and loaded. The image state is
+    ''' module-wide and outlives the last window, so it starts empty as when the program starts.
+    ''' </summary>
     Public Function OpenMain() As FormMain
         If My.Forms.FormMain IsNot Nothing AndAlso My.Forms.FormMain.Visible Then My.Forms.FormMain.Close()
         My.Forms.FormMain = Nothing
+        imInfo.Valid = False
         Dim f = My.Forms.FormMain
         f.Show()
         Pump()
