@@ -2570,7 +2570,9 @@ Partial Class FormMain
         Me.Controls.Add(Me.ToolStrip3)
         Me.Controls.Add(Me.StatusStrip1)
         Me.Controls.Add(Me.ToolStrip1)
-        Me.Name = "FormMain"
+        'The name is lower case: ModuleMain finds the form through OpenForms("formmain"),
+        'which Mono matches case-sensitively.
+        Me.Name = "formmain"
         Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
         Me.Text = "SybeDex"
         Me.TabPage4.ResumeLayout(False)

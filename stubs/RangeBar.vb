@@ -120,6 +120,8 @@ Namespace Zzzz
 
         Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
             MyBase.OnMouseDown(e)
+            ' Focus brings the mouse wheel here.
+            Focus()
             If e.Button <> MouseButtons.Left Then Return
             ' The nearer handle is taken; when both sit on the same spot, the side clicked decides.
             Dim d0 As Integer = Math.Abs(e.X - ValueToX(RangeMinimum))

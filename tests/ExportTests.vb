@@ -23,12 +23,9 @@ Public Class ExportTests
     End Sub
 
     ' What the folder button does once the dialog returns the folder, in a new main window or
-    ' in f. (A new window redraws the shown image while it is made, so no image is left valid.)
+    ' in f.
     Private Shared Function OpenFolder(folder As String, Optional f As FormMain = Nothing) As FormMain
-        If f Is Nothing Then
-            imInfo.Valid = False
-            f = Ui.OpenMain()
-        End If
+        If f Is Nothing Then f = Ui.OpenMain()
         CurFolder = folder
         Ui.CallMember(f, "GetCurFolder")
         Wait(f)
@@ -195,7 +192,6 @@ Public Class ExportTests
                        Next
                    End Using
 
-                   imInfo.Valid = False
                    Dim f = Ui.OpenMain()
                    f.OpenFileDialog1.FileName = d & "/exp.lif"
                    Ui.CallMember(f, "OpenFileDialog1_FileOk", f.OpenFileDialog1, New CancelEventArgs())

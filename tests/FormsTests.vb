@@ -51,11 +51,15 @@ Friend Module XlefStack
     ' no grid or properties window of an earlier main window, which OpenForms would find first.
     Public Function NewMain() As FormMain
         imInfo.Valid = False
+        DropWindows()
+        Return Ui.OpenMain()
+    End Function
+
+    Public Sub DropWindows()
         For Each old In Application.OpenForms.Cast(Of Form)().Where(Function(x) TypeOf x Is FormGrid Or TypeOf x Is DialogProperties).ToList()
             old.Dispose()
         Next
-        Return Ui.OpenMain()
-    End Function
+    End Sub
 
     ' Waits for the background load and the display that follows it.
     Public Sub Wait(f As FormMain)
@@ -135,6 +139,7 @@ Public Class FormsTests
                    Dim props As DialogProperties = Ui.GetField(f, "FormImageProperties")
                    Assert.True(props.Visible)
                    Assert.StartsWith("<LMSDataContainerHeader><Element Name=""Stack"">", props.TextBoxProperties.Text)
+                   XlefStack.DropWindows()
                End Sub)
     End Sub
 
@@ -166,6 +171,7 @@ Public Class FormsTests
                    Assert.Equal("Stack (Counts)", grid.Text)
                    Dim row = grid.DataGridView1.Rows(0)
                    Assert.Equal({0, 2}, {CInt(row.Cells("Img").Value), CInt(row.Cells("C1").Value)})
+                   XlefStack.DropWindows()
                End Sub)
     End Sub
 
