@@ -163,7 +163,8 @@ Partial Public Class FormMain
 
     ''' <summary>
     ''' Shows the control rows of channels 1 to imInfo.Channels and hides the others. A hidden row
-    ''' is unchecked, because the loaders and ShowImages work on every checked channel; a row that
+    ''' is unchecked, because the loaders and ShowImages work on every checked channel, and its
+    ''' viewer is hidden, since ShowImChannels lays out channels 1 to imInfo.Channels only; a row that
     ''' comes into view is checked, while a row already in view keeps its check. Each shown row's
     ''' colour strip in PictureBoxLUTn is drawn from LUT(n), through the same table that colours
     ''' the image (opBGRChannel8 on the levels 0 to 255).
@@ -201,7 +202,9 @@ Partial Public Class FormMain
                 End Using
                 pb(ch - 1).Image = bmp
             Else
+                ' Its viewer is put away as ShowImChannels puts away an unchecked channel's.
                 cb(ch - 1).Checked = False
+                SetImChLocation(ch, New Rectangle(imX.Location, imX.Size), False)
             End If
 
             cb(ch - 1).Visible = bShow

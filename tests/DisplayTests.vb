@@ -14,7 +14,7 @@ Public Class DisplayTests
     ''' Writes an uncompressed little-endian TIFF, one page per array of raw samples: spp 1 is
     ''' grey, 3 is RGB (chunky), bits 8 or 16.
     ''' </summary>
-    Private Shared Sub WriteTiff(file As String, w As Integer, h As Integer, bits As Integer, spp As Integer, ParamArray pages As Byte()())
+    Friend Shared Sub WriteTiff(file As String, w As Integer, h As Integer, bits As Integer, spp As Integer, ParamArray pages As Byte()())
         Using bw As New BinaryWriter(IO.File.Create(file))
             bw.Write(New Byte() {&H49, &H49, 42, 0})
             Dim nextAt = bw.BaseStream.Position
@@ -71,16 +71,9 @@ Public Class DisplayTests
         Loop While f.BGWorker1.IsBusy
     End Sub
 
-    ' A fresh main window; the image state is module-wide and outlives the last window, so it
-    ' starts empty as when the program starts.
-    Private Shared Function NewMain() As FormMain
-        imInfo.Valid = False
-        Return Ui.OpenMain()
-    End Function
-
     ' What the folder button does once the dialog returns the folder.
     Private Shared Function OpenFolder(folder As String) As FormMain
-        Dim f = NewMain()
+        Dim f = Ui.OpenMain()
         CurFolder = folder
         Ui.CallMember(f, "GetCurFolder")
         Wait(f)
@@ -89,7 +82,7 @@ Public Class DisplayTests
 
     ' What the open button does once the dialog returns the file.
     Private Shared Function OpenFile(file As String) As FormMain
-        Dim f = NewMain()
+        Dim f = Ui.OpenMain()
         f.OpenFileDialog1.FileName = file
         Ui.CallMember(f, "OpenFileDialog1_FileOk", f.OpenFileDialog1, New CancelEventArgs())
         Wait(f)
@@ -157,6 +150,26 @@ Public Class DisplayTests
                    AssertShown(f, Enumerable.Range(0, 8).Select(Function(i) 200 - i).ToArray(), imSChannel1, imChannel1)
                    AssertShown(f, Enumerable.Range(0, 8).Select(Function(i) 10 + i).ToArray(), imSChannel3, imChannel3)
                    Assert.True(f.imCh3.Visible)
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ChannelRowsFollowTheSelectedImage()
+        Ui.Run(Sub()
+                   Dim d = Ui.NewFolder()
+                   WriteTiff(d & "/a.tif", 4, 2, 8, 1, Ramp(8, 3, 30))
+                   WriteTiff(d & "/b.tif", 4, 2, 8, 3, Ramp(24, 0, 10))
+                   Dim f = OpenFolder(d)
+                   ' A row that is hidden is unchecked, so no load works on a missing channel.
+                   Assert.False(f.CheckBoxChannel2.Visible Or f.CheckBoxChannel2.Checked)
+                   SelectImage(f, "b")
+                   ' Rows that come into view come checked and show their channel.
+                   Assert.True(f.CheckBoxChannel3.Visible And f.CheckBoxChannel3.Checked)
+                   AssertShown(f, {20, 50, 80, 110, 140, 170, 200, 230}, imSChannel3, imChannel3)
+                   Assert.True(f.imCh3.Visible)
+                   SelectImage(f, "a")
+                   AssertShown(f, Ramp(8, 3, 30).Select(Function(b) CInt(b)).ToArray(), imSChannel1, imChannel1)
+                   Assert.False(f.imCh2.Visible)
                End Sub)
     End Sub
 

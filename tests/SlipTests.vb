@@ -130,6 +130,74 @@ Public Class SlipTests
                End Sub)
     End Sub
 
+    ' A folder holding one ICS header and its data (channels after each other, slices within a
+    ' channel), opened as the folder button opens it.
+    Private Shared Function OpenIcs(bits As Integer, w As Integer, h As Integer, z As Integer, channels As Integer, data As Byte()) As FormMain
+        Dim d = Ui.NewFolder()
+        File.WriteAllText(d & "/s.ics", vbTab & vbLf & String.Join(vbLf, {
+            String.Join(vbTab, {"layout", "order", "bits", "x", "y", "z", "t"}),
+            String.Join(vbTab, {"layout", "sizes", bits, w, h, z, 1}),
+            String.Join(vbTab, {"sensor", "s_params", "Channels", channels})}) & vbLf)
+        File.WriteAllBytes(d & "/s.ids", data)
+        Return Ui.OpenFolder(d)
+    End Function
+
+    <Fact>
+    Public Sub FiveChannelImageShowsChannelFiveInItsOwnPane()
+        Ui.Run(Sub()
+                   Dim data = Enumerable.Range(1, 5).SelectMany(Function(c) Enumerable.Repeat(CByte(10 * c), 4)).ToArray()
+                   Dim f = OpenIcs(8, 2, 2, 1, 5, data)
+                   Assert.Equal(5L, imInfo.Channels)
+                   Assert.Equal({40, 40, 40, 40}, imSChannel4.Select(Function(b) CInt(b)).ToArray())
+                   Assert.Equal({50, 50, 50, 50}, imSChannel5.Select(Function(b) CInt(b)).ToArray())
+                   Assert.True(f.imCh5.Visible)
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub IcsMaxProjectionOfFloatDataTakesEverySlice()
+        Ui.Run(Sub()
+                   Dim slices = {New Single() {900, 10}, New Single() {100, 20}, New Single() {50, 700}}
+                   Dim f = OpenIcs(32, 2, 1, 3, 1, slices.SelectMany(Function(s) s.SelectMany(Function(v) BitConverter.GetBytes(v))).ToArray())
+                   f.RadioButtonProjMax.Checked = True
+                   f.CheckBoxProjectionZ.Checked = True
+                   Ui.Wait(f)
+                   Dim factor = My.Settings.FloatPixelValueFactor
+                   Assert.Equal({CInt(900 * factor), CInt(700 * factor)}, imS16Channel1.Select(Function(v) CInt(v)).ToArray())
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub VarianceProjectionPicksTheSliceWithTheWidestNeighbourhood()
+        ' Slice 0 is flat but for the upper-right neighbour of pixel (1, 1); slices 1 and 2 only
+        ' lift that pixel a little. The widest spread is slice 0's, so (1, 1) shows its 100.
+        Dim d = Ui.NewFolder()
+        Dim s0 = Enumerable.Repeat(CByte(100), 15).ToArray(), s1 = CType(s0.Clone(), Byte()), s2 = CType(s0.Clone(), Byte())
+        s0(2) = 200
+        s1(6) = 105
+        s2(6) = 110
+        DisplayTests.WriteTiff(d & "/stack.tif", 5, 3, 8, 1, s0, s1, s2)
+        Ui.Run(Sub()
+                   Dim f = Ui.OpenFolder(d)
+                   f.RadioButtonProjVar.Checked = True
+                   f.CheckBoxProjectionZ.Checked = True
+                   Ui.Wait(f)
+                   Assert.Equal(100, CInt(imSChannel1(6)))
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AccumulatedSpotsAreTheRunningTotal()
+        Assert.True(CreateAccessDatabase(Ui.NewFolder() & "\acc.mdb"))
+        For nr = 0 To 2
+            InsertSpot(nr, 1, 10 * nr, 5)
+        Next
+        Dim xy() As Point = Nothing
+        Assert.Equal(2, GetAccSpotsXY(1, 1, xy))
+        Assert.Equal({0, 10}, xy.Select(Function(p) p.X).OrderBy(Function(x) x).ToArray())
+        CloseAccessDatabase()
+    End Sub
+
     <Fact>
     Public Sub SettingsOkTurnsAZeroLostTimeIntervalIntoAnHour()
         Ui.Run(Sub()

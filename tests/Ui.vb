@@ -53,12 +53,31 @@ Public Module Ui
     ''' module-wide and outlives the last window, so it starts empty as when the program starts.
     ''' </summary>
     Public Function OpenMain() As FormMain
-        If My.Forms.FormMain IsNot Nothing AndAlso My.Forms.FormMain.Visible Then My.Forms.FormMain.Close()
+        ' The windows an earlier test left open (grids, dialogs) would be found by name first.
+        For Each old In Application.OpenForms.Cast(Of Form)().ToList()
+            old.Dispose()
+        Next
         My.Forms.FormMain = Nothing
         imInfo.Valid = False
         Dim f = My.Forms.FormMain
         f.Show()
         Pump()
+        Return f
+    End Function
+
+    ''' <summary>Waits for the background load and the display that follows it (BGWorker1).</summary>
+    Public Sub Wait(f As FormMain)
+        Do
+            Pump(20)
+        Loop While f.BGWorker1.IsBusy
+    End Sub
+
+    ''' <summary>A fresh main window with the folder opened as the folder button opens it.</summary>
+    Public Function OpenFolder(folder As String) As FormMain
+        Dim f = OpenMain()
+        CurFolder = folder
+        CallMember(f, "GetCurFolder")
+        Wait(f)
         Return f
     End Function
 
