@@ -11,22 +11,11 @@ Public Class DatabaseTests
         Return f
     End Function
 
-    ' Redraws run on BGWorker1.
-    Private Shared Sub Wait(f As FormMain)
-        Do
-            Ui.Pump(20)
-        Loop While f.BGWorker1.IsBusy
-    End Sub
-
     ' The program started afresh (module state outlives a window: no image, no database open),
     ' the folder button's work once the dialog returns the folder, then a click on the image.
     Private Shared Function ShowImage(folder As String, name As String) As FormMain
-        imInfo.Valid = False
         CloseAccessDatabase()
-        Dim f = Ui.OpenMain()
-        CurFolder = folder
-        Ui.CallMember(f, "GetCurFolder")
-        Wait(f)
+        Dim f = Ui.OpenFolder(folder)
         f.TreeView1.SelectedNode = f.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = name)
         Wait(f)
         Return f

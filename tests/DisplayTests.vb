@@ -64,22 +64,6 @@ Public Class DisplayTests
         Return Enumerable.Range(0, n).Select(Function(i) CByte(first + i * stepSize)).ToArray()
     End Function
 
-    ' Waits for the background load and the display that follows it.
-    Private Shared Sub Wait(f As FormMain)
-        Do
-            Ui.Pump(20)
-        Loop While f.BGWorker1.IsBusy
-    End Sub
-
-    ' What the folder button does once the dialog returns the folder.
-    Private Shared Function OpenFolder(folder As String) As FormMain
-        Dim f = Ui.OpenMain()
-        CurFolder = folder
-        Ui.CallMember(f, "GetCurFolder")
-        Wait(f)
-        Return f
-    End Function
-
     ' What the open button does once the dialog returns the file.
     Private Shared Function OpenFile(file As String) As FormMain
         Dim f = Ui.OpenMain()

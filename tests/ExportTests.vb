@@ -16,16 +16,10 @@ Public Class ExportTests
         Assert.True(im.Save(file, FormatType.TIFF, False))
     End Sub
 
-    Private Shared Sub Wait(f As FormMain)
-        Do
-            Ui.Pump(20)
-        Loop While f.BGWorker1.IsBusy
-    End Sub
-
     ' What the folder button does once the dialog returns the folder, in a new main window or
     ' in f.
     Private Shared Function OpenFolder(folder As String, Optional f As FormMain = Nothing) As FormMain
-        If f Is Nothing Then f = Ui.OpenMain()
+        If f Is Nothing Then Return Ui.OpenFolder(folder)
         CurFolder = folder
         Ui.CallMember(f, "GetCurFolder")
         Wait(f)

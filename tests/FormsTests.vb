@@ -39,34 +39,13 @@ Friend Module XlefStack
         Next
         IO.File.WriteAllBytes(d & "/Stack.lof", data.ToArray())
 
-        Dim f = NewMain()
+        Dim f = Ui.OpenMain()
         f.OpenFileDialog1.FileName = d & "/project.xlef"
         Ui.CallMember(f, "OpenFileDialog1_FileOk", f.OpenFileDialog1, New CancelEventArgs())
         Wait(f)
         Assert.Equal(CurTypeTag.XLEF, CurType)
         Return f
     End Function
-
-    ' A fresh main window as at the program's start: no image (the image state is module-wide) and
-    ' no grid or properties window of an earlier main window, which OpenForms would find first.
-    Public Function NewMain() As FormMain
-        imInfo.Valid = False
-        DropWindows()
-        Return Ui.OpenMain()
-    End Function
-
-    Public Sub DropWindows()
-        For Each old In Application.OpenForms.Cast(Of Form)().Where(Function(x) TypeOf x Is FormGrid Or TypeOf x Is DialogProperties).ToList()
-            old.Dispose()
-        Next
-    End Sub
-
-    ' Waits for the background load and the display that follows it.
-    Public Sub Wait(f As FormMain)
-        Do
-            Ui.Pump(20)
-        Loop While f.BGWorker1.IsBusy
-    End Sub
 
     ' Runs step on every tick of a timer while a modal dialog runs, until step returns True; an
     ' exception ends the ticks too and is thrown here once the dialog is gone. A step that opens a
@@ -99,7 +78,7 @@ Public Class FormsTests
     <Fact>
     Public Sub SettingsButtonListsThirteenSettingsAndOkSavesThem()
         Ui.Run(Sub()
-                   Dim f = XlefStack.NewMain()
+                   Dim f = Ui.OpenMain()
                    Dim shown As String() = Nothing
                    My.Settings.ShiftArrowStepSize = 7
                    XlefStack.WhileModal(Sub() f.ToolStripButton2.PerformClick(),
@@ -139,7 +118,6 @@ Public Class FormsTests
                    Dim props As DialogProperties = Ui.GetField(f, "FormImageProperties")
                    Assert.True(props.Visible)
                    Assert.StartsWith("<LMSDataContainerHeader><Element Name=""Stack"">", props.TextBoxProperties.Text)
-                   XlefStack.DropWindows()
                End Sub)
     End Sub
 
@@ -150,13 +128,13 @@ Public Class FormsTests
                    f.TabControl2.SelectedTab = f.TabControl2.TabPages.Cast(Of TabPage)().First(Function(p) p.Text.ToLower = "count")
                    f.TabControl1.SelectedTab = f.TabControl1.TabPages.Cast(Of TabPage)().First(Function(p) p.Text = "Tools")
                    Ui.CallMember(f, "TabControl1_MouseClick", f.TabControl1, New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0))
-                   XlefStack.Wait(f)
+                   Ui.Wait(f)
                    f.CheckBoxCLiveGraph.Checked = True
                    Ui.CallMember(f, "CheckBoxCLiveGraph_Click", f.CheckBoxCLiveGraph, EventArgs.Empty)
                    For Each p In {New Point(1, 1), New Point(3, 2)}
                        Ui.CallMember(f, "imCh1_MouseDownEvent", f.imCh1, New AxPolyImageProLib._IImageBox2Events_MouseDownEvent(1, 0, p.X, p.Y))
                        Ui.CallMember(f, "imCh1_MouseUpEvent", f.imCh1, New AxPolyImageProLib._IImageBox2Events_MouseUpEvent(1, 0, p.X, p.Y))
-                       XlefStack.Wait(f)
+                       Ui.Wait(f)
                    Next
                    Dim grid As FormGrid = Ui.GetField(f, "FormDataGridView")
                    f.ButtonGridCount.PerformClick()
@@ -171,14 +149,13 @@ Public Class FormsTests
                    Assert.Equal("Stack (Counts)", grid.Text)
                    Dim row = grid.DataGridView1.Rows(0)
                    Assert.Equal({0, 2}, {CInt(row.Cells("Img").Value), CInt(row.Cells("C1").Value)})
-                   XlefStack.DropWindows()
                End Sub)
     End Sub
 
     <Fact>
     Public Sub AboutShowsTheVersionAndItsPictureStartsTheGame()
         Ui.Run(Sub()
-                   Dim f = XlefStack.NewMain()
+                   Dim f = Ui.OpenMain()
                    Dim texts As String() = Nothing
                    Dim paddleX As Integer = -1, bricksLeft As Integer = -1, gameOpenAfterEsc As Boolean = True
                    XlefStack.WhileModal(Sub() f.AboutToolStripMenuItem.PerformClick(),
@@ -217,7 +194,7 @@ Public Class FormsTests
     <Fact>
     Public Sub HelpShowsTheKeysWithTheStepSizes()
         Ui.Run(Sub()
-                   Dim f = XlefStack.NewMain()
+                   Dim f = Ui.OpenMain()
                    My.Settings.CtrlArrowStepSize = 25
                    f.HelpToolStripMenuItem.PerformClick()
                    Ui.Pump()

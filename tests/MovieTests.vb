@@ -27,12 +27,7 @@ Public Class MovieTests
                    For n = 1 To 5
                        IO.File.WriteAllBytes(d & "/reduced/ImageA/ImageA_P_000" & n & ".jpg", Convert.FromBase64String(Grey100Jpeg))
                    Next
-                   Dim f = Ui.OpenMain()
-                   CurFolder = d
-                   Ui.CallMember(f, "GetCurFolder")
-                   Do
-                       Ui.Pump(20)
-                   Loop While f.BGWorker1.IsBusy
+                   Dim f = Ui.OpenFolder(d)
 
                    ' Frames 1 to 3 from the Movie tab; the save dialog gets the movie's name and Save.
                    f.TabControl1.SelectedTab = f.TabControl1.TabPages.Cast(Of TabPage)().First(Function(t) t.Text = "Movie")

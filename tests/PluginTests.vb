@@ -53,11 +53,11 @@ Public Class PluginTests
         Ui.Run(Sub()
                    Dim f = XlefStack.Open()
                    f.StepForward.PerformClick()
-                   XlefStack.Wait(f)
+                   Ui.Wait(f)
                    Assert.Equal(1, CInt(Ui.GetField(f, "CurPos")))
                    ' A channel that is not shown is written too.
                    f.CheckBoxChannel2.Checked = False
-                   XlefStack.Wait(f)
+                   Ui.Wait(f)
 
                    Ui.CallMember(f, "SavePluginImages", False)
                    Assert.Equal(Expected(1, 1), ReadValues(1))

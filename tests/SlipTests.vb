@@ -160,6 +160,7 @@ Public Class SlipTests
                    Dim slices = {New Single() {900, 10}, New Single() {100, 20}, New Single() {50, 700}}
                    Dim f = OpenIcs(32, 2, 1, 3, 1, slices.SelectMany(Function(s) s.SelectMany(Function(v) BitConverter.GetBytes(v))).ToArray())
                    f.RadioButtonProjMax.Checked = True
+                   Ui.Wait(f)
                    f.CheckBoxProjectionZ.Checked = True
                    Ui.Wait(f)
                    Dim factor = My.Settings.FloatPixelValueFactor
@@ -180,6 +181,7 @@ Public Class SlipTests
         Ui.Run(Sub()
                    Dim f = Ui.OpenFolder(d)
                    f.RadioButtonProjVar.Checked = True
+                   Ui.Wait(f)
                    f.CheckBoxProjectionZ.Checked = True
                    Ui.Wait(f)
                    Assert.Equal(100, CInt(imSChannel1(6)))

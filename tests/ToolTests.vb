@@ -6,13 +6,6 @@ Imports AxPolyImageProLib
 ''' </summary>
 Public Class ToolTests
 
-    ' Waits for the background load and the display that follows it.
-    Private Shared Sub Wait(f As FormMain)
-        Do
-            Ui.Pump(20)
-        Loop While f.BGWorker1.IsBusy
-    End Sub
-
     ''' <summary>
     ''' Writes an exported series of two 64x48 8-bit frames a minute apart (the reader keeps one time
     ''' point less than the metadata lists) and opens its folder as the folder button does once the
@@ -34,12 +27,7 @@ Public Class ToolTests
         frame.NewImage(64, 48, 8, &H666666)
         frame.Save(d & "/Pos1/Pos1_t0_z00_ch00.tif")
         frame.Save(d & "/Pos1/Pos1_t1_z00_ch00.tif")
-        ' The image state is the program's (module) state; the new window starts without an image.
-        imInfo.Valid = False
-        Dim f = Ui.OpenMain()
-        CurFolder = d
-        Ui.CallMember(f, "GetCurFolder")
-        Wait(f)
+        Dim f = Ui.OpenFolder(d)
         Assert.Equal(1, f.TrackBarTime.Maximum)
         Return f
     End Function
