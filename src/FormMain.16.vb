@@ -35,16 +35,9 @@ Partial Public Class FormMain
         If imBox.ImageIsValid Then
             If CurTool = "area" And e.button = 1 Then
                 mDown = True
-                ' Shown pixels are divided by CurZoom to get image pixels. While cropping, the
-                ' crop's offset is added, because the mask covers the whole frame.
-                Dim x As Integer = Int(e.x / CurZoom)
-                Dim y As Integer = Int(e.y / CurZoom)
-                If CurCrop.Enabled Then
-                    x += CurCrop.Size.X
-                    y += CurCrop.Size.Y
-                End If
+                Dim p As Point = ImagePixel(e.x, e.y)
                 DrawBrush(e.x, e.y, RadioButtonARemove.Checked)
-                DrawBrushArea(x, y, RadioButtonARemove.Checked)
+                DrawBrushArea(p.X, p.Y, RadioButtonARemove.Checked)
                 TimerMouseUp.Start()
             End If
         End If
@@ -57,14 +50,9 @@ Partial Public Class FormMain
     Private Sub ImMouseMove(imBox As AxPolyImageProLib.AxImageBox2, e As AxPolyImageProLib._IImageBox2Events_MouseMoveEvent)
         If imBox.ImageIsValid Then
             If CurTool = "area" And mDown Then
-                Dim x As Integer = Int(e.x / CurZoom)
-                Dim y As Integer = Int(e.y / CurZoom)
-                If CurCrop.Enabled Then
-                    x += CurCrop.Size.X
-                    y += CurCrop.Size.Y
-                End If
+                Dim p As Point = ImagePixel(e.x, e.y)
                 DrawBrush(e.x, e.y, RadioButtonARemove.Checked)
-                DrawBrushArea(x, y, RadioButtonARemove.Checked)
+                DrawBrushArea(p.X, p.Y, RadioButtonARemove.Checked)
             End If
         End If
     End Sub
@@ -78,18 +66,13 @@ Partial Public Class FormMain
         If imBox.ImageIsValid Then
             If CurTool = "count" And e.button = 1 Then
                 ' Spots are stored in image pixels of the full frame, as DrawSpots reads them.
-                Dim x As Integer = Int(e.x / CurZoom)
-                Dim y As Integer = Int(e.y / CurZoom)
-                If CurCrop.Enabled Then
-                    x += CurCrop.Size.X
-                    y += CurCrop.Size.Y
-                End If
+                Dim p As Point = ImagePixel(e.x, e.y)
                 If RadioButtonCRemove.Checked Then
                     ' FindSpotXY gives -1 when no spot of the class lies within the circle radius.
-                    Dim id As Integer = FindSpotXY(CurPos, CurClass, x, y)
+                    Dim id As Integer = FindSpotXY(CurPos, CurClass, p.X, p.Y)
                     If id <> -1 Then RemoveSpot(id)
                 Else
-                    InsertSpot(CurPos, CurClass, x, y)
+                    InsertSpot(CurPos, CurClass, p.X, p.Y)
                     ' The circle shows at once; the redraw below draws it again with the others.
                     DrawSpot(e.x, e.y)
                 End If
@@ -97,6 +80,16 @@ Partial Public Class FormMain
             End If
         End If
     End Sub
+
+    ''' <summary>
+    ''' The image pixel of the full frame under a shown position: divided by CurZoom, and while
+    ''' cropping shifted by the crop's offset, because spots and the area mask cover the whole frame.
+    ''' </summary>
+    Private Function ImagePixel(x As Integer, y As Integer) As Point
+        Dim p As New Point(Int(x / CurZoom), Int(y / CurZoom))
+        If CurCrop.Enabled Then p.Offset(CurCrop.Size.X, CurCrop.Size.Y)
+        Return p
+    End Function
 #End Region
 
     ''' <summary>
