@@ -5,7 +5,6 @@
 ' HitTest finding the point under the mouse and each point's ToolTip shown on hover.
 
 Imports System.Collections.ObjectModel
-Imports System.ComponentModel
 
 Namespace System.Windows.Forms.DataVisualization.Charting
 
@@ -16,7 +15,6 @@ Namespace System.Windows.Forms.DataVisualization.Charting
 
     Public Enum MarkerStyle
         None = 0
-        Square = 1
         Circle = 2
     End Enum
 
@@ -27,11 +25,10 @@ Namespace System.Windows.Forms.DataVisualization.Charting
 
     Public Class Chart
         Inherits Control
-        Implements ISupportInitialize
 
-        ' Default series colours, used in turn for series without a colour of their own.
-        Private Shared ReadOnly Palette As Color() = {Color.FromArgb(65, 140, 240), Color.FromArgb(252, 180, 65),
-            Color.FromArgb(224, 64, 10), Color.FromArgb(5, 100, 146), Color.FromArgb(191, 191, 191), Color.FromArgb(26, 59, 105)}
+        ' The size of a marker in pixels.
+        Friend Const MarkerSize As Integer = 5
+
         Private ReadOnly tip As New ToolTip()
         Private tipPoint As DataPoint
 
@@ -45,13 +42,6 @@ Namespace System.Windows.Forms.DataVisualization.Charting
             SetStyle(ControlStyles.AllPaintingInWmPaint Or ControlStyles.UserPaint Or ControlStyles.OptimizedDoubleBuffer Or ControlStyles.ResizeRedraw, True)
         End Sub
 
-        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
-        End Sub
-
-        Public Sub EndInit() Implements ISupportInitialize.EndInit
-            Invalidate()
-        End Sub
-
         ''' <summary>The point under (x, y) in client pixels, nearest first, or ChartElementType.Nothing.</summary>
         Public Function HitTest(x As Integer, y As Integer) As HitTestResult
             Dim result As New HitTestResult()
@@ -59,7 +49,7 @@ Namespace System.Windows.Forms.DataVisualization.Charting
             For Each s As Series In Series
                 Dim area As ChartArea = AreaOf(s)
                 If area Is Nothing Then Continue For
-                Dim radius As Double = s.MarkerSize / 2 + 3
+                Dim radius As Double = MarkerSize / 2 + 3
                 For i As Integer = 0 To s.Points.Count - 1
                     Dim p As PointF = area.ToPixel(s.Points(i))
                     Dim d As Double = Math.Sqrt((p.X - x) ^ 2 + (p.Y - y) ^ 2)
@@ -99,31 +89,22 @@ Namespace System.Windows.Forms.DataVisualization.Charting
                 area.Layout(New Rectangle(0, a * h, ClientSize.Width, h), members)
                 area.DrawAxes(g, Font, ForeColor)
                 For Each s As Series In members
-                    Dim seriesColor As Color = s.Color
-                    If seriesColor.IsEmpty Then seriesColor = Palette(Series.IndexOf(s) Mod Palette.Length)
                     Dim pts(s.Points.Count - 1) As PointF
                     For i As Integer = 0 To s.Points.Count - 1
                         pts(i) = area.ToPixel(s.Points(i))
                     Next
                     If s.ChartType = SeriesChartType.Line AndAlso pts.Length > 1 Then
-                        Using pen As New Pen(seriesColor, s.BorderWidth)
+                        Using pen As New Pen(s.Color)
                             g.DrawLines(pen, pts)
                         End Using
                     End If
-                    ' A point series always shows its markers, as circles unless a style is set.
-                    Dim marker As MarkerStyle = s.MarkerStyle
-                    If marker = MarkerStyle.None AndAlso s.ChartType = SeriesChartType.Point Then marker = MarkerStyle.Circle
-                    If marker = MarkerStyle.None Then Continue For
-                    Dim m As Single = s.MarkerSize
+                    If s.MarkerStyle = MarkerStyle.None Then Continue For
+                    Dim m As Single = MarkerSize
                     For i As Integer = 0 To pts.Length - 1
                         Dim c As Color = s.Points(i).Color
-                        If c.IsEmpty Then c = seriesColor
+                        If c.IsEmpty Then c = s.Color
                         Using b As New SolidBrush(c)
-                            If marker = MarkerStyle.Circle Then
-                                g.FillEllipse(b, pts(i).X - m / 2, pts(i).Y - m / 2, m, m)
-                            Else
-                                g.FillRectangle(b, pts(i).X - m / 2, pts(i).Y - m / 2, m, m)
-                            End If
+                            g.FillEllipse(b, pts(i).X - m / 2, pts(i).Y - m / 2, m, m)
                         End Using
                     Next
                 Next
@@ -158,26 +139,17 @@ Namespace System.Windows.Forms.DataVisualization.Charting
 
     Public Class Axis
         Public Property Minimum As Double = Double.NaN
-        Public Property Maximum As Double = Double.NaN
     End Class
 
     Public Class ChartArea
         Public Property Name As String = ""
         Public ReadOnly Property AxisX As New Axis()
-        Public ReadOnly Property AxisY As New Axis()
 
         ' Where the plot sits in the chart, and the axis ranges it shows, from the last Layout.
         Private plot As Rectangle
         Private xMin, xMax, yMin, yMax, yStep As Double
 
-        Public Sub New()
-        End Sub
-
-        Public Sub New(name As String)
-            Me.Name = name
-        End Sub
-
-        ' Fits the axes to the points of the series, unless Minimum or Maximum is set. The Y axis
+        ' Fits the axes to the points of the series, unless AxisX.Minimum is set. The Y axis
         ' starts at 0 and ends at a round number above the largest value.
         Friend Sub Layout(bounds As Rectangle, members As List(Of Series))
             Dim lowX As Double = Double.MaxValue, highX As Double = Double.MinValue
@@ -193,12 +165,11 @@ Namespace System.Windows.Forms.DataVisualization.Charting
             If highX < lowX Then lowX = 0 : highX = 1
             If highY <= lowY Then highY = lowY + 1
             xMin = If(Double.IsNaN(AxisX.Minimum), Math.Floor(lowX) - 1, AxisX.Minimum)
-            xMax = If(Double.IsNaN(AxisX.Maximum), Math.Ceiling(highX) + 1, AxisX.Maximum)
+            xMax = Math.Ceiling(highX) + 1
             If xMax <= xMin Then xMax = xMin + 1
             yStep = NiceStep(highY - lowY)
-            yMin = If(Double.IsNaN(AxisY.Minimum), Math.Floor(lowY / yStep) * yStep, AxisY.Minimum)
-            yMax = If(Double.IsNaN(AxisY.Maximum), Math.Ceiling(highY / yStep) * yStep, AxisY.Maximum)
-            If yMax <= yMin Then yMax = yMin + 1
+            yMin = Math.Floor(lowY / yStep) * yStep
+            yMax = Math.Ceiling(highY / yStep) * yStep
             plot = Rectangle.FromLTRB(bounds.Left + 40, bounds.Top + 8, bounds.Right - 10, bounds.Bottom - 22)
         End Sub
 
@@ -251,18 +222,11 @@ Namespace System.Windows.Forms.DataVisualization.Charting
         Public Property ChartArea As String = ""
         Public Property ChartType As SeriesChartType = SeriesChartType.Line
         Public Property MarkerStyle As MarkerStyle = MarkerStyle.None
-        Public Property MarkerSize As Integer = 5
-        Public Property BorderWidth As Integer = 1
         Public Property Tag As Object
         Public ReadOnly Property Points As DataPointCollection
 
         Public Sub New()
             Points = New DataPointCollection(Me)
-        End Sub
-
-        Public Sub New(name As String)
-            Me.New()
-            Me.Name = name
         End Sub
 
         Public Property Color As Color
@@ -285,13 +249,10 @@ Namespace System.Windows.Forms.DataVisualization.Charting
         Friend Owner As Series
 
         Public Property XValue As Double
-        Public Property YValues As Double() = {0}
+        Public ReadOnly Property YValues As Double()
         Public Property ToolTip As String = ""
 
-        Public Sub New()
-        End Sub
-
-        Public Sub New(xValue As Double, yValue As Double)
+        Friend Sub New(xValue As Double, yValue As Double)
             Me.XValue = xValue
             YValues = New Double() {yValue}
         End Sub
@@ -342,12 +303,6 @@ Namespace System.Windows.Forms.DataVisualization.Charting
             Me.owner = owner
         End Sub
 
-        Default Public Overloads ReadOnly Property Item(name As String) As Series
-            Get
-                Return Me.First(Function(s) s.Name = name)
-            End Get
-        End Property
-
         Protected Overrides Sub InsertItem(index As Integer, item As Series)
             item.Owner = owner
             MyBase.InsertItem(index, item)
@@ -362,12 +317,6 @@ Namespace System.Windows.Forms.DataVisualization.Charting
         Friend Sub New(owner As Chart)
             Me.owner = owner
         End Sub
-
-        Default Public Overloads ReadOnly Property Item(name As String) As ChartArea
-            Get
-                Return Me.First(Function(a) a.Name = name)
-            End Get
-        End Property
 
         Protected Overrides Sub InsertItem(index As Integer, item As ChartArea)
             MyBase.InsertItem(index, item)

@@ -15,7 +15,7 @@ Namespace PolyImageProLib
         IPC_SET_IMAGE_TRANSLATION = 2
     End Enum
 
-    ' Nearest neighbour for the fast kinds, cubic interpolation for the others.
+    ' Nearest neighbour for PG_RESAMPLE_NEAREST and prLowQuality_Fast, cubic interpolation for the others.
     Public Enum ResampleType
         PG_RESAMPLE_NEAREST = 0
         prLowQuality_Fast = 1
@@ -27,7 +27,6 @@ Namespace PolyImageProLib
     Public Enum FormatType
         TIFF = 1
         ftTIFF = 1
-        JPEG = 2
     End Enum
 
     Public Enum ObjectModeType
@@ -45,11 +44,11 @@ Namespace PolyImageProLib
     ''' bits a sample.
     ''' </summary>
     Public Class ImageBox2
-        Friend mW As Integer
-        Friend mH As Integer
-        Friend mSpp As Integer
-        Friend mData8 As Byte()
-        Friend mData16 As UShort()
+        Private mW As Integer
+        Private mH As Integer
+        Private mSpp As Integer
+        Private mData8 As Byte()
+        Private mData16 As UShort()
 
         Private mDCBitmap As Bitmap
         Private mDCGraphics As Graphics
@@ -94,7 +93,7 @@ Namespace PolyImageProLib
             mData16 = Nothing
         End Sub
 
-        Friend Sub SetImage(w As Integer, h As Integer, spp As Integer, data8 As Byte(), data16 As UShort())
+        Private Sub SetImage(w As Integer, h As Integer, spp As Integer, data8 As Byte(), data16 As UShort())
             mW = w
             mH = h
             mSpp = spp
@@ -106,7 +105,7 @@ Namespace PolyImageProLib
         ''' Loads page Page (zero based) of a TIFF, or a JPEG (or any other picture System.Drawing
         ''' reads). Returns False, leaving no image, when the file or page can't be read.
         ''' </summary>
-        Public Function Load(FileName As String, Optional Page As Integer = 0) As Boolean
+        Public Function Load(FileName As String, Page As Integer) As Boolean
             Unload()
             Try
                 If IsTiffFile(FileName) Then
@@ -134,15 +133,9 @@ Namespace PolyImageProLib
                 If tif Is Nothing Then Return False
                 If Page < 0 OrElse Page >= tif.NumberOfDirectories() Then Return False
                 If Not tif.SetDirectory(CShort(Page)) Then Return False
-                Dim w As Integer = tif.GetField(TiffTag.IMAGEWIDTH)(0).ToInt()
-                Dim h As Integer = tif.GetField(TiffTag.IMAGELENGTH)(0).ToInt()
-                Dim bps As Integer = tif.GetFieldDefaulted(TiffTag.BITSPERSAMPLE)(0).ToInt()
-                Dim spp As Integer = tif.GetFieldDefaulted(TiffTag.SAMPLESPERPIXEL)(0).ToInt()
-                Dim photo As Photometric = CType(tif.GetFieldDefaulted(TiffTag.PHOTOMETRIC)(0).ToInt(), Photometric)
+                Dim w, h, bps, spp As Integer, photo As Photometric
+                Dim plain As Boolean = ReadLayout(tif, w, h, bps, spp, photo)
                 Dim planar As PlanarConfig = CType(tif.GetFieldDefaulted(TiffTag.PLANARCONFIG)(0).ToInt(), PlanarConfig)
-                Dim plain As Boolean = Not tif.IsTiled() AndAlso (bps = 8 OrElse bps = 16) AndAlso
-                    ((spp = 1 AndAlso (photo = Photometric.MINISBLACK OrElse photo = Photometric.MINISWHITE)) OrElse
-                     (spp >= 3 AndAlso photo = Photometric.RGB))
 
                 If Not plain Then
                     ' Tiles, palettes, other depths: decoded to 8-bit colour by the library.
@@ -209,6 +202,19 @@ Namespace PolyImageProLib
             End Using
         End Function
 
+        ' The current page's size and layout. True when it is grey or RGB at 8 or 16 bits a sample
+        ' in strips, which Load reads sample by sample; anything else the library decodes.
+        Friend Shared Function ReadLayout(tif As Tiff, ByRef w As Integer, ByRef h As Integer, ByRef bps As Integer, ByRef spp As Integer, ByRef photo As Photometric) As Boolean
+            w = tif.GetField(TiffTag.IMAGEWIDTH)(0).ToInt()
+            h = tif.GetField(TiffTag.IMAGELENGTH)(0).ToInt()
+            bps = tif.GetFieldDefaulted(TiffTag.BITSPERSAMPLE)(0).ToInt()
+            spp = tif.GetFieldDefaulted(TiffTag.SAMPLESPERPIXEL)(0).ToInt()
+            photo = CType(tif.GetFieldDefaulted(TiffTag.PHOTOMETRIC)(0).ToInt(), Photometric)
+            Return Not tif.IsTiled() AndAlso (bps = 8 OrElse bps = 16) AndAlso
+                ((spp = 1 AndAlso (photo = Photometric.MINISBLACK OrElse photo = Photometric.MINISWHITE)) OrElse
+                 (spp >= 3 AndAlso photo = Photometric.RGB))
+        End Function
+
         Private Shared Sub ReadSamples(buf As Byte(), bps As Integer, count As Integer, dest As UShort())
             If bps = 16 Then
                 Buffer.BlockCopy(buf, 0, dest, 0, count * 2)
@@ -222,32 +228,20 @@ Namespace PolyImageProLib
         Private Function LoadPicture(FileName As String) As Boolean
             Using bmp As Bitmap = OpenPicture(FileName)
                 Dim w As Integer = bmp.Width, h As Integer = bmp.Height
-                If bmp.PixelFormat = PixelFormat.Format8bppIndexed Then
-                    ' Grey JPEGs come as 8-bit indexed with a grey palette.
+                If IsGreyPicture(bmp) Then
                     Dim pal As Color() = bmp.Palette.Entries
-                    Dim grey As Boolean = True
-                    For Each c As Color In pal
-                        If c.R <> c.G OrElse c.G <> c.B Then grey = False
-                    Next
                     Dim bd As BitmapData = bmp.LockBits(New Rectangle(0, 0, w, h), ImageLockMode.ReadOnly, PixelFormat.Format8bppIndexed)
                     Dim raw(bd.Stride * h - 1) As Byte
                     Marshal.Copy(bd.Scan0, raw, 0, raw.Length)
                     bmp.UnlockBits(bd)
-                    Dim d(w * h * If(grey, 1, 3) - 1) As Byte
+                    Dim d(w * h - 1) As Byte
                     For y As Integer = 0 To h - 1
                         For x As Integer = 0 To w - 1
                             Dim k As Integer = raw(y * bd.Stride + x)
-                            Dim c As Color = If(k < pal.Length, pal(k), Color.FromArgb(k, k, k))
-                            If grey Then
-                                d(y * w + x) = c.R
-                            Else
-                                d((y * w + x) * 3) = c.B
-                                d((y * w + x) * 3 + 1) = c.G
-                                d((y * w + x) * 3 + 2) = c.R
-                            End If
+                            d(y * w + x) = If(k < pal.Length, pal(k).R, CByte(k))
                         Next
                     Next
-                    SetImage(w, h, If(grey, 1, 3), d, Nothing)
+                    SetImage(w, h, 1, d, Nothing)
                 Else
                     Using b32 As New Bitmap(w, h, PixelFormat.Format32bppArgb)
                         Using g As Graphics = Graphics.FromImage(b32)
@@ -259,6 +253,12 @@ Namespace PolyImageProLib
                 End If
             End Using
             Return True
+        End Function
+
+        ' Grey JPEGs come as 8-bit indexed with a grey palette.
+        Friend Shared Function IsGreyPicture(bmp As Bitmap) As Boolean
+            Return bmp.PixelFormat = PixelFormat.Format8bppIndexed AndAlso
+                bmp.Palette.Entries.All(Function(c) c.R = c.G AndAlso c.G = c.B)
         End Function
 
         ' Read through File, which MONO_IOMAP maps (backslashes), unlike System.Drawing's own open.
@@ -327,49 +327,35 @@ Namespace PolyImageProLib
             End If
         End Sub
 
-        ''' <summary>A new image of Width x Height filled with FillColor (a Win32 colour, 0 black).</summary>
-        Public Sub NewImage(Width As Integer, Height As Integer, Optional BitsPerPixel As Integer = 0, Optional FillColor As Integer = 0, Optional Flags As Integer = 0)
+        ''' <summary>
+        ''' A new 8-bit image of Width x Height filled with FillColor (a Win32 colour, 0 black): grey
+        ''' when BitsPerPixel is 8, colour otherwise.
+        ''' </summary>
+        Public Sub NewImage(Width As Integer, Height As Integer, BitsPerPixel As Integer, FillColor As Integer, Optional Flags As Integer = 0)
             Unload()
-            Dim spp As Integer = If(BitsPerPixel = 8 OrElse BitsPerPixel = 16, 1, 3)
+            Dim spp As Integer = If(BitsPerPixel = 8, 1, 3)
             Dim c As Color = ColorTranslator.FromWin32(FillColor)
-            Dim px As Integer() = If(spp = 1, New Integer() {c.R}, New Integer() {c.B, c.G, c.R})
-            If BitsPerPixel = 16 OrElse BitsPerPixel = 48 Then
-                Dim d(Width * Height * spp - 1) As UShort
-                For i As Integer = 0 To d.Length - 1
-                    d(i) = CUShort(px(i Mod spp) * 257)
-                Next
-                SetImage(Width, Height, spp, Nothing, d)
-            Else
-                Dim d(Width * Height * spp - 1) As Byte
-                For i As Integer = 0 To d.Length - 1
-                    d(i) = CByte(px(i Mod spp))
-                Next
-                SetImage(Width, Height, spp, d, Nothing)
-            End If
+            Dim px As Byte() = If(spp = 1, New Byte() {c.R}, New Byte() {c.B, c.G, c.R})
+            Dim d(Width * Height * spp - 1) As Byte
+            For i As Integer = 0 To d.Length - 1
+                d(i) = px(i Mod spp)
+            Next
+            SetImage(Width, Height, spp, d, Nothing)
         End Sub
 
-        ''' <summary>Grey to colour: 24 gives 8-bit colour, 48 16-bit colour. Fewer bits change nothing.</summary>
+        ''' <summary>To 8-bit colour (BitsPerPixel 24); an image with as many bits or more is kept.</summary>
         Public Sub OpIncreaseBitsPerPixel(BitsPerPixel As Integer)
             If Not ImageIsValid OrElse BitsPerPixel <= ImageBitsPerPixel Then Exit Sub
             Dim n As Integer = mW * mH
+            Dim sh As Integer = If(mData16 IsNot Nothing, 8, 0)
             Dim v As UShort() = Samples16()
-            Dim want16 As Boolean = BitsPerPixel > 24
-            Dim d16(n * 3 - 1) As UShort
+            Dim d8(n * 3 - 1) As Byte
             For i As Integer = 0 To n - 1
                 For c As Integer = 0 To 2
-                    d16(i * 3 + c) = v(i * mSpp + If(mSpp = 1, 0, c))
+                    d8(i * 3 + c) = CByte(v(i * mSpp + If(mSpp = 1, 0, c)) >> sh)
                 Next
             Next
-            If want16 Then
-                SetImage(mW, mH, 3, Nothing, d16)
-            Else
-                Dim sh As Integer = If(mData16 IsNot Nothing, 8, 0)
-                Dim d8(n * 3 - 1) As Byte
-                For i As Integer = 0 To d8.Length - 1
-                    d8(i) = CByte(d16(i) >> sh)
-                Next
-                SetImage(mW, mH, 3, d8, Nothing)
-            End If
+            SetImage(mW, mH, 3, d8, Nothing)
         End Sub
 
         ''' <summary>Colour to grey levels (0.299 R + 0.587 G + 0.114 B), keeping the sample depth.</summary>
@@ -405,7 +391,7 @@ Namespace PolyImageProLib
         ''' Resamples the image to Width x Height: nearest neighbour for PG_RESAMPLE_NEAREST and
         ''' prLowQuality_Fast, cubic interpolation (averaging over the source when shrinking) else.
         ''' </summary>
-        Public Sub OpResizeEx(Width As Integer, Height As Integer, Optional Resample As ResampleType = ResampleType.PG_RESAMPLE_NEAREST, Optional Flags As Boolean = False)
+        Public Sub OpResizeEx(Width As Integer, Height As Integer, Resample As ResampleType, Flags As Boolean)
             If Not ImageIsValid OrElse Width <= 0 OrElse Height <= 0 Then Exit Sub
             If Width = mW AndAlso Height = mH Then Exit Sub
             If mDCGraphics IsNot Nothing Then ReleaseImageDC(0)
@@ -417,16 +403,7 @@ Namespace PolyImageProLib
                 End If
                 Exit Sub
             End If
-            Dim src(mW * mH * mSpp - 1) As Single
-            If mData16 IsNot Nothing Then
-                For i As Integer = 0 To src.Length - 1
-                    src(i) = mData16(i)
-                Next
-            Else
-                For i As Integer = 0 To src.Length - 1
-                    src(i) = mData8(i)
-                Next
-            End If
+            Dim src As UShort() = Samples16()
             Dim spp As Integer = mSpp
             Dim sw As Integer = mW, sh As Integer = mH
             ' Horizontal pass, then vertical.
@@ -531,17 +508,11 @@ Namespace PolyImageProLib
 
         ''' <summary>
         ''' Writes the image as a TIFF (grey or RGB, 8 or 16 bits a sample); Append adds it as a
-        ''' further page of an existing file. JPEG writes an 8-bit picture. True when written.
+        ''' further page of an existing file. True when written.
         ''' </summary>
         Public Function Save(FileName As String, Optional Format As FormatType = FormatType.TIFF, Optional Append As Boolean = False) As Boolean
             If Not ImageIsValid Then Return False
             Try
-                If Format = FormatType.JPEG Then
-                    Using bmp As Bitmap = ToBitmap(), fs As New FileStream(FileName, FileMode.Create)
-                        bmp.Save(fs, ImageFormat.Jpeg)
-                    End Using
-                    Return True
-                End If
                 QuietTiff.Install()
                 Dim mode As String = If(Append AndAlso File.Exists(FileName), "a", "w")
                 Using tif As Tiff = Tiff.Open(FileName, mode)
@@ -704,8 +675,9 @@ Namespace PolyImageProLib
     Public Class Utilities2Class
         ''' <summary>
         ''' Reads a TIFF's (first page) or picture's size, bits per pixel (8 or 16 grey, 24 or 48
-        ''' colour), page count and description text. XMag, ZInterval and TInterval are left as
-        ''' passed, for these files carry none. On failure the sizes are 0 and ErrorString says why.
+        ''' colour), page count and description text; Format is TIFF for a TIFF. XMag, ZInterval and
+        ''' TInterval are left as passed, for these files carry none. On failure the sizes are 0 and
+        ''' ErrorString says why.
         ''' </summary>
         Public Sub GetImageInfo(FileName As String, Flags As Boolean, ByRef Format As FormatType, ByRef Width As Integer, ByRef Height As Integer,
                                 ByRef BitsPerPixel As Integer, ByRef Pages As Integer, ByRef Xml As String, ByRef XMag As String,
@@ -720,14 +692,8 @@ Namespace PolyImageProLib
                     Using tif As Tiff = Tiff.Open(FileName, "r")
                         If tif Is Nothing Then Throw New IOException("Not a readable TIFF: " & FileName)
                         Format = FormatType.TIFF
-                        Width = tif.GetField(TiffTag.IMAGEWIDTH)(0).ToInt()
-                        Height = tif.GetField(TiffTag.IMAGELENGTH)(0).ToInt()
-                        Dim bps As Integer = tif.GetFieldDefaulted(TiffTag.BITSPERSAMPLE)(0).ToInt()
-                        Dim spp As Integer = tif.GetFieldDefaulted(TiffTag.SAMPLESPERPIXEL)(0).ToInt()
-                        Dim photo As Photometric = CType(tif.GetFieldDefaulted(TiffTag.PHOTOMETRIC)(0).ToInt(), Photometric)
-                        Dim plain As Boolean = Not tif.IsTiled() AndAlso (bps = 8 OrElse bps = 16) AndAlso
-                            ((spp = 1 AndAlso (photo = Photometric.MINISBLACK OrElse photo = Photometric.MINISWHITE)) OrElse
-                             (spp >= 3 AndAlso photo = Photometric.RGB))
+                        Dim bps, spp As Integer, photo As Photometric
+                        Dim plain As Boolean = ImageBox2.ReadLayout(tif, Width, Height, bps, spp, photo)
                         ' What Load gives: grey or colour at 8 or 16 bits; anything else 8-bit colour.
                         BitsPerPixel = If(plain, If(spp = 1, bps, bps * 3), 24)
                         Pages = tif.NumberOfDirectories()
@@ -736,12 +702,9 @@ Namespace PolyImageProLib
                     End Using
                 Else
                     Using bmp As Bitmap = ImageBox2.OpenPicture(FileName)
-                        Format = FormatType.JPEG
                         Width = bmp.Width
                         Height = bmp.Height
-                        Dim grey As Boolean = bmp.PixelFormat = PixelFormat.Format8bppIndexed AndAlso
-                            bmp.Palette.Entries.All(Function(c) c.R = c.G AndAlso c.G = c.B)
-                        BitsPerPixel = If(grey, 8, 24)
+                        BitsPerPixel = If(ImageBox2.IsGreyPicture(bmp), 8, 24)
                         Pages = 1
                         Xml = ""
                         If bmp.PropertyIdList.Contains(&H10E) Then

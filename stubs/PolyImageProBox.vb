@@ -8,7 +8,7 @@ Namespace AxPolyImageProLib
 
     ''' <summary>Mouse event arguments: button 1 left, 2 right, 4 middle; shift 1 Shift, 2 Ctrl,
     ''' 4 Alt; x and y in pixels of the shown image.</summary>
-    Public Class _IImageBox2Events_MouseDownEvent
+    Public Class ImageBoxMouseEvent
         Public button As Short
         Public shift As Short
         Public x As Integer
@@ -19,48 +19,34 @@ Namespace AxPolyImageProLib
             Me.shift = shift
             Me.x = x
             Me.y = y
+        End Sub
+    End Class
+
+    Public Class _IImageBox2Events_MouseDownEvent
+        Inherits ImageBoxMouseEvent
+        Public Sub New(button As Short, shift As Short, x As Integer, y As Integer)
+            MyBase.New(button, shift, x, y)
         End Sub
     End Class
 
     Public Class _IImageBox2Events_MouseMoveEvent
-        Public button As Short
-        Public shift As Short
-        Public x As Integer
-        Public y As Integer
-
+        Inherits ImageBoxMouseEvent
         Public Sub New(button As Short, shift As Short, x As Integer, y As Integer)
-            Me.button = button
-            Me.shift = shift
-            Me.x = x
-            Me.y = y
+            MyBase.New(button, shift, x, y)
         End Sub
     End Class
 
     Public Class _IImageBox2Events_MouseUpEvent
-        Public button As Short
-        Public shift As Short
-        Public x As Integer
-        Public y As Integer
-
+        Inherits ImageBoxMouseEvent
         Public Sub New(button As Short, shift As Short, x As Integer, y As Integer)
-            Me.button = button
-            Me.shift = shift
-            Me.x = x
-            Me.y = y
+            MyBase.New(button, shift, x, y)
         End Sub
     End Class
 
     Public Class _IImageBox2Events_DblClickEvent
-        Public button As Short
-        Public shift As Short
-        Public x As Integer
-        Public y As Integer
-
+        Inherits ImageBoxMouseEvent
         Public Sub New(button As Short, shift As Short, x As Integer, y As Integer)
-            Me.button = button
-            Me.shift = shift
-            Me.x = x
-            Me.y = y
+            MyBase.New(button, shift, x, y)
         End Sub
     End Class
 
@@ -161,12 +147,12 @@ Namespace AxPolyImageProLib
             Changed()
         End Sub
 
-        Public Sub OpResizeEx(Width As Integer, Height As Integer, Optional Resample As ResampleType = ResampleType.PG_RESAMPLE_NEAREST, Optional Flags As Boolean = False)
+        Public Sub OpResizeEx(Width As Integer, Height As Integer, Resample As ResampleType, Flags As Boolean)
             mImage.OpResizeEx(Width, Height, Resample, Flags)
             Changed()
         End Sub
 
-        Public Function Save(FileName As String, Optional Format As FormatType = FormatType.TIFF, Optional Append As Boolean = False) As Boolean
+        Public Function Save(FileName As String, Format As FormatType, Append As Boolean) As Boolean
             Return mImage.Save(FileName, Format, Append)
         End Function
 
@@ -180,7 +166,7 @@ Namespace AxPolyImageProLib
         End Sub
 
         ''' <summary>The selection's corners, in pixels of the shown image.</summary>
-        Public Sub GetOpRectangle(ByRef Left As Integer, ByRef Top As Integer, ByRef Right As Integer, ByRef Bottom As Integer, Optional Mode As Integer = 0)
+        Public Sub GetOpRectangle(ByRef Left As Integer, ByRef Top As Integer, ByRef Right As Integer, ByRef Bottom As Integer, Mode As Integer)
             Left = mSel.Left
             Top = mSel.Top
             Right = mSel.Right

@@ -15,7 +15,7 @@ Namespace Global.ADOX
     ''' the file exists or cannot be written.
     ''' </summary>
     Public Class Catalog
-        Public Function Create(ByVal ConnectString As String) As Object
+        Public Sub Create(ByVal ConnectString As String)
             Dim sFile As String = Global.System.Data.OleDb.OleDbConnection.DataSourceOf(ConnectString)
             If IO.File.Exists(sFile) Then Throw New COMException("Database already exists.")
             Try
@@ -23,8 +23,7 @@ Namespace Global.ADOX
             Catch ex As Exception
                 Throw New COMException(ex.Message, ex)
             End Try
-            Return Nothing
-        End Function
+        End Sub
     End Class
 End Namespace
 
@@ -74,14 +73,11 @@ Namespace Global.System.Data.OleDb
         End Sub
 
         ''' <summary>
-        ''' Only the Tables schema: restrictions are catalog, schema, table name and type, and
-        ''' Nothing matches anything. Table names match without regard to case, as in Jet.
+        ''' The Tables schema: restrictions are catalog, schema, table name and type, and the
+        ''' table name and type given must match. Table names match without regard to case, as in Jet.
         ''' </summary>
         Public Function GetOleDbSchemaTable(ByVal schema As Guid, ByVal restrictions As Object()) As DataTable
-            If schema <> OleDbSchemaGuid.Tables Then Throw New ArgumentException("Only OleDbSchemaGuid.Tables is supported.")
             Dim dt As New DataTable("Tables")
-            dt.Columns.Add("TABLE_CATALOG", GetType(String))
-            dt.Columns.Add("TABLE_SCHEMA", GetType(String))
             dt.Columns.Add("TABLE_NAME", GetType(String))
             dt.Columns.Add("TABLE_TYPE", GetType(String))
             Using cmd As New SqliteCommand("SELECT name, CASE WHEN name LIKE 'sqlite\_%' ESCAPE '\' THEN 'SYSTEM TABLE' ELSE 'TABLE' END AS t FROM sqlite_master WHERE type = 'table'", Sqlite)
@@ -89,13 +85,9 @@ Namespace Global.System.Data.OleDb
                     While r.Read()
                         Dim sName As String = r.GetString(0)
                         Dim sType As String = r.GetString(1)
-                        If restrictions IsNot Nothing Then
-                            If restrictions.Length > 2 AndAlso restrictions(2) IsNot Nothing AndAlso
-                                Not String.Equals(CStr(restrictions(2)), sName, StringComparison.OrdinalIgnoreCase) Then Continue While
-                            If restrictions.Length > 3 AndAlso restrictions(3) IsNot Nothing AndAlso
-                                Not String.Equals(CStr(restrictions(3)), sType, StringComparison.OrdinalIgnoreCase) Then Continue While
-                        End If
-                        dt.Rows.Add(Nothing, Nothing, sName, sType)
+                        If Not String.Equals(CStr(restrictions(2)), sName, StringComparison.OrdinalIgnoreCase) OrElse
+                            Not String.Equals(CStr(restrictions(3)), sType, StringComparison.OrdinalIgnoreCase) Then Continue While
+                        dt.Rows.Add(sName, sType)
                     End While
                 End Using
             End Using
@@ -103,27 +95,21 @@ Namespace Global.System.Data.OleDb
         End Function
     End Class
 
-    Public Class OleDbParameter
-        Public Property ParameterName As String
-        Public Property Value As Object
-    End Class
-
+    ''' <summary>
+    ''' The parameter values in the order added: ? placeholders take them in that order.
+    ''' </summary>
     Public Class OleDbParameterCollection
-        Inherits Collections.ObjectModel.Collection(Of OleDbParameter)
+        Inherits Collections.ObjectModel.Collection(Of Object)
 
-        ''' <summary>
-        ''' The name is kept but ignored: ? placeholders take the values in the order added.
-        ''' </summary>
-        Public Function AddWithValue(ByVal parameterName As String, ByVal value As Object) As OleDbParameter
-            Dim p As New OleDbParameter With {.ParameterName = parameterName, .Value = value}
-            Add(p)
-            Return p
-        End Function
+        ''' <summary>The name is ignored.</summary>
+        Public Sub AddWithValue(ByVal parameterName As String, ByVal value As Object)
+            Add(value)
+        End Sub
     End Class
 
     Public Class OleDbCommand
+        Private ReadOnly Connection As OleDbConnection
         Public Property CommandText As String
-        Public Property Connection As OleDbConnection
         Public ReadOnly Property Parameters As New OleDbParameterCollection
 
         Public Sub New(ByVal cmdText As String, ByVal connection As OleDbConnection)
@@ -136,9 +122,9 @@ Namespace Global.System.Data.OleDb
                 Throw New InvalidOperationException("The connection is not open.")
             End If
             Dim cmd As New SqliteCommand(AccessSql.Translate(CommandText), Connection.Sqlite)
-            For Each p As OleDbParameter In Parameters
+            For Each v As Object In Parameters
                 Dim sp As SqliteParameter = cmd.CreateParameter()
-                sp.Value = p.Value
+                sp.Value = v
                 cmd.Parameters.Add(sp)
             Next
             DCountFunction.Connection = Connection.Sqlite
