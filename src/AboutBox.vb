@@ -14,8 +14,4 @@ Public NotInheritable Class AboutBox
         game.Dispose()
     End Sub
 
-    Private Sub OKButton_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OKButton.Click
-        Me.Close()
-    End Sub
-
 End Class

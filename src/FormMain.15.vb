@@ -49,14 +49,12 @@ Partial Public Class FormMain
     ''' Sizes the arrays that the loaders fill for the selected image's width and height. Channel
     ''' 1's resolution picks the set: 8-bit gives one byte per pixel in imSChannel1-6, anything
     ''' wider two bytes in imS16Channel1-6 (32-bit ICS data is converted to 16-bit on loading).
-    ''' The loaders read imReadInBytes.Count bytes a plane and use imTemp16 as a 16-bit plane, so
-    ''' both are sized to one plane too.
+    ''' The loaders read imReadInBytes.Count bytes a plane, so it is sized to one plane too.
     ''' </summary>
     Private Sub SetMemory()
         Dim w As Long = imInfo.Dimension(1).NumberOfElements
         Dim h As Long = imInfo.Dimension(2).NumberOfElements
 
-        ReDim imTemp16(CInt(w * h - 1))
         If imInfo.Channel(1).Resolution = 8 Then
             ReDim imReadInBytes(CInt(w * h - 1))
         Else
@@ -265,7 +263,8 @@ Partial Public Class FormMain
     ''' LivePositionOnClipboard does on every frame.
     ''' </summary>
     Private Sub LabelInfo_Click(sender As Object, e As EventArgs) Handles LabelInfo.Click
-        My.Computer.Clipboard.SetText(LabelInfo.Tag)
+        ' The Tag is empty until a frame's hours are shown, and the clipboard takes no empty text.
+        If LabelInfo.Tag IsNot Nothing Then My.Computer.Clipboard.SetText(LabelInfo.Tag)
     End Sub
 
 End Class

@@ -20,16 +20,13 @@ Partial Public Class FormMain
         Dim bWritten As Boolean = False
 
         If CheckBoxOverlay.Checked Then
-            bWritten = imX.Save(SaveFileDialog1.FileName, FormatType.TIFF, False)
+            imX.Save(SaveFileDialog1.FileName, FormatType.TIFF, False)
         Else
             For i As Integer = 0 To imInfo.Channels - 1
                 If cb(i).Checked Then
                     If im(i).Save(SaveFileDialog1.FileName, FormatType.TIFF, bWritten) Then bWritten = True
                 End If
             Next
-        End If
-        If Not bWritten Then
-            MsgBox("Could not write " & SaveFileDialog1.FileName, vbOKOnly + vbExclamation)
         End If
     End Sub
 
@@ -49,11 +46,6 @@ Partial Public Class FormMain
         Dim oldPos As Integer = CurPos
         Dim cw, ch As Integer
         Dim sBase As String
-
-        TimerPlay.Stop()
-        While BGWorker1.IsBusy
-            Application.DoEvents()
-        End While
 
         For t As Integer = 0 To CurMax
             CurPos = t
