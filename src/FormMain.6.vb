@@ -398,9 +398,9 @@ Partial Public Class FormMain
                                         If imAreaMask(j) <> 0 Then
                                             ' With R=200 and alpha 0.7, this gives 200*255*0.7 =
                                             ' 35700.
-                                            imAreaOverlay16(3 * j) = (cBrushColor.R * 255 * cAlpha)
+                                            imAreaOverlay16(3 * j) = (cBrushColor.B * 255 * cAlpha)
                                             imAreaOverlay16(3 * j + 1) = (cBrushColor.G * 255 * cAlpha)
-                                            imAreaOverlay16(3 * j + 2) = (cBrushColor.B * 255 * cAlpha)
+                                            imAreaOverlay16(3 * j + 2) = (cBrushColor.R * 255 * cAlpha)
                                         End If
                                     Next j
                                 End Sub)
@@ -444,9 +444,9 @@ Partial Public Class FormMain
                                         If imAreaMask(j) <> 0 Then
                                             ' CInt rounds the result, so R=200 at transparency 25
                                             ' gives 150. Results never exceed 255.
-                                            imAreaOverlay(3 * j) = CInt(cBrushColor.R * cAlpha)
+                                            imAreaOverlay(3 * j) = CInt(cBrushColor.B * cAlpha)
                                             imAreaOverlay(3 * j + 1) = CInt(cBrushColor.G * cAlpha)
-                                            imAreaOverlay(3 * j + 2) = CInt(cBrushColor.B * cAlpha)
+                                            imAreaOverlay(3 * j + 2) = CInt(cBrushColor.R * cAlpha)
                                         End If
                                     Next j
                                 End Sub)

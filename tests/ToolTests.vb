@@ -83,6 +83,7 @@ Public Class ToolTests
                    Dim f = OpenSeries()
                    f.CheckBoxOverlay.Checked = True
                    Wait(f)
+                   My.Settings.AreaBrushColor = 0
                    UseTool(f, "area")
                    f.CheckBoxALiveGraph.Checked = True
                    f.NumericUpDownBrushSize.Value = 10
@@ -99,6 +100,11 @@ Public Class ToolTests
                    ' About 10 by 30 pixels of the 64x48 image.
                    Assert.InRange(painted, 200, 400)
                    Assert.Equal(100.0, f.ChartArea.Series(0).Points(0).YValues(0))
+                   ' The painted area shows in the chosen colour (red) on the shown image (blue, green, red).
+                   Dim shown = CType(f.imX.GetImage16, Byte())
+                   Dim at = 3 * (10 * f.imX.ImageWidth + 20)
+                   Assert.Equal(0, CInt(shown(at)))
+                   Assert.True(shown(at + 2) > 0)
 
                    f.RadioButtonARemove.Checked = True
                    Click(f, f.imX, 20, 10)
