@@ -73,11 +73,6 @@ Public Class DisplayTests
         Return f
     End Function
 
-    Private Shared Sub SelectImage(f As FormMain, name As String)
-        f.TreeView1.SelectedNode = f.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = name)
-        Wait(f)
-    End Sub
-
     ' The loaded plane holds the file's values and the shown plane (after levels over the full
     ' range) the same within rounding; channel 1's viewer shows an image.
     Private Shared Sub AssertShown(f As FormMain, expected As Integer(), loaded As Array, shown As Array, Optional scale As Double = 1, Optional tolerance As Integer = 0)
@@ -304,21 +299,27 @@ Public Class DisplayTests
                End Sub)
     End Sub
 
+    ' A CI experiment folder (log, images, reduced) holding frames of the grey JPEG, half an hour apart.
+    Friend Shared Function WriteCiFolder(frames As Integer) As String
+        Dim d = Ui.NewFolder()
+        Directory.CreateDirectory(d & "/log")
+        Directory.CreateDirectory(d & "/images")
+        Directory.CreateDirectory(d & "/reduced/ImageA")
+        Dim log = Enumerable.Repeat("", 13).ToArray()
+        log(5) = "Time interval: 30 min 0 sec"
+        log(10) = "Objective:"
+        log(12) = "10x"
+        IO.File.WriteAllLines(d & "/log/ImageA_P.log", log)
+        For n = 1 To frames
+            IO.File.WriteAllBytes(d & "/reduced/ImageA/ImageA_P_" & Format(n, "0000") & ".jpg", Convert.FromBase64String(Grey100Jpeg))
+        Next
+        Return d
+    End Function
+
     <Fact>
     Public Sub CiExperimentFolderShows()
         Ui.Run(Sub()
-                   Dim d = Ui.NewFolder()
-                   Directory.CreateDirectory(d & "/log")
-                   Directory.CreateDirectory(d & "/images")
-                   Directory.CreateDirectory(d & "/reduced/ImageA")
-                   Dim log = Enumerable.Repeat("", 13).ToArray()
-                   log(5) = "Time interval: 30 min 0 sec"
-                   log(10) = "Objective:"
-                   log(12) = "10x"
-                   IO.File.WriteAllLines(d & "/log/ImageA_P.log", log)
-                   For Each n In {"0001", "0002"}
-                       IO.File.WriteAllBytes(d & "/reduced/ImageA/ImageA_P_" & n & ".jpg", Convert.FromBase64String(Grey100Jpeg))
-                   Next
+                   Dim d = WriteCiFolder(2)
 
                    Dim f = OpenFolder(d)
                    Assert.Equal(CurTypeTag.CI, CurType)

@@ -26,11 +26,6 @@ Public Class ExportTests
         Return f
     End Function
 
-    Private Shared Sub SelectImage(f As FormMain, name As String)
-        f.TreeView1.SelectedNode = f.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = name)
-        Wait(f)
-    End Sub
-
     ' Loads frame t, slice z of the selected image into imSChannel / imS16Channel.
     Private Shared Sub LoadPlane(f As FormMain, t As Integer, z As Integer)
         f.GetType().GetField("CurPos", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(f, t)

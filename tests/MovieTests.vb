@@ -4,9 +4,6 @@
 ''' </summary>
 Public Class MovieTests
 
-    ' An 8x8 greyscale JPEG, every pixel 100.
-    Private Const Grey100Jpeg As String = "/9j/4AAQSkZJRgABAQAAAQABAAD/2wBDAAEBAQEBAQEBAQEBAQEBAQEBAQEBAQEBAQEBAQEBAQEBAQEBAQEBAQEBAQEBAQEBAQEBAQEBAQEBAQEBAQEBAQH/wAALCAAIAAgBAREA/8QAFAABAAAAAAAAAAAAAAAAAAAACP/EABQQAQAAAAAAAAAAAAAAAAAAAAD/2gAIAQEAAD8AD7//2Q=="
-
     <Fact>
     Public Sub ExportWritesTheChosenFramesAsMp4()
         Ui.Run(Sub()
@@ -14,19 +11,7 @@ Public Class MovieTests
                    ' runner is the runner's folder, not the program's output folder.
                    IO.File.Copy(Path.Combine(Path.GetDirectoryName(GetType(FormMain).Assembly.Location), "FFMPEG.exe"), Path.Combine(Application.StartupPath, "FFMPEG.exe"), True)
 
-                   ' A CI experiment folder of five frames.
-                   Dim d = Ui.NewFolder()
-                   Directory.CreateDirectory(d & "/log")
-                   Directory.CreateDirectory(d & "/images")
-                   Directory.CreateDirectory(d & "/reduced/ImageA")
-                   Dim log = Enumerable.Repeat("", 13).ToArray()
-                   log(5) = "Time interval: 30 min 0 sec"
-                   log(10) = "Objective:"
-                   log(12) = "10x"
-                   IO.File.WriteAllLines(d & "/log/ImageA_P.log", log)
-                   For n = 1 To 5
-                       IO.File.WriteAllBytes(d & "/reduced/ImageA/ImageA_P_000" & n & ".jpg", Convert.FromBase64String(Grey100Jpeg))
-                   Next
+                   Dim d = DisplayTests.WriteCiFolder(5)
                    Dim f = Ui.OpenFolder(d)
 
                    ' Frames 1 to 3 from the Movie tab; the save dialog gets the movie's name and Save.

@@ -81,6 +81,12 @@ Public Module Ui
         Return f
     End Function
 
+    ''' <summary>Selects the image of that name under the tree's first node, as a click on it does.</summary>
+    Public Sub SelectImage(f As FormMain, name As String)
+        f.TreeView1.SelectedNode = f.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = name)
+        Wait(f)
+    End Sub
+
     ''' <summary>Lets queued window messages, timers and paints run.</summary>
     Public Sub Pump(Optional milliseconds As Integer = 50)
         Dim until = DateTime.Now.AddMilliseconds(milliseconds)
