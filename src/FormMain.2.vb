@@ -194,7 +194,8 @@ Partial Public Class FormMain
         ' blendRed=0.5, maxScale=256 gives red3 = 100*155/255 + 100 = 160.78, stored as 161, and
         ' green3 = 60.78, stored as 61. Assigning the Double to Integer rounds rather than
         ' truncates. Inputs in 0..255 with blendRed in 0..1 and maxScale up to 256 keep results
-        ' within 0..255. The Green and Blue variants follow the same rule.
+        ' within 0..255, and 16-bit base values with maxScale 65536 within 0..65535. The Green and
+        ' Blue variants follow the same rule.
         red3 = red1 * (255 - red2 * blendRed) / 255 + (red2 * blendRed * maxScale / 256)
         green3 = green1 * (255 - red2 * blendRed) / 255
         blue3 = blue1 * (255 - red2 * blendRed) / 255

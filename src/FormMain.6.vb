@@ -351,8 +351,8 @@ Partial Public Class FormMain
         GetLIFFilePos = idx
     End Function
     ''' <summary>
-    ''' Builds a three-value-per-pixel overlay from imAreaMask, scaled to 16-bit range and dimmed by
-    ''' the brush transparency.
+    ''' Starts from the shown picture (imAreaOrg16, blue, green, red per pixel) and mixes the brush
+    ''' colour into each pixel where imAreaMask is set, weighted by the brush transparency.
     ''' </summary>
     Private Sub opOverlayArea16()
         ' Transparency is a percentage: 30 gives an alpha of 0.7, and 100 gives 0.
@@ -360,47 +360,52 @@ Partial Public Class FormMain
         ' THIS PARTITIONER CREATES A SEQUENCE OF PAIRS THAT DENOTE THE RANGE INCLUSIVE OF THE
         ' LOWER BOUND BUT EXCLUSIVE OF THE HIGHER BOUND "Item2"
         Dim rangePartitioner = Partitioner.Create(0, imAreaMask.Length)
-        ' ReDim zero-fills the array, so pixels with a zero mask stay 0, and each mask pixel gets
-        ' three values. An empty mask gives an empty array and no work.
-        ReDim imAreaOverlay16(imAreaMask.Length * 3 - 1)
+        ' Pixels with a zero mask keep the picture's values. An empty mask gives no work.
+        imAreaOverlay16 = CType(imAreaOrg16.Clone(), UShort())
 
+        ' A maxScale of 65536 adds the brush component times 256 (a full 16-bit range), as 256 does
+        ' for the 8-bit overlay.
         Select Case My.Settings.AreaBrushColor
             Case 1
                 ' Pixel j writes only indices 3j to 3j+2, so the parallel ranges never share an
                 ' element and need no locking.
                 Parallel.ForEach(rangePartitioner,
                                 Sub(range, loopState)
+                                    Dim r, g, b As Integer
                                     For j = range.Item1 To range.Item2 - 1
                                         If imAreaMask(j) <> 0 Then
-                                            ' Red fills both of the first two slots. With R=200
-                                            ' and alpha 0.7, each becomes 200*256*0.7 = 35840.
-                                            imAreaOverlay16(3 * j) = cBrushColor.R * 256 * cAlpha
-                                            imAreaOverlay16(3 * j + 1) = cBrushColor.R * 256 * cAlpha
-                                            imAreaOverlay16(3 * j + 2) = 0
+                                            BlendAGreen(imAreaOrg16(3 * j + 2), imAreaOrg16(3 * j + 1), imAreaOrg16(3 * j), cBrushColor.G, cAlpha, r, g, b, 65536)
+                                            imAreaOverlay16(3 * j) = b
+                                            imAreaOverlay16(3 * j + 1) = g
+                                            imAreaOverlay16(3 * j + 2) = r
                                         End If
                                     Next j
                                 End Sub)
             Case 2
                 Parallel.ForEach(rangePartitioner,
                                 Sub(range, loopState)
+                                    Dim r, g, b As Integer
                                     For j = range.Item1 To range.Item2 - 1
                                         If imAreaMask(j) <> 0 Then
-                                            imAreaOverlay16(3 * j) = 0
-                                            imAreaOverlay16(3 * j + 1) = cBrushColor.G * 256 * cAlpha
-                                            imAreaOverlay16(3 * j + 2) = 0
+                                            BlendABlue(imAreaOrg16(3 * j + 2), imAreaOrg16(3 * j + 1), imAreaOrg16(3 * j), cBrushColor.B, cAlpha, r, g, b, 65536)
+                                            imAreaOverlay16(3 * j) = b
+                                            imAreaOverlay16(3 * j + 1) = g
+                                            imAreaOverlay16(3 * j + 2) = r
                                         End If
                                     Next j
                                 End Sub)
             Case Else
                 Parallel.ForEach(rangePartitioner,
                                 Sub(range, loopState)
+                                    Dim r, g, b As Integer
                                     For j = range.Item1 To range.Item2 - 1
                                         If imAreaMask(j) <> 0 Then
-                                            ' With R=200 and alpha 0.7, this gives 200*255*0.7 =
-                                            ' 35700.
-                                            imAreaOverlay16(3 * j) = (cBrushColor.B * 255 * cAlpha)
-                                            imAreaOverlay16(3 * j + 1) = (cBrushColor.G * 255 * cAlpha)
-                                            imAreaOverlay16(3 * j + 2) = (cBrushColor.R * 255 * cAlpha)
+                                            ' A grey 40000 under red (255) at alpha 0.5 gives red
+                                            ' 40000 * 0.5 + 32640 = 52640 and green and blue 20000.
+                                            BlendARed(imAreaOrg16(3 * j + 2), imAreaOrg16(3 * j + 1), imAreaOrg16(3 * j), cBrushColor.R, cAlpha, r, g, b, 65536)
+                                            imAreaOverlay16(3 * j) = b
+                                            imAreaOverlay16(3 * j + 1) = g
+                                            imAreaOverlay16(3 * j + 2) = r
                                         End If
                                     Next j
                                 End Sub)
@@ -411,42 +416,50 @@ Partial Public Class FormMain
         ' THIS PARTITIONER CREATES A SEQUENCE OF PAIRS THAT DENOTE THE RANGE INCLUSIVE OF THE
         ' LOWER BOUND BUT EXCLUSIVE OF THE HIGHER BOUND "Item2"
         Dim rangePartitioner = Partitioner.Create(0, imAreaMask.Length)
-        ' Same layout as the 16-bit overlay, with colour values left in the 0 to 255 range.
-        ReDim imAreaOverlay(imAreaMask.Length * 3 - 1)
+        ' Same as the 16-bit overlay on imAreaOrg, with a maxScale of 256 that keeps the 0 to 255
+        ' range.
+        imAreaOverlay = CType(imAreaOrg.Clone(), Byte())
 
         Select Case My.Settings.AreaBrushColor
             Case 1
                 Parallel.ForEach(rangePartitioner,
                                 Sub(range, loopState)
+                                    Dim r, g, b As Integer
                                     For j = range.Item1 To range.Item2 - 1
                                         If imAreaMask(j) <> 0 Then
-                                            imAreaOverlay(3 * j) = cBrushColor.R * cAlpha
-                                            imAreaOverlay(3 * j + 1) = cBrushColor.R * cAlpha
-                                            imAreaOverlay(3 * j + 2) = 0
+                                            BlendAGreen(imAreaOrg(3 * j + 2), imAreaOrg(3 * j + 1), imAreaOrg(3 * j), cBrushColor.G, cAlpha, r, g, b, 256)
+                                            imAreaOverlay(3 * j) = b
+                                            imAreaOverlay(3 * j + 1) = g
+                                            imAreaOverlay(3 * j + 2) = r
                                         End If
                                     Next j
                                 End Sub)
             Case 2
                 Parallel.ForEach(rangePartitioner,
                                 Sub(range, loopState)
+                                    Dim r, g, b As Integer
                                     For j = range.Item1 To range.Item2 - 1
                                         If imAreaMask(j) <> 0 Then
-                                            imAreaOverlay(3 * j) = 0
-                                            imAreaOverlay(3 * j + 1) = cBrushColor.G * cAlpha
-                                            imAreaOverlay(3 * j + 2) = 0
+                                            BlendABlue(imAreaOrg(3 * j + 2), imAreaOrg(3 * j + 1), imAreaOrg(3 * j), cBrushColor.B, cAlpha, r, g, b, 256)
+                                            imAreaOverlay(3 * j) = b
+                                            imAreaOverlay(3 * j + 1) = g
+                                            imAreaOverlay(3 * j + 2) = r
                                         End If
                                     Next j
                                 End Sub)
             Case Else
                 Parallel.ForEach(rangePartitioner,
                                 Sub(range, loopState)
+                                    Dim r, g, b As Integer
                                     For j = range.Item1 To range.Item2 - 1
                                         If imAreaMask(j) <> 0 Then
-                                            ' CInt rounds the result, so R=200 at transparency 25
-                                            ' gives 150. Results never exceed 255.
-                                            imAreaOverlay(3 * j) = CInt(cBrushColor.B * cAlpha)
-                                            imAreaOverlay(3 * j + 1) = CInt(cBrushColor.G * cAlpha)
-                                            imAreaOverlay(3 * j + 2) = CInt(cBrushColor.R * cAlpha)
+                                            ' A grey 102 under red (255) at alpha 0.5 gives red
+                                            ' 51 + 127.5 = 178.5, stored as 178, and green and
+                                            ' blue 51.
+                                            BlendARed(imAreaOrg(3 * j + 2), imAreaOrg(3 * j + 1), imAreaOrg(3 * j), cBrushColor.R, cAlpha, r, g, b, 256)
+                                            imAreaOverlay(3 * j) = b
+                                            imAreaOverlay(3 * j + 1) = g
+                                            imAreaOverlay(3 * j + 2) = r
                                         End If
                                     Next j
                                 End Sub)

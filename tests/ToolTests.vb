@@ -83,7 +83,9 @@ Public Class ToolTests
                    Dim f = OpenSeries()
                    f.CheckBoxOverlay.Checked = True
                    Wait(f)
+                   Dim before = CType(f.imX.GetImage16, Byte())
                    My.Settings.AreaBrushColor = 0
+                   My.Settings.AreaBrushTransparency = 50
                    UseTool(f, "area")
                    f.CheckBoxALiveGraph.Checked = True
                    f.NumericUpDownBrushSize.Value = 10
@@ -100,17 +102,47 @@ Public Class ToolTests
                    ' About 10 by 30 pixels of the 64x48 image.
                    Assert.InRange(painted, 200, 400)
                    Assert.Equal(100.0, f.ChartArea.Series(0).Points(0).YValues(0))
-                   ' The painted area shows in the chosen colour (red) on the shown image (blue, green, red).
+                   ' Outside the stroke the picture stays; inside, red is mixed into the grey 102 at
+                   ' half transparency (blue, green, red).
+                   Dim w = f.imX.ImageWidth
                    Dim shown = CType(f.imX.GetImage16, Byte())
-                   Dim at = 3 * (10 * f.imX.ImageWidth + 20)
-                   Assert.Equal(0, CInt(shown(at)))
-                   Assert.True(shown(at + 2) > 0)
+                   Assert.Equal(before.Skip(3 * (40 * w + 50)).Take(3), shown.Skip(3 * (40 * w + 50)).Take(3))
+                   Assert.Equal(New Byte() {51, 51, 178}, shown.Skip(3 * (10 * w + 20)).Take(3))
+                   ' More of the picture shows at a higher transparency; green mixes in green (128).
+                   My.Settings.AreaBrushTransparency = 80
+                   My.Settings.AreaBrushColor = 1
+                   Ui.CallMember(f, "Redraw", True, False)
+                   Wait(f)
+                   Assert.Equal(New Byte() {92, 117, 92}, CType(f.imX.GetImage16, Byte()).Skip(3 * (10 * w + 20)).Take(3))
 
                    f.RadioButtonARemove.Checked = True
                    Click(f, f.imX, 20, 10)
                    Ui.Pump(200)
                    Wait(f)
                    Assert.InRange(GetAreaArray(3)(0, 0), 1, painted - 50)
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AreaOnA16BitChannelMixesBlueIntoThePicture()
+        Ui.Run(Sub()
+                   Dim d = Ui.NewFolder()
+                   Dim grey(64 * 48 * 2 - 1) As Byte
+                   Buffer.BlockCopy(Enumerable.Repeat(40000US, 64 * 48).ToArray(), 0, grey, 0, grey.Length)
+                   DisplayTests.WriteTiff(d & "/grey16.tif", 64, 48, 16, 1, grey)
+                   Dim f = Ui.OpenFolder(d)
+                   Dim before = CType(f.imCh1.GetImage16, UShort())
+                   My.Settings.AreaBrushColor = 2
+                   My.Settings.AreaBrushTransparency = 50
+                   UseTool(f, "area")
+                   Ui.CallMember(f, "imCh1_MouseDownEvent", f.imCh1, New _IImageBox2Events_MouseDownEvent(1, 0, 10, 10))
+                   Ui.CallMember(f, "imCh1_MouseMoveEvent", f.imCh1, New _IImageBox2Events_MouseMoveEvent(1, 0, 30, 10))
+                   Ui.Pump(200)
+                   Wait(f)
+                   ' Blue (255) at half transparency: 40000 / 2 + 255 * 128 in blue, 20000 in green and red.
+                   Dim shown = CType(f.imCh1.GetImage16, UShort())
+                   Assert.Equal(before.Skip(3 * (40 * 64 + 50)).Take(3), shown.Skip(3 * (40 * 64 + 50)).Take(3))
+                   Assert.Equal(New UShort() {52640, 20000, 20000}, shown.Skip(3 * (10 * 64 + 20)).Take(3))
                End Sub)
     End Sub
 
