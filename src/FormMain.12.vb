@@ -55,6 +55,7 @@ Partial Public Class FormMain
             imInfo.FileName = nodeFile
             imInfo.Name = e.Node.Text
             imInfo.ParentName = e.Node.Parent.Text
+            imInfo.DimensionTime = 0
             If CurType = CurTypeTag.ICS Then
               If ReadICS(icsInfo, nodeFile) Then
                 With icsInfo
@@ -84,6 +85,18 @@ Partial Public Class FormMain
                   imInfo.Dimension(2).Length = .Ys * .pScale(4) / 1000 / 1000
                   imInfo.Dimension(3).Length = .Zs * .pScale(5) / 1000 / 1000
                   imInfo.Dimension(4).Length = .Ts * .pScale(6)
+                  If .Ts > 1 Then
+                    imInfo.DimensionTime = 4
+                    ReDim imInfo.TimeStamp(.Ts)
+                    ReDim imInfo.RelativeTimeStampSeconds(.Ts)
+                    ReDim imInfo.RelativeTimeStampMinutes(.Ts)
+                    ReDim imInfo.RelativeTimeStampHours(.Ts)
+                    For z = 0 To .Ts - 1
+                      imInfo.RelativeTimeStampSeconds(z) = z * .pScale(6)
+                      imInfo.RelativeTimeStampMinutes(z) = z * .pScale(6) / 60
+                      imInfo.RelativeTimeStampHours(z) = z * .pScale(6) / 60 / 60
+                    Next z
+                  End If
 
                   imInfo.Dimension(1).Unit = "m"
                   imInfo.Dimension(2).Unit = "m"

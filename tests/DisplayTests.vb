@@ -193,21 +193,33 @@ Public Class DisplayTests
     End Sub
 
     <Fact>
-    Public Sub IcsShowsItsData()
+    Public Sub IcsShowsItsDataAndStepsInTime()
         Ui.Run(Sub()
                    Dim d = Ui.NewFolder()
+                   ' Four time points half an hour apart.
                    Dim header = {"layout" & vbTab & "order" & vbTab & "bits" & vbTab & "x" & vbTab & "y" & vbTab & "z" & vbTab & "t",
-                                 "layout" & vbTab & "sizes" & vbTab & "16" & vbTab & "4" & vbTab & "2" & vbTab & "1" & vbTab & "1",
+                                 "layout" & vbTab & "sizes" & vbTab & "16" & vbTab & "4" & vbTab & "2" & vbTab & "1" & vbTab & "4",
+                                 "parameter" & vbTab & "scale" & vbTab & "1" & vbTab & "1" & vbTab & "1" & vbTab & "1" & vbTab & "1800",
                                  "sensor" & vbTab & "s_params" & vbTab & "Channels" & vbTab & "1",
                                  "sensor" & vbTab & "s_params" & vbTab & "LambdaEm" & vbTab & "520" & vbTab & "0" & vbTab & "0" & vbTab & "0" & vbTab & "0" & vbTab & "0"}
                    IO.File.WriteAllText(d & "/cells.ics", vbTab & vbLf & String.Join(vbLf, header) & vbLf)
-                   Dim v = Enumerable.Range(0, 8).Select(Function(i) CUShort(100 + i * 3000)).ToArray()
-                   IO.File.WriteAllBytes(d & "/cells.ids", Bytes16(v))
+                   Dim v = Function(t As Integer) Enumerable.Range(0, 8).Select(Function(i) CUShort(100 + i * 3000 + t * 500)).ToArray()
+                   IO.File.WriteAllBytes(d & "/cells.ids", Enumerable.Range(0, 4).SelectMany(Function(t) Bytes16(v(t))).ToArray())
+                   WriteTiff(d & "/still.tif", 4, 2, 8, 1, Ramp(8, 3, 30))
                    Dim f = OpenFolder(d)
                    Assert.Equal(CurTypeTag.ICS, CurType)
                    Assert.Equal("Green", LUT(1))
                    ' 16-bit ICS data spans 0 to 32767, so the shown values are doubled.
-                   AssertShown(f, v.Select(Function(x) CInt(x)).ToArray(), imS16Channel1, im16Channel1, 65535 / 32767)
+                   AssertShown(f, v(0).Select(Function(x) CInt(x)).ToArray(), imS16Channel1, im16Channel1, 65535 / 32767)
+                   Assert.True(f.TrackBarTime.Visible)
+                   Assert.Equal(3, f.TrackBarTime.Maximum)
+                   Ui.CallMember(f, "ProcessCmdKey", New Message(), Keys.Right)
+                   Wait(f)
+                   AssertShown(f, v(1).Select(Function(x) CInt(x)).ToArray(), imS16Channel1, im16Channel1, 65535 / 32767)
+                   Assert.Equal({"Nr: 001", "0.50"}, {f.ToolStripStatusLabelNumber.Text, CStr(f.LabelInfo.Tag)})
+                   ' A single image selected after the series has no time bar.
+                   SelectImage(f, "still")
+                   Assert.False(f.TrackBarTime.Visible)
                End Sub)
     End Sub
 
