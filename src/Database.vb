@@ -53,6 +53,7 @@ Module Database
                 ' connection is closed first.
                 CloseAccessDatabase()
                 oC.Create("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & sDatabase)
+                oC.ActiveConnection.Close()
                 CreateAccessDatabase = True
                 ToolsDatabase = sDatabase
                 cn.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & ToolsDatabase
@@ -153,6 +154,7 @@ Module Database
         oDR = oleDBCmd.ExecuteReader()
         oDR.Read()
         CountArea = oDR.GetInt32(0)
+        oDR.Close()
     End Function
 
     'Remove area measure for frame	
@@ -231,19 +233,20 @@ Module Database
 
         ' OleDb placeholders are positional and the parameter names are ignored. The parameters
         ' must be added in ? order: sType first, then sValue.
-        Dim oleDBCmd As New OleDbCommand("Insert Into Measure (Nr,sType,sColor,sLineWidth,sTextSize,X1,Y1,X2,Y2,sValue) Values(" & nr & ",?," & sColor & "," & sLineWidth & "," & sTextSize & "," & X1 & "," & Y1 & "," & X2 & "," & Y2 & ",?)", cn)
+        Dim oleDBCmd As New OleDbCommand("Insert Into Measure (Nr,sType,sColor,sLineWidth,sTextSize,X1,Y1,X2,Y2,sValue) Values(" & nr & ",?," & sColor & "," & sLineWidth & "," & sTextSize & "," & _X1 & "," & _Y1 & "," & _X2 & "," & _Y2 & ",?)", cn)
         oleDBCmd.Parameters.AddWithValue("@sType", If(sType, ""))
         oleDBCmd.Parameters.AddWithValue("@sValue", If(sValue, ""))
         oleDBCmd.ExecuteNonQuery()
         oleDBCmd.Parameters.Clear()
         'Find the id to return
-        oleDBCmd.CommandText = "Select id from Measure where Nr=" & nr & " And X1=" & X1 & " And Y1=" & Y1 & " And X2=" & X2 & " And Y2=" & Y2
+        oleDBCmd.CommandText = "Select id from Measure where Nr=" & nr & " And X1=" & _X1 & " And Y1=" & _Y1 & " And X2=" & _X2 & " And Y2=" & _Y2
         Dim oDR As OleDbDataReader = oleDBCmd.ExecuteReader
         If oDR.Read Then
             InsertM = oDR("id")
         Else
             InsertM = -1
         End If
+        oDR.Close()
     End Function
 
     'Get ml list
@@ -309,7 +312,8 @@ Module Database
     End Sub
 
     Public Sub RemoveMFrameClass(ByVal nr As Integer, ByVal sType As Integer)
-        Dim oleDBCmd = New OleDbCommand("Delete From Measure where Nr=" & nr & " And sType=" & sType, cn)
+        Dim oleDBCmd = New OleDbCommand("Delete From Measure where Nr=" & nr & " And sType=?", cn)
+        oleDBCmd.Parameters.AddWithValue("@sType", CStr(sType))
         oleDBCmd.ExecuteNonQuery()
     End Sub
 
@@ -626,6 +630,7 @@ Module Database
             oDR = oleDBCmd.ExecuteReader()
             oDR.Read()
             GetSettingNumber = oDR("sValue")
+            oDR.Close()
         End If
         oleDBCmd = Nothing
     End Function
@@ -655,6 +660,7 @@ Module Database
             oDR = oleDBCmd.ExecuteReader()
             oDR.Read()
             GetSettingText = oDR("sValue")
+            oDR.Close()
         End If
         oleDBCmd = Nothing
     End Function

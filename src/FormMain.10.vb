@@ -123,7 +123,7 @@ Partial Public Class FormMain
                 End If
 
                 imCh2.RedrawEnabled = False
-                If imInfo.Channel(1).Resolution = 8 Then
+                If imInfo.Channel(2).Resolution = 8 Then
                     imCh2.LoadImage16(imBGR2, CropX, CropY, False)
                 Else
                     imCh2.LoadImage16(im16BGR2, CropX, CropY, False)
@@ -175,7 +175,7 @@ Partial Public Class FormMain
                 End If
 
                 imCh3.RedrawEnabled = False
-                If imInfo.Channel(1).Resolution = 8 Then
+                If imInfo.Channel(3).Resolution = 8 Then
                     imCh3.LoadImage16(imBGR3, CropX, CropY, False)
                 Else
                     imCh3.LoadImage16(im16BGR3, CropX, CropY, False)
@@ -227,7 +227,7 @@ Partial Public Class FormMain
                 End If
 
                 imCh4.RedrawEnabled = False
-                If imInfo.Channel(1).Resolution = 8 Then
+                If imInfo.Channel(4).Resolution = 8 Then
                     imCh4.LoadImage16(imBGR4, CropX, CropY, False)
                 Else
                     imCh4.LoadImage16(im16BGR4, CropX, CropY, False)
@@ -281,7 +281,7 @@ Partial Public Class FormMain
 
 
                 imCh5.RedrawEnabled = False
-                If imInfo.Channel(1).Resolution = 8 Then
+                If imInfo.Channel(5).Resolution = 8 Then
                     imCh5.LoadImage16(imBGR5, CropX, CropY, False)
                 Else
                     imCh5.LoadImage16(im16BGR5, CropX, CropY, False)
@@ -334,7 +334,7 @@ Partial Public Class FormMain
                 End If
 
                 imCh6.RedrawEnabled = False
-                If imInfo.Channel(1).Resolution = 8 Then
+                If imInfo.Channel(6).Resolution = 8 Then
                     imCh6.LoadImage16(imBGR6, CropX, CropY, False)
                 Else
                     imCh6.LoadImage16(im16BGR6, CropX, CropY, False)

@@ -182,7 +182,11 @@ Partial Public Class FormMain
     Private Sub TrackBarGammaCh1_MouseClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TrackBarGammaCh1.MouseClick
 
         ' A right click resets gamma to 100, which is shown as 1.
-        If e.Button = System.Windows.Forms.MouseButtons.Right Then TrackBarGammaCh1.Value = 100
+        If e.Button = System.Windows.Forms.MouseButtons.Right Then
+            TrackBarGammaCh1.Value = 100
+            ' Setting Value raises no Scroll, so the scroll handler shows the reset.
+            TrackBarGammaCh1_Scroll(sender, e)
+        End If
 
     End Sub
 
@@ -197,7 +201,10 @@ Partial Public Class FormMain
 
     Private Sub TrackBarGammaCh2_MouseClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TrackBarGammaCh2.MouseClick
 
-        If e.Button = System.Windows.Forms.MouseButtons.Right Then TrackBarGammaCh2.Value = 100
+        If e.Button = System.Windows.Forms.MouseButtons.Right Then
+            TrackBarGammaCh2.Value = 100
+            TrackBarGammaCh2_Scroll(sender, e)
+        End If
 
     End Sub
 
@@ -210,7 +217,10 @@ Partial Public Class FormMain
 
     Private Sub TrackBarGammaCh3_MouseClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TrackBarGammaCh3.MouseClick
 
-        If e.Button = System.Windows.Forms.MouseButtons.Right Then TrackBarGammaCh3.Value = 100
+        If e.Button = System.Windows.Forms.MouseButtons.Right Then
+            TrackBarGammaCh3.Value = 100
+            TrackBarGammaCh3_Scroll(sender, e)
+        End If
 
     End Sub
 
@@ -223,7 +233,10 @@ Partial Public Class FormMain
 
     Private Sub TrackBarGammaCh4_MouseClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TrackBarGammaCh4.MouseClick
 
-        If e.Button = System.Windows.Forms.MouseButtons.Right Then TrackBarGammaCh4.Value = 100
+        If e.Button = System.Windows.Forms.MouseButtons.Right Then
+            TrackBarGammaCh4.Value = 100
+            TrackBarGammaCh4_Scroll(sender, e)
+        End If
 
     End Sub
 
@@ -236,7 +249,10 @@ Partial Public Class FormMain
 
     Private Sub TrackBarGammaCh5_MouseClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TrackBarGammaCh5.MouseClick
 
-        If e.Button = System.Windows.Forms.MouseButtons.Right Then TrackBarGammaCh5.Value = 100
+        If e.Button = System.Windows.Forms.MouseButtons.Right Then
+            TrackBarGammaCh5.Value = 100
+            TrackBarGammaCh5_Scroll(sender, e)
+        End If
 
     End Sub
 
@@ -249,7 +265,10 @@ Partial Public Class FormMain
 
     Private Sub TrackBarGammaCh6_MouseClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TrackBarGammaCh6.MouseClick
 
-        If e.Button = System.Windows.Forms.MouseButtons.Right Then TrackBarGammaCh6.Value = 100
+        If e.Button = System.Windows.Forms.MouseButtons.Right Then
+            TrackBarGammaCh6.Value = 100
+            TrackBarGammaCh6_Scroll(sender, e)
+        End If
 
     End Sub
 
@@ -262,8 +281,11 @@ Partial Public Class FormMain
 
     Private Sub TrackBarZoom_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TrackBarZoom.MouseDown
 
-        ' A right click sets zoom back to 100.
-        If e.Button = Windows.Forms.MouseButtons.Right Then TrackBarZoom.Value = 100
+        ' A right click sets zoom back to 100 and shows it, as a scroll does.
+        If e.Button = Windows.Forms.MouseButtons.Right Then
+            TrackBarZoom.Value = 100
+            TrackBarZoom_Scroll(sender, e)
+        End If
 
     End Sub
 

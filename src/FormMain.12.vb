@@ -34,8 +34,8 @@ Partial Public Class FormMain
     Select Case CurType
       Case CurTypeTag.TIFF, CurTypeTag.JPEG, CurTypeTag.ICS, CurTypeTag.ImageFiles
         Dim nodeFile As String = CStr(e.Node.Tag)
-        If File.Exists(nodeFile) Then
-          If Len(nodeFile) > 0 Then
+        If Len(nodeFile) > 0 Then
+          If File.Exists(nodeFile) Then
             Select Case Path.GetExtension(nodeFile)
               Case ".tif"
                 CurType = CurTypeTag.TIFF
@@ -101,8 +101,7 @@ Partial Public Class FormMain
                   imInfo.Dimension(1).Unit = "m"
                   imInfo.Dimension(2).Unit = "m"
                   imInfo.Dimension(3).Unit = "m"
-                  imInfo.Dimension(4).Unit = "m"
-                  imInfo.Dimension(5).Unit = "s"
+                  imInfo.Dimension(4).Unit = "s"
 
                   For i = 1 To .Channels
                     imInfo.Channel(i).ChannelTag = 0
@@ -238,7 +237,9 @@ Partial Public Class FormMain
               End If
               imInfo.Memory.File = nodeFile
               imInfo.Memory.Size = CLng(imWidth * imHeight * zStack * imInfo.Channel(1).Resolution / 8 * imInfo.Channels)
-              bValid = True
+              ' A file that GetImageInfo could not read is reported and not shown.
+              bValid = IsNothing(ErrorString)
+              If Not bValid Then MsgBox("Error reading image: " & ErrorString)
             End If
           Else
             MsgBox("Error reading image")

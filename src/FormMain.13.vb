@@ -220,7 +220,11 @@ L0:
             End If
          End If
          ToolStripStatusLabelStatus.Text = "Current Encoded Frame: " & i2
-      Loop Until (proc.HasExited And errLine = Nothing) Or errLine = ""
+      ' ReadLine gives Nothing only once the encoder has closed its error stream; an empty line is
+      ' read on.
+      Loop Until errLine Is Nothing
+      proc.WaitForExit()
+      proc.Close()
       AddToMovieLog("Ready")
       ToolStripStatusLabelStatus.Text = "The Movie Export Process has Completed"
    End Sub
@@ -399,10 +403,11 @@ L0:
                ML("resolution = " & imInfo.Channel(1).Resolution & ";")
                ' Length is divided by 1,000,000, e.g. 500000 becomes 0.5. sizet is passed
                ' unscaled.
-               ML("sizex = " & imInfo.Dimension(1).Length / 1000 / 1000 & ";")
-               ML("sizey = " & imInfo.Dimension(2).Length / 1000 / 1000 & ";")
-               ML("sizez = " & imInfo.Dimension(imInfo.DimensionZ).Length / 1000 / 1000 & ";")
-               ML("sizet = " & imInfo.Dimension(imInfo.DimensionTime).Length & ";")
+               ' Str writes a point as the decimal separator whatever the locale, as MATLAB reads it.
+               ML("sizex = " & Str(imInfo.Dimension(1).Length / 1000 / 1000) & ";")
+               ML("sizey = " & Str(imInfo.Dimension(2).Length / 1000 / 1000) & ";")
+               ML("sizez = " & Str(imInfo.Dimension(imInfo.DimensionZ).Length / 1000 / 1000) & ";")
+               ML("sizet = " & Str(imInfo.Dimension(imInfo.DimensionTime).Length) & ";")
                'Add used scalars
                Dim ctr As Integer
                ' Index 0 is skipped. Each Tag becomes a MATLAB variable name. Numeric text is

@@ -146,6 +146,7 @@ Partial Public Class FormMain
                 End If
                 pn.Dispose()
             Next
+            g.Dispose()
             im.ReleaseImageDC(CType(mDC, Integer))
         End If
     End Sub

@@ -316,9 +316,9 @@ Partial Public Class FormMain
         If MsgBox("Do you want to remove the area measurement from all frames?", MsgBoxStyle.YesNo) = vbYes Then
             imXS.Unload()
             ' Every .tif in this image's area folder is deleted before the database rows are
-            ' removed. Kill raises an error when the pattern matches no file; the per-frame
-            ' removal checks File.Exists first.
-            Kill(ch1Str)
+            ' removed. Kill raises an error when the pattern matches no file, so it runs only when
+            ' Dir finds one, as the per-frame removal checks File.Exists first.
+            If Dir(ch1Str) <> "" Then Kill(ch1Str)
             Database.RemoveAreaAll()
             Redraw(True, True)
         End If

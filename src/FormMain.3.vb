@@ -253,7 +253,9 @@ Partial Public Class FormMain
             Dim mDC As Long = imX.GetImageDC
             Dim g As Graphics = Graphics.FromHdc(CType(mDC, IntPtr))
             g.DrawEllipse(pn, rect)
-            ' Each device context is released right after drawing on it.
+            ' Each device context is released right after drawing on it, and its Graphics
+            ' disposed first.
+            g.Dispose()
             imX.ReleaseImageDC(CType(mDC, Integer))
         Else
             Dim cb() As CheckBox = {CheckBoxChannel1, CheckBoxChannel2, CheckBoxChannel3, CheckBoxChannel4, CheckBoxChannel5, CheckBoxChannel6}
@@ -263,6 +265,7 @@ Partial Public Class FormMain
                     Dim mDC = im(i).GetImageDC
                     Dim g As Graphics = Graphics.FromHdc(CType(mDC, IntPtr))
                     g.DrawEllipse(pn, rect)
+                    g.Dispose()
                     im(i).ReleaseImageDC(CType(mDC, Integer))
                 End If
             Next
@@ -277,6 +280,7 @@ Partial Public Class FormMain
             Dim mDC As Long = imX.GetImageDC
             Dim g As Graphics = Graphics.FromHdc(CType(mDC, IntPtr))
             g.DrawRectangle(pn, rect)
+            g.Dispose()
             imX.ReleaseImageDC(CType(mDC, Integer))
         Else
             Dim cb() As CheckBox = {CheckBoxChannel1, CheckBoxChannel2, CheckBoxChannel3, CheckBoxChannel4, CheckBoxChannel5, CheckBoxChannel6}
@@ -286,6 +290,7 @@ Partial Public Class FormMain
                     Dim mDC = im(i).GetImageDC
                     Dim g As Graphics = Graphics.FromHdc(CType(mDC, IntPtr))
                     g.DrawRectangle(pn, rect)
+                    g.Dispose()
                     im(i).ReleaseImageDC(CType(mDC, Integer))
                 End If
             Next
@@ -302,6 +307,7 @@ Partial Public Class FormMain
             Dim mDC As Long = imX.GetImageDC
             Dim g As Graphics = Graphics.FromHdc(CType(mDC, IntPtr))
             g.DrawLine(pn, p1, p2)
+            g.Dispose()
             imX.ReleaseImageDC(CType(mDC, Integer))
         Else
             Dim cb() As CheckBox = {CheckBoxChannel1, CheckBoxChannel2, CheckBoxChannel3, CheckBoxChannel4, CheckBoxChannel5, CheckBoxChannel6}
@@ -311,6 +317,7 @@ Partial Public Class FormMain
                     Dim mDC = im(i).GetImageDC
                     Dim g As Graphics = Graphics.FromHdc(CType(mDC, IntPtr))
                     g.DrawLine(pn, p1, p2)
+                    g.Dispose()
                     im(i).ReleaseImageDC(CType(mDC, Integer))
                 End If
             Next
@@ -343,6 +350,7 @@ Partial Public Class FormMain
             Dim mDC As Long = imX.GetImageDC
             Dim g As Graphics = Graphics.FromHdc(CType(mDC, IntPtr))
             g.FillEllipse(brush, rect)
+            g.Dispose()
             imX.ReleaseImageDC(CType(mDC, Integer))
         Else
             Dim cb() As CheckBox = {CheckBoxChannel1, CheckBoxChannel2, CheckBoxChannel3, CheckBoxChannel4, CheckBoxChannel5, CheckBoxChannel6}
@@ -352,6 +360,7 @@ Partial Public Class FormMain
                     Dim mDC = im(i).GetImageDC
                     Dim g As Graphics = Graphics.FromHdc(CType(mDC, IntPtr))
                     g.FillEllipse(brush, rect)
+                    g.Dispose()
                     im(i).ReleaseImageDC(CType(mDC, Integer))
                 End If
             Next
@@ -382,6 +391,7 @@ Partial Public Class FormMain
         Dim mDC As Long = imXS.GetImageDC
         Dim g As Graphics = Graphics.FromHdc(CType(mDC, IntPtr))
         g.FillEllipse(brush, rect)
+        g.Dispose()
         imXS.ReleaseImageDC(CType(mDC, Integer))
         brush.Dispose()
     End Sub
@@ -391,7 +401,9 @@ Partial Public Class FormMain
         If CheckBoxOverlay.Checked Then
             Dim mDC As Long = imX.GetImageDC
             ' CurClass must be 1 to 4 to select one of the class pens.
-            Graphics.FromHdc(CType(mDC, IntPtr)).DrawEllipse(cPens(CurClass - 1), New Rectangle(CInt(x - My.Settings.CountCircleRadius), CInt(y - My.Settings.CountCircleRadius), 2 * My.Settings.CountCircleRadius, 2 * My.Settings.CountCircleRadius))
+            Using g As Graphics = Graphics.FromHdc(CType(mDC, IntPtr))
+                g.DrawEllipse(cPens(CurClass - 1), New Rectangle(CInt(x - My.Settings.CountCircleRadius), CInt(y - My.Settings.CountCircleRadius), 2 * My.Settings.CountCircleRadius, 2 * My.Settings.CountCircleRadius))
+            End Using
             imX.ReleaseImageDC(CType(mDC, Integer))
         Else
             Dim cb() As CheckBox = {CheckBoxChannel1, CheckBoxChannel2, CheckBoxChannel3, CheckBoxChannel4, CheckBoxChannel5, CheckBoxChannel6}
@@ -399,7 +411,9 @@ Partial Public Class FormMain
             For i As Long = 0 To imInfo.Channels - 1
                 If cb(i).Checked Then
                     Dim mDC = im(i).GetImageDC
-                    Graphics.FromHdc(CType(mDC, IntPtr)).DrawEllipse(cPens(CurClass - 1), New Rectangle(CInt(x - My.Settings.CountCircleRadius), CInt(y - My.Settings.CountCircleRadius), 2 * My.Settings.CountCircleRadius, 2 * My.Settings.CountCircleRadius))
+                    Using g As Graphics = Graphics.FromHdc(CType(mDC, IntPtr))
+                        g.DrawEllipse(cPens(CurClass - 1), New Rectangle(CInt(x - My.Settings.CountCircleRadius), CInt(y - My.Settings.CountCircleRadius), 2 * My.Settings.CountCircleRadius, 2 * My.Settings.CountCircleRadius))
+                    End Using
                     im(i).ReleaseImageDC(CType(mDC, Integer))
                 End If
             Next
@@ -463,6 +477,7 @@ Partial Public Class FormMain
             End If
 
             ' One device context serves all classes and is released only after both passes.
+            g.Dispose()
             im.ReleaseImageDC(CType(mDC, Integer))
         End If
     End Sub

@@ -171,9 +171,11 @@ Partial Public Class FormMain
                 Order By entry.Value Descending
                 Select entry
 
-            ComboBoxPlugins.DataSource = New BindingSource(e, Nothing)
+            ' The members are set before the data source, whose setting already selects entry 0,
+            ' so that SelectedValue is the file path from the first selection on.
             ComboBoxPlugins.DisplayMember = "Key" ' String
             ComboBoxPlugins.ValueMember = "Value" ' Object
+            ComboBoxPlugins.DataSource = New BindingSource(e, Nothing)
             ' Going through -1 makes SelectedIndexChanged fire for entry 0 even if 0 was already
             ' selected, so the first plug-in's inputs are always built.
             ComboBoxPlugins.SelectedIndex = -1
@@ -187,7 +189,7 @@ Partial Public Class FormMain
         If ComboBoxPlugins.SelectedIndex <> -1 Then
             ' SelectedValue is the plug-in file path, set by ValueMember.
             Dim p As New IniFile(ComboBoxPlugins.SelectedValue)
-            LabelPluginTitle.Text = p.GetString("info", "info", "")
+            LabelPluginTitle.Text = p.GetString("info", "title", "")
 
             ' Remove controls
             For i = 0 To m_Labels.Length - 1
@@ -269,11 +271,10 @@ Partial Public Class FormMain
                         With m_ComboBoxes(tBoxIndex)
                             .Name = "m_ComboBox" & tBoxIndex
                             .DropDownStyle = ComboBoxStyle.DropDownList
-                            ' Range entries are split on commas without trimming, so the value
-                            ' below only selects an entry that matches it exactly, spaces
-                            ' included. With DropDownList, a value not in the list leaves nothing
+                            ' Range entries are split on commas and trimmed, as the value below
+                            ' is. With DropDownList, a value not in the list leaves nothing
                             ' selected.
-                            .Items.AddRange(Split(p.GetString("input", "range" & id, ""), ","))
+                            .Items.AddRange(Split(p.GetString("input", "range" & id, ""), ",").Select(Function(r) Trim(r)).ToArray())
                             .Text = Trim(p.GetString("input", "value" & id, ""))
                             .SetBounds(90, LabelPluginTitle.Top + 26 + 26 * iEntry, 100, 20)
                             .Tag = p.GetString("input", "varname" & id, "")
@@ -283,9 +284,9 @@ Partial Public Class FormMain
 
                     Case Else
 
-                        ' An unknown or empty type still gets a label but no input. It resets
-                        ' iEntry, so the next field is placed back on the first row.
-                        iEntry = 1
+                        ' An unknown or empty type still gets a label but no input. Its row is
+                        ' kept, so the next field goes on the row below.
+                        iEntry += 1
                 End Select
 
                 id += 1

@@ -72,6 +72,7 @@ Partial Public Class FormMain
                         For i = 1 To 6
                             If vbChecked(i - 1).Checked Then
                                 If RadioButtonProjMax.Checked Then DoLoadImageICSProjectionMax(i, imInfo.Channel(i).Resolution, xsize, YSize, CurPos, numZ)
+                                If RadioButtonProjVar.Checked Then DoLoadImageICSProjectionVar(i, imInfo.Channel(i).Resolution, xsize, YSize, CurPos, numZ)
                             End If
                         Next
                     Else
@@ -245,8 +246,10 @@ Partial Public Class FormMain
 
         ' Drawing through CreateGraphics is not retained, so the preview disappears whenever the
         ' picture box repaints.
-        PictureBoxBrush.CreateGraphics().Clear(SystemColors.AppWorkspace)
-        PictureBoxBrush.CreateGraphics.FillEllipse(MyBrush, rct)
+        Using g As Graphics = PictureBoxBrush.CreateGraphics()
+            g.Clear(SystemColors.AppWorkspace)
+            g.FillEllipse(MyBrush, rct)
+        End Using
         MyBrush.Dispose()
 
     End Sub
@@ -278,9 +281,8 @@ Partial Public Class FormMain
 
             fileExt = Path.GetExtension(OpenFileDialog1.FileName)
 
-            ' The extension comparison is case-sensitive; only lower-case ".xlef" and ".lif" are
-            ' accepted.
-            Select Case fileExt
+            ' The extension is compared in lower case, so ".LIF" is accepted as ".lif".
+            Select Case LCase(fileExt)
                 Case ".xlef"
                     Dim File As New TreeNode(Path.GetFileName(OpenFileDialog1.FileName))
                     TreeView1.Nodes.Add(File)
@@ -324,6 +326,7 @@ Partial Public Class FormMain
         Catch Ex As Exception
             TreeView1.Nodes.Clear()
             CurType = CurTypeTag.None
+            MsgBox("Error opening " & OpenFileDialog1.FileName & ": " & Ex.Message)
         End Try
 
     End Sub

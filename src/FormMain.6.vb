@@ -28,8 +28,8 @@ Partial Public Class FormMain
             ' Reference paths are URL-encoded, and UrlDecode also turns '+' into a space.
             Dim xmlName As String = WebUtility.UrlDecode((Child.Attributes.GetNamedItem("File").Value))
             Dim xmlNName As String = Path.GetFileNameWithoutExtension(xmlName.ToString())
-            ' Names are matched case-sensitively here, while TreeAddLIF lowercases them first.
-            If xmlNName <> "iomanagerconfiguation" And InStr(xmlNName, "environmentalgraph") = 0 Then
+            ' Names are lowercased before they are matched, as in TreeAddLIF.
+            If LCase(xmlNName) <> "iomanagerconfiguation" And InStr(LCase(xmlNName), "environmentalgraph") = 0 Then
                 ' i only advances when a node is added, so Nodes(i) is the node just added.
                 tvNode.Nodes.Add(New TreeNode(xmlNName))
                 If Path.GetExtension(xmlName.ToString()) = ".xlcf" Then
@@ -45,7 +45,7 @@ Partial Public Class FormMain
                     For Each Child2 As XmlNode In xmlElement2
                         Dim xmlName2 As String = WebUtility.UrlDecode((Child2.Attributes.GetNamedItem("File").Value))
                         Dim xmlNName2 As String = Path.GetFileNameWithoutExtension(xmlName2.ToString())
-                        If xmlNName2 <> "iomanagerconfiguation" And InStr(xmlNName2, "environmentalgraph") = 0 Then
+                        If LCase(xmlNName2) <> "iomanagerconfiguation" And InStr(LCase(xmlNName2), "environmentalgraph") = 0 Then
                             tvNode.Nodes(i).Nodes.Add(New TreeNode(xmlNName2))
                             If Path.GetExtension(xmlName2.ToString()) = ".xlcf" Then
                                 tvNode.Nodes(i).Nodes(j).ImageKey = "images"
@@ -62,7 +62,7 @@ Partial Public Class FormMain
                                 For Each Child3 As XmlNode In xmlElement3
                                     Dim xmlName3 As String = WebUtility.UrlDecode((Child3.Attributes.GetNamedItem("File").Value))
                                     Dim xmlNName3 As String = Path.GetFileNameWithoutExtension(xmlName3.ToString())
-                                    If xmlNName3 <> "iomanagerconfiguation" And InStr(xmlNName3, "environmentalgraph") = 0 Then
+                                    If LCase(xmlNName3) <> "iomanagerconfiguation" And InStr(LCase(xmlNName3), "environmentalgraph") = 0 Then
                                         tvNode.Nodes(i).Nodes(j).Nodes.Add(New TreeNode(xmlNName3))
                                         ' Nested metadata sits under folders named after the
                                         ' parent node texts, so each node's text must stay equal
@@ -109,179 +109,18 @@ Partial Public Class FormMain
 
         ' Encoding.Unicode makes ReadChars consume UTF-16 code units, which is how the XML header
         ' and the block IDs are stored.
-        Dim Bin As New BinaryReader(File.Open(sFile, FileMode.Open, FileAccess.Read), System.Text.Encoding.Unicode)
+        ' Using closes the file however the reading ends: an early Exit Sub or an exception.
+        Using Bin As New BinaryReader(File.Open(sFile, FileMode.Open, FileAccess.Read), System.Text.Encoding.Unicode)
 
-        ' Every header and every block starts with the Int32 112, a size and then the byte 42. Any
-        ' other value stops reading.
-        Dim TestByte As Integer = Bin.ReadInt32
-        If TestByte <> 112 Then
-            MsgBox("Error in LIF File")
-            Exit Sub
-        End If
-
-        Dim TestSize As Integer = Bin.ReadInt32
-
-        TestByte = Bin.ReadByte
-        If TestByte <> 42 Then
-            MsgBox("Error in LIF File")
-            Exit Sub
-        End If
-
-        Dim StringLength As Integer = Bin.ReadInt32
-        ' Each character takes two bytes in this UTF-16 reader, so the count may be at most half
-        ' the bytes left. With 1000 bytes remaining, at most 500 characters are accepted.
-        If StringLength < 0 OrElse StringLength > (Bin.BaseStream.Length - Bin.BaseStream.Position) \ 2 Then
-            MsgBox("Error in LIF File")
-            Exit Sub
-        End If
-
-        Dim XMLData As String = New String(Bin.ReadChars(StringLength))
-
-        Dim xmlDocument As XmlDocument
-        xmlDocument = New XmlDocument()
-        xmlDocument.LoadXml(XMLData)
-
-        ' CInt throws if the Version attribute is missing or not numeric.
-        Dim LifVersion As Integer = CInt(xmlDocument.SelectSingleNode("/LMSDataContainerHeader").Attributes.GetNamedItem("Version").Value)
-        'draw Tree on Form
-        Dim xmlElement As XmlNodeList = xmlDocument.SelectNodes("/LMSDataContainerHeader/Element/Children/Element")
-        ' This starts at 1 and grows by one for every folder or image entry. The total must equal
-        ' the number of memory blocks after the XML, because the loop below reads exactly that
-        ' many.
-        Dim IDCount As Integer = 1
-        Dim i As Integer = 0
-
-        For Each Child As XmlNode In xmlElement
-
-            Dim xmlName As String = (Child.Attributes.GetNamedItem("Name").Value)
-            If LCase(xmlName) <> "iomanagerconfiguation" And InStr(LCase(xmlName), "environmentalgraph") = 0 Then
-
-                tvNode.Nodes.Add(New TreeNode(xmlName))
-
-                Dim xmlElement2 As XmlNodeList = Child.SelectNodes("Children/Element")
-                ' A nonzero count counts as True, so entries with children become folders and
-                ' entries without become images.
-                If xmlElement2.Count Then
-                    IDCount += 1
-
-                    tvNode.Nodes(i).ImageKey = "images"
-                    tvNode.Nodes(i).SelectedImageKey = "images"
-
-                    Dim j As Integer = 0
-                    For Each Child2 As XmlNode In xmlElement2
-                        Dim xmlName2 As String = (Child2.Attributes.GetNamedItem("Name").Value)
-                        tvNode.Nodes(i).Nodes.Add(New TreeNode(xmlName2))
-
-                        Dim xmlElement3 As XmlNodeList = Child2.SelectNodes("Children/Element")
-                        If xmlElement3.Count Then
-                            IDCount += 1
-
-                            tvNode.Nodes(i).Nodes(j).ImageKey = "images"
-                            tvNode.Nodes(i).Nodes(j).SelectedImageKey = "images"
-
-                            Dim k As Integer = 0
-                            For Each Child3 As XmlNode In xmlElement3
-                                Dim xmlName3 As String = (Child3.Attributes.GetNamedItem("Name").Value)
-                                tvNode.Nodes(i).Nodes(j).Nodes.Add(New TreeNode(xmlName3))
-
-                                Dim xmlElement4 As XmlNodeList = Child3.SelectNodes("Children/Element")
-                                If xmlElement4.Count Then
-                                    IDCount += 1
-
-                                    tvNode.Nodes(i).Nodes(j).Nodes(k).ImageKey = "images"
-                                    tvNode.Nodes(i).Nodes(j).Nodes(k).SelectedImageKey = "images"
-
-
-                                    Dim l As Integer = 0
-                                    For Each Child4 As XmlNode In xmlElement4
-                                        Dim xmlName4 As String = (Child4.Attributes.GetNamedItem("Name").Value)
-                                        If LCase(xmlName4) <> "iomanagerconfiguation" And InStr(LCase(xmlName4), "environmentalgraph") = 0 Then
-                                            tvNode.Nodes(i).Nodes(j).Nodes(k).Nodes.Add(New TreeNode(xmlName4))
-                                            tvNode.Nodes(i).Nodes(j).Nodes(k).Nodes(l).Tag = Child4.InnerXml
-                                            tvNode.Nodes(i).Nodes(j).Nodes(k).Nodes(l).ImageKey = "image"
-                                            tvNode.Nodes(i).Nodes(j).Nodes(k).Nodes(l).SelectedImageKey = "film"
-                                            ' Name marks the node kind. LIF images get "2|" plus
-                                            ' the source path and keep the element's XML in Tag,
-                                            ' while XLEF images get "1" and a metadata file path.
-                                            tvNode.Nodes(i).Nodes(j).Nodes(k).Nodes(l).Name = 2 & "|" & sFile
-                                            IDCount += 1
-                                            l = l + 1
-                                        End If
-                                    Next
-                                    k = k + 1
-                                Else
-                                    If LCase(xmlName3) <> "iomanagerconfiguation" And InStr(LCase(xmlName3), "environmentalgraph") = 0 Then
-                                        tvNode.Nodes(i).Nodes(j).Nodes(k).Tag = Child3.InnerXml
-                                        tvNode.Nodes(i).Nodes(j).Nodes(k).ImageKey = "image"
-                                        tvNode.Nodes(i).Nodes(j).Nodes(k).SelectedImageKey = "film"
-                                        tvNode.Nodes(i).Nodes(j).Nodes(k).Name = 2 & "|" & sFile
-                                        IDCount += 1
-                                        k = k + 1
-                                    End If
-                                End If
-                            Next
-                            j = j + 1
-                        Else
-                            If LCase(xmlName2) <> "iomanagerconfiguation" And InStr(LCase(xmlName2), "environmentalgraph") = 0 Then
-                                tvNode.Nodes(i).Nodes(j).Tag = Child2.InnerXml
-
-                                tvNode.Nodes(i).Nodes(j).ImageKey = "image"
-                                tvNode.Nodes(i).Nodes(j).SelectedImageKey = "film"
-                                tvNode.Nodes(i).Nodes(j).Name = 2 & "|" & sFile
-                                IDCount += 1
-                                j = j + 1
-                            End If
-                        End If
-
-                    Next
-                Else
-                    tvNode.Nodes(i).Tag = Child.InnerXml
-
-                    tvNode.Nodes(i).ImageKey = "image"
-                    tvNode.Nodes(i).SelectedImageKey = "film"
-                    tvNode.Nodes(i).Name = 2 & "|" & sFile
-                    IDCount += 1
-                End If
-                i = i + 1
-            End If
-        Next
-
-        'write  ID + file position
-        If LIFilesCount < 0 OrElse LIFilesCount > mBlockLIF.GetUpperBound(0) OrElse
-           LIFilesCount > mBlockID.GetUpperBound(0) OrElse LIFilesCount > mBlockSize.GetUpperBound(0) OrElse
-           IDCount > mBlockID.GetUpperBound(1) OrElse IDCount > mBlockSize.GetUpperBound(1) Then
-            MsgBox("Error in LIF File")
-            Exit Sub
-        End If
-        ' This row is keyed by file path, and GetLIFFilePos finds it again by that path.
-        mBlockLIF(LIFilesCount) = sFile
-
-        Dim ItemLength As Long
-        Dim ItemID As String
-        ' Column 0 of each file's row is never written here, so IDs and offsets sit in columns 1
-        ' to IDCount.
-        For i = 1 To IDCount
-
-            TestByte = Bin.ReadInt32
+            ' Every header and every block starts with the Int32 112, a size and then the byte 42. Any
+            ' other value stops reading.
+            Dim TestByte As Integer = Bin.ReadInt32
             If TestByte <> 112 Then
                 MsgBox("Error in LIF File")
                 Exit Sub
             End If
 
-            TestSize = Bin.ReadInt32
-
-            TestByte = Bin.ReadByte
-            If TestByte <> 42 Then
-                MsgBox("Error in LIF File")
-                Exit Sub
-            End If
-            ' Version 1 stores the block length in 32 bits and later versions in 64 bits. Reading
-            ' the wrong width shifts every field that follows.
-            If LifVersion = 1 Then
-                ItemLength = Bin.ReadInt32
-            Else
-                ItemLength = Bin.ReadInt64
-            End If
+            Dim TestSize As Integer = Bin.ReadInt32
 
             TestByte = Bin.ReadByte
             If TestByte <> 42 Then
@@ -289,27 +128,197 @@ Partial Public Class FormMain
                 Exit Sub
             End If
 
-            StringLength = Bin.ReadInt32
+            Dim StringLength As Integer = Bin.ReadInt32
+            ' Each character takes two bytes in this UTF-16 reader, so the count may be at most half
+            ' the bytes left. With 1000 bytes remaining, at most 500 characters are accepted.
             If StringLength < 0 OrElse StringLength > (Bin.BaseStream.Length - Bin.BaseStream.Position) \ 2 Then
                 MsgBox("Error in LIF File")
                 Exit Sub
             End If
-            ItemID = New String(Bin.ReadChars(StringLength))
 
-            mBlockID(LIFilesCount, i) = ItemID
-            ' This stores the offset where the block's data begins, not its size. GetLIFMemPos
-            ' returns this offset for the matching ID.
-            mBlockSize(LIFilesCount, i) = Bin.BaseStream.Position
+            Dim XMLData As String = New String(Bin.ReadChars(StringLength))
 
-            If ItemLength < 0 Then
+            Dim xmlDocument As XmlDocument
+            xmlDocument = New XmlDocument()
+            xmlDocument.LoadXml(XMLData)
+
+            ' CInt throws if the Version attribute is missing or not numeric.
+            Dim LifVersion As Integer = CInt(xmlDocument.SelectSingleNode("/LMSDataContainerHeader").Attributes.GetNamedItem("Version").Value)
+            'draw Tree on Form
+            Dim xmlElement As XmlNodeList = xmlDocument.SelectNodes("/LMSDataContainerHeader/Element/Children/Element")
+            ' This starts at 1 and grows by one for every folder or image entry. The total must equal
+            ' the number of memory blocks after the XML, because the loop below reads exactly that
+            ' many.
+            Dim IDCount As Integer = 1
+            Dim i As Integer = 0
+
+            For Each Child As XmlNode In xmlElement
+
+                Dim xmlName As String = (Child.Attributes.GetNamedItem("Name").Value)
+                If LCase(xmlName) <> "iomanagerconfiguation" And InStr(LCase(xmlName), "environmentalgraph") = 0 Then
+
+                    tvNode.Nodes.Add(New TreeNode(xmlName))
+
+                    Dim xmlElement2 As XmlNodeList = Child.SelectNodes("Children/Element")
+                    ' A nonzero count counts as True, so entries with children become folders and
+                    ' entries without become images.
+                    If xmlElement2.Count Then
+                        IDCount += 1
+
+                        tvNode.Nodes(i).ImageKey = "images"
+                        tvNode.Nodes(i).SelectedImageKey = "images"
+
+                        Dim j As Integer = 0
+                        For Each Child2 As XmlNode In xmlElement2
+                            Dim xmlName2 As String = (Child2.Attributes.GetNamedItem("Name").Value)
+                            tvNode.Nodes(i).Nodes.Add(New TreeNode(xmlName2))
+
+                            Dim xmlElement3 As XmlNodeList = Child2.SelectNodes("Children/Element")
+                            If xmlElement3.Count Then
+                                IDCount += 1
+
+                                tvNode.Nodes(i).Nodes(j).ImageKey = "images"
+                                tvNode.Nodes(i).Nodes(j).SelectedImageKey = "images"
+
+                                Dim k As Integer = 0
+                                For Each Child3 As XmlNode In xmlElement3
+                                    Dim xmlName3 As String = (Child3.Attributes.GetNamedItem("Name").Value)
+                                    tvNode.Nodes(i).Nodes(j).Nodes.Add(New TreeNode(xmlName3))
+
+                                    Dim xmlElement4 As XmlNodeList = Child3.SelectNodes("Children/Element")
+                                    If xmlElement4.Count Then
+                                        IDCount += 1
+
+                                        tvNode.Nodes(i).Nodes(j).Nodes(k).ImageKey = "images"
+                                        tvNode.Nodes(i).Nodes(j).Nodes(k).SelectedImageKey = "images"
+
+
+                                        Dim l As Integer = 0
+                                        For Each Child4 As XmlNode In xmlElement4
+                                            Dim xmlName4 As String = (Child4.Attributes.GetNamedItem("Name").Value)
+                                            If LCase(xmlName4) <> "iomanagerconfiguation" And InStr(LCase(xmlName4), "environmentalgraph") = 0 Then
+                                                tvNode.Nodes(i).Nodes(j).Nodes(k).Nodes.Add(New TreeNode(xmlName4))
+                                                tvNode.Nodes(i).Nodes(j).Nodes(k).Nodes(l).Tag = Child4.InnerXml
+                                                tvNode.Nodes(i).Nodes(j).Nodes(k).Nodes(l).ImageKey = "image"
+                                                tvNode.Nodes(i).Nodes(j).Nodes(k).Nodes(l).SelectedImageKey = "film"
+                                                ' Name marks the node kind. LIF images get "2|" plus
+                                                ' the source path and keep the element's XML in Tag,
+                                                ' while XLEF images get "1" and a metadata file path.
+                                                tvNode.Nodes(i).Nodes(j).Nodes(k).Nodes(l).Name = 2 & "|" & sFile
+                                                IDCount += 1
+                                                l = l + 1
+                                            End If
+                                        Next
+                                        k = k + 1
+                                    Else
+                                        If LCase(xmlName3) <> "iomanagerconfiguation" And InStr(LCase(xmlName3), "environmentalgraph") = 0 Then
+                                            tvNode.Nodes(i).Nodes(j).Nodes(k).Tag = Child3.InnerXml
+                                            tvNode.Nodes(i).Nodes(j).Nodes(k).ImageKey = "image"
+                                            tvNode.Nodes(i).Nodes(j).Nodes(k).SelectedImageKey = "film"
+                                            tvNode.Nodes(i).Nodes(j).Nodes(k).Name = 2 & "|" & sFile
+                                            IDCount += 1
+                                            k = k + 1
+                                        Else
+                                            ' The excluded entry's node is taken out again, so the next
+                                            ' entry gets index k.
+                                            tvNode.Nodes(i).Nodes(j).Nodes.RemoveAt(k)
+                                        End If
+                                    End If
+                                Next
+                                j = j + 1
+                            Else
+                                If LCase(xmlName2) <> "iomanagerconfiguation" And InStr(LCase(xmlName2), "environmentalgraph") = 0 Then
+                                    tvNode.Nodes(i).Nodes(j).Tag = Child2.InnerXml
+
+                                    tvNode.Nodes(i).Nodes(j).ImageKey = "image"
+                                    tvNode.Nodes(i).Nodes(j).SelectedImageKey = "film"
+                                    tvNode.Nodes(i).Nodes(j).Name = 2 & "|" & sFile
+                                    IDCount += 1
+                                    j = j + 1
+                                Else
+                                    ' The excluded entry's node is taken out again, so the next entry
+                                    ' gets index j.
+                                    tvNode.Nodes(i).Nodes.RemoveAt(j)
+                                End If
+                            End If
+
+                        Next
+                    Else
+                        tvNode.Nodes(i).Tag = Child.InnerXml
+
+                        tvNode.Nodes(i).ImageKey = "image"
+                        tvNode.Nodes(i).SelectedImageKey = "film"
+                        tvNode.Nodes(i).Name = 2 & "|" & sFile
+                        IDCount += 1
+                    End If
+                    i = i + 1
+                End If
+            Next
+
+            'write  ID + file position
+            If LIFilesCount < 0 OrElse LIFilesCount > mBlockLIF.GetUpperBound(0) OrElse
+               LIFilesCount > mBlockID.GetUpperBound(0) OrElse LIFilesCount > mBlockSize.GetUpperBound(0) OrElse
+               IDCount > mBlockID.GetUpperBound(1) OrElse IDCount > mBlockSize.GetUpperBound(1) Then
                 MsgBox("Error in LIF File")
                 Exit Sub
             End If
-            ' Skipping exactly ItemLength bytes must land on the next block's 112 marker, or the
-            ' next check fails.
-            Bin.BaseStream.Position += ItemLength
-        Next
-        Bin.Close()
+            ' This row is keyed by file path, and GetLIFFilePos finds it again by that path.
+            mBlockLIF(LIFilesCount) = sFile
+
+            Dim ItemLength As Long
+            Dim ItemID As String
+            ' Column 0 of each file's row is never written here, so IDs and offsets sit in columns 1
+            ' to IDCount.
+            For i = 1 To IDCount
+
+                TestByte = Bin.ReadInt32
+                If TestByte <> 112 Then
+                    MsgBox("Error in LIF File")
+                    Exit Sub
+                End If
+
+                TestSize = Bin.ReadInt32
+
+                TestByte = Bin.ReadByte
+                If TestByte <> 42 Then
+                    MsgBox("Error in LIF File")
+                    Exit Sub
+                End If
+                ' Version 1 stores the block length in 32 bits and later versions in 64 bits. Reading
+                ' the wrong width shifts every field that follows.
+                If LifVersion = 1 Then
+                    ItemLength = Bin.ReadInt32
+                Else
+                    ItemLength = Bin.ReadInt64
+                End If
+
+                TestByte = Bin.ReadByte
+                If TestByte <> 42 Then
+                    MsgBox("Error in LIF File")
+                    Exit Sub
+                End If
+
+                StringLength = Bin.ReadInt32
+                If StringLength < 0 OrElse StringLength > (Bin.BaseStream.Length - Bin.BaseStream.Position) \ 2 Then
+                    MsgBox("Error in LIF File")
+                    Exit Sub
+                End If
+                ItemID = New String(Bin.ReadChars(StringLength))
+
+                mBlockID(LIFilesCount, i) = ItemID
+                ' This stores the offset where the block's data begins, not its size. GetLIFMemPos
+                ' returns this offset for the matching ID.
+                mBlockSize(LIFilesCount, i) = Bin.BaseStream.Position
+
+                If ItemLength < 0 Then
+                    MsgBox("Error in LIF File")
+                    Exit Sub
+                End If
+                ' Skipping exactly ItemLength bytes must land on the next block's 112 marker, or the
+                ' next check fails.
+                Bin.BaseStream.Position += ItemLength
+            Next
+        End Using
         tvNode.Expand()
         tvNode.Nodes(0).Expand()
 
@@ -320,6 +329,8 @@ Partial Public Class FormMain
     ''' </summary>
     Private Function GetLIFMemPos(ByVal sFile As String, ByVal sID As String)
         Dim LIFFilePOS As Object = GetLIFFilePos(sFile)
+        ' A file missing from the table has been reported by GetLIFFilePos already.
+        If LIFFilePOS = -1 Then Return -1
         ' Only columns 0 to 1999 are copied, so mBlockID needs at least 2000 columns, and
         ' IDArr(2000) stays Nothing.
         Dim IDArr(2000) As String

@@ -261,7 +261,7 @@ Partial Public Class FormMain
                     opBGRChannel16(im16Channel2, im16BGR2, LUT(2))
                 End If
                 If Not CheckBoxOverlay.Checked Then ' image or overlay ?
-                    If imInfo.Channel(1).Resolution = 8 Then
+                    If imInfo.Channel(2).Resolution = 8 Then
                         imCh2.LoadImage16(imBGR2, CInt(cwse), CInt(chse))
                     Else
                         imCh2.LoadImage16(im16BGR2, CInt(cwse), CInt(chse))
@@ -366,7 +366,7 @@ Partial Public Class FormMain
                     opBGRChannel16(im16Channel3, im16BGR3, LUT(3))
                 End If
                 If Not CheckBoxOverlay.Checked Then ' image or overlay ?
-                    If imInfo.Channel(1).Resolution = 8 Then
+                    If imInfo.Channel(3).Resolution = 8 Then
                         imCh3.LoadImage16(imBGR3, CInt(cwse), CInt(chse))
                     Else
                         imCh3.LoadImage16(im16BGR3, CInt(cwse), CInt(chse))
@@ -471,7 +471,7 @@ Partial Public Class FormMain
                     opBGRChannel16(im16Channel4, im16BGR4, LUT(4))
                 End If
                 If Not CheckBoxOverlay.Checked Then ' image or overlay ?
-                    If imInfo.Channel(1).Resolution = 8 Then
+                    If imInfo.Channel(4).Resolution = 8 Then
                         imCh4.LoadImage16(imBGR4, CInt(cwse), CInt(chse))
                     Else
                         imCh4.LoadImage16(im16BGR4, CInt(cwse), CInt(chse))
@@ -577,7 +577,7 @@ Partial Public Class FormMain
                     opBGRChannel16(im16Channel5, im16BGR5, LUT(5))
                 End If
                 If Not CheckBoxOverlay.Checked Then ' image or overlay ?
-                    If imInfo.Channel(1).Resolution = 8 Then
+                    If imInfo.Channel(5).Resolution = 8 Then
                         imCh5.LoadImage16(imBGR5, CInt(cwse), CInt(chse))
                     Else
                         imCh5.LoadImage16(im16BGR5, CInt(cwse), CInt(chse))
@@ -682,7 +682,7 @@ Partial Public Class FormMain
                     opBGRChannel16(im16Channel6, im16BGR6, LUT(6))
                 End If
                 If Not CheckBoxOverlay.Checked Then ' image or overlay ?
-                    If imInfo.Channel(1).Resolution = 8 Then
+                    If imInfo.Channel(6).Resolution = 8 Then
                         imCh6.LoadImage16(imBGR6, CInt(cwse), CInt(chse))
                     Else
                         imCh6.LoadImage16(im16BGR6, CInt(cwse), CInt(chse))

@@ -227,7 +227,7 @@ Module ModuleICS
                 ' Matching ignores case, so the "Units" line that SaveICS writes lands in "units".
                 Select Case LCase$(pp(2))
                     Case "objective", "set_obj"
-                        sICSInfo.Objective = Val(pp(3))
+                        sICSInfo.Objective = pp(3)
 
                     Case "order"
                         sICSInfo.Parameters = 0

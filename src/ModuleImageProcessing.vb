@@ -369,12 +369,12 @@ Module ModuleImageProcessing
             delta = 2
         End If
 
-        'output array
-        ReDim imOut(w * h - 1)
+        'output array, seeded with the input
+        imOut = CType(imIn.Clone(), Byte())
 
-        ' The upper bound is exclusive, so columns delta to w-2-delta are filtered. Pixels outside
-        ' that band stay 0 in the new imOut and overwrite imOp at the end.
-        Parallel.For(delta, w - 1 - delta,
+        ' The upper bound is exclusive, so columns delta to w-1-delta are filtered. Pixels outside
+        ' that band keep their input values.
+        Parallel.For(delta, w - delta,
         Sub(ByVal www As Integer)
             Dim wwh As Integer
             For y As Integer = delta To h - 1 - delta
@@ -424,10 +424,10 @@ Module ModuleImageProcessing
             delta = 2
         End If
 
-        'output array
-        ReDim imOut(w * h - 1)
+        'output array, seeded with the input
+        imOut = CType(imIn.Clone(), UInt16())
 
-        Parallel.For(delta, w - 1 - delta,
+        Parallel.For(delta, w - delta,
         Sub(ByVal www As Integer)
             Dim wwh As Integer
             For y As Integer = delta To h - 1 - delta
@@ -480,9 +480,9 @@ Module ModuleImageProcessing
         Array.Copy(imIn, 0, imOut, 0, imOut.Count)
         For k As Integer = 1 To Amount
 
-            ' Parallel.For excludes its upper bound, so columns 1 to w-3 and rows 1 to h-2 are
+            ' Parallel.For excludes its upper bound, so columns 1 to w-2 and rows 1 to h-2 are
             ' filtered. Each column writes only its own output pixels.
-            Parallel.For(1, w - 2,
+            Parallel.For(1, w - 1,
             Sub(ByVal www As Integer)
                 For y As Integer = 1 To h - 2
                     Dim d As Double
@@ -538,7 +538,7 @@ Module ModuleImageProcessing
 
         For k As Integer = 1 To Amount
 
-            Parallel.For(1, w - 2,
+            Parallel.For(1, w - 1,
             Sub(ByVal www As Integer)
                 For y As Integer = 1 To h - 2
                     Dim d As Double
@@ -611,7 +611,7 @@ Module ModuleImageProcessing
         System.Array.Copy(imIn, 0, imOut, 0, imOut.Count)
 
         'run through imOp - border pixels should not be considered
-        Parallel.For(1, w - 2,
+        Parallel.For(1, w - 1,
         Sub(ByVal www As Integer)
             Dim d As Double
             For y As Integer = 1 To h - 2
@@ -672,7 +672,7 @@ Module ModuleImageProcessing
         System.Array.Copy(imIn, 0, imOut, 0, imOut.Count)
 
         'run through imOp - border pixels should not be considered
-        Parallel.For(1, w - 2,
+        Parallel.For(1, w - 1,
         Sub(ByVal www As Integer)
             Dim d As Double
             For y As Integer = 1 To h - 2
@@ -712,15 +712,22 @@ Module ModuleImageProcessing
         minx = imOp(0)
         maxx = imOp(0)
 
+        ' Each partition finds its own extremes; they are merged under a lock, so no update of
+        ' maxx or minx is lost.
         Parallel.ForEach(ipPart, _
             Sub(range, loopState)
+                Dim pmax As Integer = imOp(range.Item1), pmin As Integer = imOp(range.Item1)
                 For i As Integer = range.Item1 To range.Item2 - 1
-                    If imOp(i) > maxx Then
-                        maxx = imOp(i)
-                    ElseIf imOp(i) < minx Then
-                        minx = imOp(i)
+                    If imOp(i) > pmax Then
+                        pmax = imOp(i)
+                    ElseIf imOp(i) < pmin Then
+                        pmin = imOp(i)
                     End If
                 Next i
+                SyncLock ipPart
+                    If pmax > maxx Then maxx = pmax
+                    If pmin < minx Then minx = pmin
+                End SyncLock
             End Sub)
         ' An all-zero image reports a maximum of 1, so cmax is never 0.
         If maxx = 0 Then maxx = 1
@@ -737,15 +744,22 @@ Module ModuleImageProcessing
         minx = imOp(0)
         maxx = imOp(0)
 
+        ' Each partition finds its own extremes; they are merged under a lock, so no update of
+        ' maxx or minx is lost.
         Parallel.ForEach(ipPart, _
             Sub(range, loopState)
+                Dim pmax As Integer = imOp(range.Item1), pmin As Integer = imOp(range.Item1)
                 For i As Integer = range.Item1 To range.Item2 - 1
-                    If imOp(i) > maxx Then
-                        maxx = imOp(i)
-                    ElseIf imOp(i) < minx Then
-                        minx = imOp(i)
+                    If imOp(i) > pmax Then
+                        pmax = imOp(i)
+                    ElseIf imOp(i) < pmin Then
+                        pmin = imOp(i)
                     End If
                 Next i
+                SyncLock ipPart
+                    If pmax > maxx Then maxx = pmax
+                    If pmin < minx Then minx = pmin
+                End SyncLock
             End Sub)
 
         ' Same non-zero maximum as the 16-bit overload.

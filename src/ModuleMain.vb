@@ -252,10 +252,10 @@ Module ModuleMain
         ' sFile. Both must already point at the opened dataset. The suffix keeps stores for
         ' same-named sources apart.
         If CurType = CurTypeTag.CI Or CurType = CurTypeTag.LAS_X_Export Or CurType = CurTypeTag.TIFF Or CurType = CurTypeTag.JPEG Or CurType = CurTypeTag.ICS Then
-            sSearchDate = "_" & Format(File.GetCreationTime(CurFolder), "ddmmyy_hhmmss")
+            sSearchDate = "_" & Format(File.GetCreationTime(CurFolder), "ddMMyy_HHmmss")
             sSearchFile = CurFolder.Substring(InStrRev(CurFolder, "\"))
         Else
-            sSearchDate = "_" & Format(File.GetLastWriteTime(CurFile), "ddmmyy_hhmmss")
+            sSearchDate = "_" & Format(File.GetLastWriteTime(CurFile), "ddMMyy_HHmmss")
             sSearchFile = Path.GetFileNameWithoutExtension(CurFile)
         End If
 

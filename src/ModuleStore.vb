@@ -309,6 +309,47 @@ Module ModuleStore
     End Sub
 
     ''' <summary>
+    ''' Focus projection over slices 0 to numZ-1 for one channel and time point of an ICS file, by the
+    ''' rule of DoLoadImageProjectionVar: each pixel keeps its value from the slice whose 3x3
+    ''' neighbourhood has the largest spread. Each slice is read by DoLoadImageICS, so float samples
+    ''' are scaled as there.
+    ''' </summary>
+    Public Sub DoLoadImageICSProjectionVar(Channel As Long, Resolution As Integer, w As Long, h As Long, CurPos As Long, Optional numZ As Long = 0)
+        Dim lw As Integer = CInt(w), lh As Integer = CInt(h), zSlice As Long
+        Dim imCh() As Byte = Choose(Channel, imSChannel1, imSChannel2, imSChannel3, imSChannel4, imSChannel5, imSChannel6)
+        Dim imCh16() As UInt16 = Choose(Channel, imS16Channel1, imS16Channel2, imS16Channel3, imS16Channel4, imS16Channel5, imS16Channel6)
+        Dim imSlice(lw * lh - 1) As UInt16, imVarTemp16(lw * lh - 1) As UInt16, imProjTemp16(lw * lh - 1) As UInt16
+
+        For zSlice = 0 To numZ - 1
+            DoLoadImageICS(Channel, Resolution, w, h, CurPos, zSlice)
+            If Resolution = 8 Then Array.Copy(imCh, imSlice, imSlice.Length) Else Array.Copy(imCh16, imSlice, imSlice.Length)
+
+            ' Parallel.For finishes before the next slice is read, so the lambda sees this slice's
+            ' index. Slice 0 sets every visited pixel; later slices win with a larger spread only.
+            Dim iZ As Integer = CInt(zSlice)
+            Parallel.For(1, lw - 1, Sub(ww As Integer)
+                                        For c As Integer = 1 To lh - 2
+                                            Dim p As Integer = ww + c * lw
+                                            Dim px As UShort() = {imSlice(p - lw - 1), imSlice(p - lw), imSlice(p - lw + 1), imSlice(p - 1), imSlice(p), imSlice(p + 1), imSlice(p + lw - 1), imSlice(p + lw), imSlice(p + lw + 1)}
+                                            Dim avg As UShort = (px(0) + px(1) + px(2) + px(3) + px(4) + px(5) + px(6) + px(7) + px(8)) \ 9
+                                            Dim variance As UShort = (px(0) - avg) * (px(0) - avg) + (px(1) - avg) * (px(1) - avg) + (px(2) - avg) * (px(2) - avg) + (px(3) - avg) * (px(3) - avg) + (px(4) - avg) * (px(4) - avg) + (px(5) - avg) * (px(5) - avg) + (px(6) - avg) * (px(6) - avg) + (px(7) - avg) * (px(7) - avg) + (px(8) - avg) * (px(8) - avg)
+                                            If iZ = 0 OrElse variance > imVarTemp16(p) Then
+                                                imVarTemp16(p) = variance
+                                                imProjTemp16(p) = px(4)
+                                            End If
+                                        Next
+                                    End Sub)
+        Next
+
+        ' The border pixels keep the last slice read; the others get the value picked for them.
+        For c As Integer = 1 To lh - 2
+            For ww As Integer = 1 To lw - 2
+                If Resolution = 8 Then imCh(ww + c * lw) = CByte(imProjTemp16(ww + c * lw)) Else imCh16(ww + c * lw) = imProjTemp16(ww + c * lw)
+            Next
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Loads one plane from the raw file in imInfo.Memory. Its location comes from byte strides
     ''' stored per dimension and per channel rather than from w and h.
     ''' </summary>
@@ -438,9 +479,10 @@ Module ModuleStore
         Using fs As New System.IO.FileStream(sFile, IO.FileMode.Open, IO.FileAccess.Read)
 
             With New System.IO.BinaryReader(fs)
-                ' The seek is ZPos times the pixel count w*h. With 512x512 and ZPos 2, reading
-                ' starts at byte 524288. The read length is imReadInBytes.Count.
-                .BaseStream.Position = ZPos * frameSize
+                ' The seek is ZPos times the frame's byte count, w*h times the bytes per sample. With
+                ' 512x512 16-bit frames and ZPos 2, reading starts at byte 1048576. The read length
+                ' is imReadInBytes.Count.
+                .BaseStream.Position = ZPos * frameSize * (Resolution \ 8)
                 imReadInBytes = .ReadBytes(imReadInBytes.Count)
             End With
         End Using
@@ -785,10 +827,10 @@ Module ModuleStore
                 ' go to the shared imTemp16 and imVarTemp16, so reads never see values written in
                 ' the same pass.
                 Buffer.BlockCopy(imReadInBytes, 0, imProjTemp16, 0, imReadInBytes.Count)
-                ' Parallel.For's upper bound is exclusive, so ww runs from 1 to lw-3 and c from 1
+                ' Parallel.For's upper bound is exclusive, so ww runs from 1 to lw-2 and c from 1
                 ' to lh-2. Pixels outside that range are never written and keep what the output
                 ' buffer held before.
-                Parallel.For(1, CInt(lw - 2), Sub(ww As Integer)
+                Parallel.For(1, CInt(lw - 1), Sub(ww As Integer)
                                                   For c As Integer = 1 To CInt(lh - 2)
                                                       ' Each ww handles one column, and every p written
                                                       ' belongs to that column only. Parallel columns
@@ -811,7 +853,7 @@ Module ModuleStore
             Else
                 ' The 8-bit path reads the slice in place from imReadInBytes and writes results
                 ' into imProjTemp.
-                Parallel.For(1, CInt(lw - 2), Sub(ww As Integer)
+                Parallel.For(1, CInt(lw - 1), Sub(ww As Integer)
                                                   For c As Integer = 1 To CInt(lh - 2)
                                                       Dim p As Integer = CInt(ww + c * lw)
                                                       Dim px As UShort() = {imReadInBytes(p - lw - 1), imReadInBytes(p - lw), imReadInBytes(p - lw + 1), imReadInBytes(p - 1), imReadInBytes(p), imReadInBytes(p + 1), imReadInBytes(p + lw - 1), imReadInBytes(p + lw), imReadInBytes(p + lw + 1)}
@@ -1192,7 +1234,7 @@ Module ModuleStore
     Public Sub DoLoadImageFFProjectionVar()
         Dim imfs As PolyImageProLib.ImageBox2, z As Integer, w As Integer, h As Integer
         Dim f As String
-        Dim bufferSch1() As Byte, bufferTch1() As UInt16, bufferSch2() As Byte, bufferTch2() As UInt16, bufferSch3() As Byte, bufferTch3() As UInt16, imTempMask() As UInt16
+        Dim bufferSch1() As Byte, bufferTch1() As UInt16, bufferSch2() As Byte, bufferTch2() As UInt16, bufferSch3() As Byte, bufferTch3() As UInt16, imTempMask() As UInt16, imTempMask2() As UInt16, imTempMask3() As UInt16
 
         f = imInfo.Memory.File
 
@@ -1200,9 +1242,11 @@ Module ModuleStore
 
         w = CInt(imInfo.Dimension(1).NumberOfElements)
         h = CInt(imInfo.Dimension(2).NumberOfElements)
-        ' imTempMask holds the best spread seen so far per pixel. The same array is used for all
-        ' three channels.
+        ' imTempMask holds the best spread seen so far per pixel of channel 1; channels 2 and 3
+        ' keep theirs in imTempMask2 and imTempMask3, so each channel picks its own pages.
         ReDim imTempMask(w * h - 1)
+        ReDim imTempMask2(w * h - 1)
+        ReDim imTempMask3(w * h - 1)
 
         ' Channel 1's resolution sizes all output buffers; the unused depth gets two-element
         ' placeholders.
@@ -1262,9 +1306,9 @@ Module ModuleStore
             If imInfo.Channel(1).Resolution = 8 Then
 
                 Buffer.BlockCopy(imSChannel1, 0, imReadInBytes, 0, imReadInBytes.Count)
-                ' The upper bound is exclusive: ww runs from 1 to w-3 and c from 1 to h-2. Pixels
+                ' The upper bound is exclusive: ww runs from 1 to w-2 and c from 1 to h-2. Pixels
                 ' outside that range keep the zero they were allocated with.
-                Parallel.For(1, w - 2, Sub(ww As Integer)
+                Parallel.For(1, w - 1, Sub(ww As Integer)
                                            For c As Integer = 1 To h - 2
                                                ' Each ww writes only pixels in its own column, so
                                                ' parallel iterations never write the same element.
@@ -1285,7 +1329,7 @@ Module ModuleStore
             Else
                 Buffer.BlockCopy(imS16Channel1, 0, imTemp16, 0, imTemp16.Count * 2)
 
-                Parallel.For(1, w - 2, Sub(ww As Integer)
+                Parallel.For(1, w - 1, Sub(ww As Integer)
                                            For c As Integer = 1 To h - 2
                                                Dim p As Integer = ww + c * w
                                                Dim px As UShort() = {imTemp16(p - w - 1), imTemp16(p - w), imTemp16(p - w + 1), imTemp16(p - 1), imTemp16(p), imTemp16(p + 1), imTemp16(p + w - 1), imTemp16(p + w), imTemp16(p + w + 1)}
@@ -1303,28 +1347,28 @@ Module ModuleStore
             If imInfo.Channels = 3 Then
                 If imInfo.Channel(2).Resolution = 8 Then
                     Buffer.BlockCopy(imSChannel2, 0, imReadInBytes, 0, imReadInBytes.Count)
-                    Parallel.For(1, w - 2, Sub(ww As Integer)
+                    Parallel.For(1, w - 1, Sub(ww As Integer)
                                                For c As Integer = 1 To h - 2
                                                    Dim p As Integer = ww + c * w
                                                    Dim px As UShort() = {imReadInBytes(p - w - 1), imReadInBytes(p - w), imReadInBytes(p - w + 1), imReadInBytes(p - 1), imReadInBytes(p), imReadInBytes(p + 1), imReadInBytes(p + w - 1), imReadInBytes(p + w), imReadInBytes(p + w + 1)}
                                                    Dim avg As UShort = (px(0) + px(1) + px(2) + px(3) + px(4) + px(5) + px(6) + px(7) + px(8)) \ 9
                                                    Dim variance As UShort = (px(0) - avg) * (px(0) - avg) + (px(1) - avg) * (px(1) - avg) + (px(2) - avg) * (px(2) - avg) + (px(3) - avg) * (px(3) - avg) + (px(4) - avg) * (px(4) - avg) + (px(5) - avg) * (px(5) - avg) + (px(6) - avg) * (px(6) - avg) + (px(7) - avg) * (px(7) - avg) + (px(8) - avg) * (px(8) - avg)
-                                                   If iZ = 0 OrElse variance > imTempMask(p) Then
-                                                       imTempMask(p) = variance
+                                                   If iZ = 0 OrElse variance > imTempMask2(p) Then
+                                                       imTempMask2(p) = variance
                                                        bufferSch2(p) = CByte(px(4))
                                                    End If
                                                Next
                                            End Sub)
                 Else
                     Buffer.BlockCopy(imS16Channel2, 0, imTemp16, 0, imTemp16.Count * 2)
-                    Parallel.For(1, w - 2, Sub(ww As Integer)
+                    Parallel.For(1, w - 1, Sub(ww As Integer)
                                                For c As Integer = 1 To h - 2
                                                    Dim p As Integer = ww + c * w
                                                    Dim px As UShort() = {imTemp16(p - w - 1), imTemp16(p - w), imTemp16(p - w + 1), imTemp16(p - 1), imTemp16(p), imTemp16(p + 1), imTemp16(p + w - 1), imTemp16(p + w), imTemp16(p + w + 1)}
                                                    Dim avg As UShort = (px(0) + px(1) + px(2) + px(3) + px(4) + px(5) + px(6) + px(7) + px(8)) \ 9
                                                    Dim variance As UShort = (px(0) - avg) * (px(0) - avg) + (px(1) - avg) * (px(1) - avg) + (px(2) - avg) * (px(2) - avg) + (px(3) - avg) * (px(3) - avg) + (px(4) - avg) * (px(4) - avg) + (px(5) - avg) * (px(5) - avg) + (px(6) - avg) * (px(6) - avg) + (px(7) - avg) * (px(7) - avg) + (px(8) - avg) * (px(8) - avg)
-                                                   If iZ = 0 OrElse variance > imTempMask(p) Then
-                                                       imTempMask(p) = variance
+                                                   If iZ = 0 OrElse variance > imTempMask2(p) Then
+                                                       imTempMask2(p) = variance
                                                        bufferTch2(p) = px(4)
                                                    End If
                                                Next
@@ -1332,28 +1376,28 @@ Module ModuleStore
                 End If
                 If imInfo.Channel(3).Resolution = 8 Then
                     Buffer.BlockCopy(imSChannel3, 0, imReadInBytes, 0, imReadInBytes.Count)
-                    Parallel.For(1, w - 2, Sub(ww As Integer)
+                    Parallel.For(1, w - 1, Sub(ww As Integer)
                                                For c As Integer = 1 To h - 2
                                                    Dim p As Integer = ww + c * w
                                                    Dim px As UShort() = {imReadInBytes(p - w - 1), imReadInBytes(p - w), imReadInBytes(p - w + 1), imReadInBytes(p - 1), imReadInBytes(p), imReadInBytes(p + 1), imReadInBytes(p + w - 1), imReadInBytes(p + w), imReadInBytes(p + w + 1)}
                                                    Dim avg As UShort = (px(0) + px(1) + px(2) + px(3) + px(4) + px(5) + px(6) + px(7) + px(8)) \ 9
                                                    Dim variance As UShort = (px(0) - avg) * (px(0) - avg) + (px(1) - avg) * (px(1) - avg) + (px(2) - avg) * (px(2) - avg) + (px(3) - avg) * (px(3) - avg) + (px(4) - avg) * (px(4) - avg) + (px(5) - avg) * (px(5) - avg) + (px(6) - avg) * (px(6) - avg) + (px(7) - avg) * (px(7) - avg) + (px(8) - avg) * (px(8) - avg)
-                                                   If iZ = 0 OrElse variance > imTempMask(p) Then
-                                                       imTempMask(p) = variance
+                                                   If iZ = 0 OrElse variance > imTempMask3(p) Then
+                                                       imTempMask3(p) = variance
                                                        bufferSch3(p) = CByte(px(4))
                                                    End If
                                                Next
                                            End Sub)
                 Else
                     Buffer.BlockCopy(imS16Channel3, 0, imTemp16, 0, imTemp16.Count * 2)
-                    Parallel.For(1, w - 2, Sub(ww As Integer)
+                    Parallel.For(1, w - 1, Sub(ww As Integer)
                                                For c As Integer = 1 To h - 2
                                                    Dim p As Integer = ww + c * w
                                                    Dim px As UShort() = {imTemp16(p - w - 1), imTemp16(p - w), imTemp16(p - w + 1), imTemp16(p - 1), imTemp16(p), imTemp16(p + 1), imTemp16(p + w - 1), imTemp16(p + w), imTemp16(p + w + 1)}
                                                    Dim avg As UShort = (px(0) + px(1) + px(2) + px(3) + px(4) + px(5) + px(6) + px(7) + px(8)) \ 9
                                                    Dim variance As UShort = (px(0) - avg) * (px(0) - avg) + (px(1) - avg) * (px(1) - avg) + (px(2) - avg) * (px(2) - avg) + (px(3) - avg) * (px(3) - avg) + (px(4) - avg) * (px(4) - avg) + (px(5) - avg) * (px(5) - avg) + (px(6) - avg) * (px(6) - avg) + (px(7) - avg) * (px(7) - avg) + (px(8) - avg) * (px(8) - avg)
-                                                   If iZ = 0 OrElse variance > imTempMask(p) Then
-                                                       imTempMask(p) = variance
+                                                   If iZ = 0 OrElse variance > imTempMask3(p) Then
+                                                       imTempMask3(p) = variance
                                                        bufferTch3(p) = px(4)
                                                    End If
                                                Next
@@ -1864,9 +1908,9 @@ Module ModuleStore
             ' slice's index.
             Dim iZ As Integer = CInt(zSlice)
             If Resolution <> 8 Then
-                ' The upper bound is exclusive: ww runs from 1 to lw-3 and c from 1 to lh-2.
+                ' The upper bound is exclusive: ww runs from 1 to lw-2 and c from 1 to lh-2.
                 ' Pixels outside that range keep the earlier contents of the output buffer.
-                Parallel.For(1, CInt(lw - 2), Sub(ww As Integer)
+                Parallel.For(1, CInt(lw - 1), Sub(ww As Integer)
                                                   For c As Integer = 1 To CInt(lh - 2)
                                                       Dim p As Integer = CInt(ww + c * lw)
                                                       Dim px As UShort() = {imProjTemp16(p - lw - 1), imProjTemp16(p - lw), imProjTemp16(p - lw + 1), imProjTemp16(p - 1), imProjTemp16(p), imProjTemp16(p + 1), imProjTemp16(p + lw - 1), imProjTemp16(p + lw), imProjTemp16(p + lw + 1)}
@@ -1884,7 +1928,7 @@ Module ModuleStore
                                                   Next
                                               End Sub)
             Else
-                Parallel.For(1, CInt(lw - 2), Sub(ww As Integer)
+                Parallel.For(1, CInt(lw - 1), Sub(ww As Integer)
                                                   For c As Integer = 1 To CInt(lh - 2)
                                                       Dim p As Integer = CInt(ww + c * lw)
                                                       Dim px As UShort() = {imProjTemp(p - lw - 1), imProjTemp(p - lw), imProjTemp(p - lw + 1), imProjTemp(p - 1), imProjTemp(p), imProjTemp(p + 1), imProjTemp(p + lw - 1), imProjTemp(p + lw), imProjTemp(p + lw + 1)}

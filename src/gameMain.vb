@@ -86,8 +86,8 @@ Public Class gameMain
         End If
 
         'Right boundary
-        If gameBall.Location.X + gameBall.Width > Me.Width Then
-            gameBall.Location = New Point(Me.Width - gameBall.Width, gameBall.Location.Y)
+        If gameBall.Location.X + gameBall.Width > Me.ClientSize.Width Then
+            gameBall.Location = New Point(Me.ClientSize.Width - gameBall.Width, gameBall.Location.Y)
             xVel = -xVel
         End If
 
@@ -168,7 +168,7 @@ Public Class gameMain
 
     Private Sub gameMain_MouseMove(sender As Object, e As MouseEventArgs) Handles MyBase.MouseMove
         'Update the paddle Location based on MouseMove Location
-        If e.X > 0 And e.X < Me.Width - 72 Then
+        If e.X > 0 And e.X < Me.ClientSize.Width - 72 Then
             gamePaddle.Location = New Point(e.X, gamePaddle.Y)
         End If
 

@@ -12,14 +12,18 @@ Namespace Global.ADOX
 
     ''' <summary>
     ''' Creates the database file named by Data Source. Like Jet, it fails with a COMException when
-    ''' the file exists or cannot be written.
+    ''' the file exists or cannot be written, and leaves the new file open in ActiveConnection.
     ''' </summary>
     Public Class Catalog
+        Public ReadOnly Property ActiveConnection As SqliteConnection
+
         Public Sub Create(ByVal ConnectString As String)
             Dim sFile As String = Global.System.Data.OleDb.OleDbConnection.DataSourceOf(ConnectString)
             If IO.File.Exists(sFile) Then Throw New COMException("Database already exists.")
             Try
                 SqliteConnection.CreateFile(sFile)
+                _ActiveConnection = New SqliteConnection("Data Source=" & sFile)
+                _ActiveConnection.Open()
             Catch ex As Exception
                 Throw New COMException(ex.Message, ex)
             End Try
