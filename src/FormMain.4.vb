@@ -171,11 +171,12 @@ Partial Public Class FormMain
                 Order By entry.Value Descending
                 Select entry
 
-            ' The members are set before the data source, whose setting already selects entry 0,
-            ' so that SelectedValue is the file path from the first selection on.
+            ' Setting the data source can already select entry 0, so the members are set first and
+            ' SelectedValue is the file path from the first selection on. The query is handed over
+            ' as a list, which Mono's BindingSource can read again.
             ComboBoxPlugins.DisplayMember = "Key" ' String
             ComboBoxPlugins.ValueMember = "Value" ' Object
-            ComboBoxPlugins.DataSource = New BindingSource(e, Nothing)
+            ComboBoxPlugins.DataSource = New BindingSource(e.ToList(), Nothing)
             ' Going through -1 makes SelectedIndexChanged fire for entry 0 even if 0 was already
             ' selected, so the first plug-in's inputs are always built.
             ComboBoxPlugins.SelectedIndex = -1

@@ -128,6 +128,10 @@ Public Class DatabaseTests
                    Assert.Equal({10, 20, 40, 60}, {m.X1, m.Y1, m.X2, m.Y2})
                    Assert.Equal({16777215L, 1L, 12L}, {m.sColor, m.sLineWidth, m.sTextSize})
                    Assert.Equal(id2, FindM(4, 110, 110))
+                   ' A measure drawn from right to left and bottom to top is found inside too.
+                   Dim id3 = InsertM(6, "Rect", 50, 80, 20, 30)
+                   Assert.True(id3 > id2)
+                   Assert.Equal(id3, FindM(6, 30, 50))
                    Assert.Equal(-1, FindM(4, 10, 30))
                    Assert.Equal(-1, FindM(5, 20, 30))
                    RemoveM(id1)
@@ -151,6 +155,29 @@ Public Class DatabaseTests
                    SetSettingText("Lut2", Nothing)
                    Assert.Equal({"O'Grey & ""Red""", ""}, {GetSettingText("Lut1", "x"), GetSettingText("Lut2", "x")})
                End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub StoresInTheProgramFolderKeepSameNamedFilesOfOtherMonthsApart()
+        ' Two LIF files of one name, written on the 5th of March and of July at 14:07:09.
+        Dim files = {Ui.NewFolder() & "/cells.lif", Ui.NewFolder() & "/cells.lif"}
+        For i = 0 To 1
+            IO.File.WriteAllText(files(i), "")
+            IO.File.SetLastWriteTime(files(i), New DateTime(2024, 3 + 4 * i, 5, 14, 7, 9))
+        Next
+        Dim keepForce = My.Settings.ForceUseAppPathForDataStorage, keepData = Storage_Data
+        My.Settings.ForceUseAppPathForDataStorage = True
+        Storage_Data = Ui.NewFolder() & "/"
+        Try
+            Dim stores = files.Select(Function(file)
+                                          CurFile = file
+                                          Return GetAndCreateStorageFolder(file, CurTypeTag.LIF)
+                                      End Function).ToArray()
+            Assert.Equal({Storage_Data & "db_cells_050324_140709\", Storage_Data & "db_cells_050724_140709\"}, stores)
+        Finally
+            My.Settings.ForceUseAppPathForDataStorage = keepForce
+            Storage_Data = keepData
+        End Try
     End Sub
 
     <Fact>

@@ -286,6 +286,18 @@ Public Class DisplayTests
                    Clipboard.Clear()
                    Ui.CallMember(f, "LabelInfo_Click", f.LabelInfo, EventArgs.Empty)
                    Assert.Equal("1.00", Clipboard.GetText())
+
+                   ' The same file with its extension in upper case opens too (a refusal's message
+                   ' box is answered).
+                   IO.File.Copy(d & "/exp.lif", d & "/EXP2.LIF")
+                   Dim g = Ui.OpenMain()
+                   Dim answer = ExportTests.AnswerDialogs(g)
+                   g.OpenFileDialog1.FileName = d & "/EXP2.LIF"
+                   Ui.CallMember(g, "OpenFileDialog1_FileOk", g.OpenFileDialog1, New CancelEventArgs())
+                   answer.Stop()
+                   Wait(g)
+                   Assert.Equal(CurTypeTag.LIF, CurType)
+                   AssertShown(g, Enumerable.Range(0, 8).Select(Function(i) LifValue(0, 1, i)).ToArray(), imSChannel2, imChannel2)
                End Sub)
     End Sub
 

@@ -66,7 +66,7 @@ Public Class ExportTests
     End Sub
 
     ' Presses the OK or Yes button of every dialog that opens over the main window.
-    Private Shared Function AnswerDialogs(main As FormMain) As Timer
+    Friend Shared Function AnswerDialogs(main As FormMain) As Timer
         Dim t As New Timer With {.Interval = 100}
         AddHandler t.Tick, Sub()
                                For Each frm In Application.OpenForms.Cast(Of Form)().Where(Function(x) x IsNot main).ToArray()

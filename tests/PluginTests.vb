@@ -36,6 +36,24 @@ Public Class PluginTests
         Assert.Equal("disp(numel(r))", scripts(2))
     End Sub
 
+    <Fact>
+    Public Sub GetPluginsBuildsTheInputsOfThePlugIn()
+        ' GetPlugins reads the plugins folder beside the program, here the test runner.
+        Dim folder = Application.StartupPath & "/plugins"
+        Directory.CreateDirectory(folder)
+        IO.File.WriteAllLines(folder & "/spots.sybedexplugin", {"[info]", "title=Spots", "[input]", "title1=Threshold", "type1=text", "value1=120", "varname1=thr"})
+        Try
+            Ui.Run(Sub()
+                       Dim f = Ui.OpenMain()
+                       Ui.CallMember(f, "GetPlugins")
+                       Dim boxes = CType(Ui.GetField(f, "m_TextBoxes"), TextBox())
+                       Assert.Equal({"120", "thr"}, {boxes(1).Text, CStr(boxes(1).Tag)})
+                   End Sub)
+        Finally
+            Directory.Delete(folder, True)
+        End Try
+    End Sub
+
     ' A channel file's 16-bit values.
     Private Shared Function ReadValues(ch As Integer) As Integer()
         Dim b = IO.File.ReadAllBytes(Path.GetTempPath & "sybedexchanneltemp" & ch & ".bin")
@@ -66,6 +84,10 @@ Public Class PluginTests
                    ' With all time points the file starts over and holds them one after another.
                    Ui.CallMember(f, "SavePluginImages", True)
                    Assert.Equal(Expected(2, 0, 1), ReadValues(2))
+                   ' A plug-in's output in that layout is read back a frame at a time: frame 3 is
+                   ' time point 1's second slice.
+                   DoLoadPluginOutputImage(Path.GetTempPath & "sybedexchanneltemp2.bin", 2, 16, 3)
+                   Assert.Equal(Expected(2, 1).Skip(XlefStack.W * XlefStack.H), imS16Channel2.Select(Function(v) CInt(v)))
                    Assert.Equal(1, CInt(Ui.GetField(f, "CurPos")))
                End Sub)
     End Sub

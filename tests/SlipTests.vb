@@ -22,9 +22,11 @@ Public Class SlipTests
             Dim im16 = src.Select(Function(b) CUShort(b) * 100US).ToArray()
             opMedian8(im, w, h, c.Item1)
             opMedian16(im16, w, h, c.Item1)
-            For y = c.Item3 To h - 1 - c.Item3
-                For x = c.Item3 To w - 2 - c.Item3
-                    Dim m = PlainMedian(src, w, x, y, c.Item2)
+            For y = 0 To h - 1
+                For x = 0 To w - 1
+                    ' The border the window does not fit keeps its input.
+                    Dim inside = x >= c.Item3 And x <= w - 1 - c.Item3 And y >= c.Item3 And y <= h - 1 - c.Item3
+                    Dim m = If(inside, PlainMedian(src, w, x, y, c.Item2), src(x + y * w))
                     Assert.Equal(m, im(x + y * w))
                     Assert.Equal(m * 100, CInt(im16(x + y * w)))
                 Next
@@ -97,8 +99,10 @@ Public Class SlipTests
     <Fact>
     Public Sub LifCollectionsKeepTheirOwnChildren()
         Dim el = Function(name As String, inner As String) "<Element Name=""" & name & """><Children>" & inner & "</Children></Element>"
+        ' The configuration and graph entries are left out at every level.
         Dim xml = "<LMSDataContainerHeader Version=""2"">" & el("root", el("Coll",
-                  el("SubA", el("X", el("X1", "")) & el("Y", el("Y1", ""))) & el("SubB", el("B1", "")))) & "</LMSDataContainerHeader>"
+                  el("SubA", el("X", el("X1", "")) & el("Y", el("Y1", ""))) & el("IOManagerConfiguation", "") &
+                  el("SubB", el("EnvironmentalGraph-1", "") & el("B1", "")))) & "</LMSDataContainerHeader>"
         Dim f = Path.Combine(Ui.NewFolder(), "nested.lif")
         WriteLif(f, xml, 9)
         Ui.Run(Sub()
@@ -109,7 +113,7 @@ Public Class SlipTests
                    Assert.Equal({"SubA", "SubB"}, coll.Nodes.Cast(Of TreeNode).Select(Function(n) n.Text).ToArray())
                    Assert.Equal({"X", "Y"}, coll.Nodes(0).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text).ToArray())
                    Assert.Equal("Y1", coll.Nodes(0).Nodes(1).Nodes(0).Text)
-                   Assert.Equal("B1", coll.Nodes(1).Nodes(0).Text)
+                   Assert.Equal({"B1"}, coll.Nodes(1).Nodes.Cast(Of TreeNode).Select(Function(n) n.Text).ToArray())
                    Assert.Equal("2|" & f, coll.Nodes(1).Nodes(0).Name)
                    form.Close()
                End Sub)
@@ -178,12 +182,30 @@ Public Class SlipTests
         s1(6) = 105
         s2(6) = 110
         DisplayTests.WriteTiff(d & "/stack.tif", 5, 3, 8, 1, s0, s1, s2)
+        ' In colour, red has those pages; green is flat 50 but for (1, 1), 60 on page 1 and 90 on
+        ' page 2, so its widest spread is page 2's; blue is flat.
+        Dim rgb = Function(r As Byte(), g As Byte()) Enumerable.Range(0, 15).SelectMany(Function(i) {r(i), g(i), CByte(7)}).ToArray()
+        Dim g0 = Enumerable.Repeat(CByte(50), 15).ToArray(), g1 = CType(g0.Clone(), Byte()), g2 = CType(g0.Clone(), Byte())
+        g1(6) = 60
+        g2(6) = 90
+        Dim c = Ui.NewFolder()
+        DisplayTests.WriteTiff(c & "/colour.tif", 5, 3, 8, 3, rgb(s0, g0), rgb(s1, g1), rgb(s2, g2))
         Ui.Run(Sub()
-                   Dim f = Ui.OpenFolder(d)
-                   f.RadioButtonProjVar.Checked = True
-                   Ui.Wait(f)
-                   f.CheckBoxProjectionZ.Checked = True
-                   Ui.Wait(f)
+                   For Each folder In {d, c}
+                       Dim f = Ui.OpenFolder(folder)
+                       f.RadioButtonProjVar.Checked = True
+                       Ui.Wait(f)
+                       f.CheckBoxProjectionZ.Checked = True
+                       Ui.Wait(f)
+                       Assert.Equal(100, CInt(imSChannel1(6)))
+                   Next
+                   Assert.Equal({90, 7}, {CInt(imSChannel2(6)), CInt(imSChannel3(6))})
+                   ' The same stack as an ICS file.
+                   Dim ics = OpenIcs(8, 5, 3, 3, 1, s0.Concat(s1).Concat(s2).ToArray())
+                   ics.RadioButtonProjVar.Checked = True
+                   Ui.Wait(ics)
+                   ics.CheckBoxProjectionZ.Checked = True
+                   Ui.Wait(ics)
                    Assert.Equal(100, CInt(imSChannel1(6)))
                End Sub)
     End Sub

@@ -87,6 +87,11 @@ Public Class ToolTests
                    My.Settings.AreaBrushColor = 0
                    My.Settings.AreaBrushTransparency = 50
                    UseTool(f, "area")
+                   ' Removing the area of all frames before any is painted finds no file to delete.
+                   Dim answer = ExportTests.AnswerDialogs(f)
+                   f.ButtonRemoveAreaAll.PerformClick()
+                   answer.Stop()
+                   Wait(f)
                    f.CheckBoxALiveGraph.Checked = True
                    f.NumericUpDownBrushSize.Value = 10
                    ' A stroke: press, two moves; TimerMouseUp ends it once the button is up.
