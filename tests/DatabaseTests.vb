@@ -1,4 +1,4 @@
-''' <summary>The per-image database through Database.vb, as FormMain opens it (issue 5).</summary>
+''' <summary>The per-image database through Database.vb, as FormMain opens it.</summary>
 Public Class DatabaseTests
 
     ' A new database beside the data in db\, opened as TreeView1_AfterSelect opens it.
@@ -16,8 +16,7 @@ Public Class DatabaseTests
     Private Shared Function ShowImage(folder As String, name As String) As FormMain
         CloseAccessDatabase()
         Dim f = Ui.OpenFolder(folder)
-        f.TreeView1.SelectedNode = f.TreeView1.Nodes(0).Nodes.Cast(Of TreeNode)().First(Function(n) n.Text = name)
-        Wait(f)
+        SelectImage(f, name)
         Return f
     End Function
 
@@ -67,7 +66,7 @@ Public Class DatabaseTests
 
                    ' The hit square's half side is the circle radius over the zoom, strict at its edge.
                    CurZoom = 2
-                   Dim r As Integer = Global.SybeDex.My.Settings.CountCircleRadius / CurZoom
+                   Dim r As Integer = My.Settings.CountCircleRadius / CurZoom
                    Dim id = FindSpotXY(1, 2, 100 + r - 1, 100 - r + 1)
                    Assert.True(id > 0)
                    Assert.Equal(-1, FindSpotXY(1, 2, 100 + r, 100))

@@ -3,7 +3,7 @@ Imports System.Text
 
 ''' <summary>
 ''' Each kind of image opened through FormMain's open-file and open-folder paths shows its pixels,
-''' and a changed range is kept per image (issue 7). The tests write their own small files.
+''' and a changed range is kept per image. The tests write their own small files.
 ''' </summary>
 Public Class DisplayTests
 

@@ -4,7 +4,7 @@ Imports System.Text
 Imports PolyImageProLib
 
 ''' <summary>
-''' The three exports of the image context menu (issue 10): what each writes opens again in the
+''' The three exports of the image context menu: what each writes opens again in the
 ''' program with the same size, channels, frames and values.
 ''' </summary>
 Public Class ExportTests

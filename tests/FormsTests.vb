@@ -72,7 +72,7 @@ Friend Module XlefStack
     End Sub
 End Module
 
-''' <summary>The settings, grid, properties, about and help windows as FormMain opens them (issues 6 and 9).</summary>
+''' <summary>The settings, grid, properties, about and help windows as FormMain opens them.</summary>
 Public Class FormsTests
 
     <Fact>

@@ -1,6 +1,6 @@
 ''' <summary>
 ''' The Movie tab's export through FormMain: the chosen frames go to TIFF and FFMPEG.exe (the
-''' stand-in over Debian's ffmpeg) makes the MP4 (issue 11).
+''' stand-in over Debian's ffmpeg) makes the MP4.
 ''' </summary>
 Public Class MovieTests
 

@@ -1,4 +1,4 @@
-''' <summary>The plug-in file reader and the plug-in input images (issue 12).</summary>
+''' <summary>The plug-in file reader and the plug-in input images.</summary>
 Public Class PluginTests
 
     Private Shared Function WritePlugin(ParamArray lines As String()) As String

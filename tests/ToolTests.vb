@@ -2,7 +2,7 @@ Imports AxPolyImageProLib
 
 ''' <summary>
 ''' The count and area tools and the crop, used with the mouse on a two-frame time series through
-''' FormMain's own handlers (issue 8). The box's mouse events carry pixels of the shown image.
+''' FormMain's own handlers. The box's mouse events carry pixels of the shown image.
 ''' </summary>
 Public Class ToolTests
 

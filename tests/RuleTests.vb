@@ -1,5 +1,5 @@
-''' <summary>Rules of the image filters, ranges, crop, ICS header and LIF tree (issue 13).</summary>
-Public Class SlipTests
+''' <summary>Rules of the image filters, ranges, crop, ICS header and LIF tree.</summary>
+Public Class RuleTests
 
     ' The median of the window at (x, y) given by offsets, worked out plainly.
     Private Shared Function PlainMedian(im() As Byte, w As Integer, x As Integer, y As Integer, offsets As Point()) As Byte
@@ -45,7 +45,7 @@ Public Class SlipTests
     End Sub
 
     <Fact>
-    Public Sub MinMaxFindsTheLowestValue()
+    Public Sub MinMaxFindsTheLowestAndHighestValues()
         Dim cmin, cmax As UShort
         imSChannel1 = {50, 90, 70, 60}
         CalcMinMax(imSChannel1, cmin, cmax)
