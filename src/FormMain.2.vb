@@ -95,22 +95,20 @@ Partial Public Class FormMain
                 TimerPlay.Stop()
                 Redraw(False, True)
                 Return True
-            ' Keys.LButton Or Keys.RButton Or Keys.MButton Or Keys.Space is 1+2+4+32 = 39, the
-            ' value of Keys.Right, so these cases are Right, Shift-Right and Ctrl-Right. The Left
-            ' case below uses 1+4+32 = 37, which is Keys.Left, in the same way. keyData must match
-            ' a combination exactly, so Ctrl-Shift-Right falls through to the base handler.
-            Case Keys.Right, Keys.LButton Or Keys.RButton Or Keys.MButton Or Keys.Space Or Keys.Shift, Keys.LButton Or Keys.RButton Or Keys.MButton Or Keys.Space Or Keys.Control
+            ' keyData must match a combination exactly, so Ctrl-Shift-Right falls through to the
+            ' base handler.
+            Case Keys.Right, Keys.Right Or Keys.Shift, Keys.Right Or Keys.Control
                 ' CurStep stays at 1 (or -1 for Left) even though the timer is stopped, so the
                 ' channel check boxes, which redraw only when CurStep is 0, do not redraw after a
                 ' step.
                 CurStep = 1
-                If keyData = (Keys.LButton Or Keys.RButton Or Keys.MButton Or Keys.Space Or Keys.Control) Then
+                If keyData = (Keys.Right Or Keys.Control) Then
                     ' A jump is made only when it lands within 0..CurMax, and it is not clamped to
                     ' the end. With CurPos 98, CurMax 100 and a step of 5, the position stays at
                     ' 98. With CurMax at -1 (nothing loaded), no forward step is ever taken.
                     If CurPos + My.Settings.CtrlArrowStepSize <= CurMax Then CurPos += My.Settings.CtrlArrowStepSize
                     ToolStripStatusLabelStatus.Text = "(Ctrl-Right) " & My.Settings.CtrlArrowStepSize & " Steps Foward"
-                ElseIf keyData = (Keys.LButton Or Keys.RButton Or Keys.MButton Or Keys.Space Or Keys.Shift) Then
+                ElseIf keyData = (Keys.Right Or Keys.Shift) Then
                     If CurPos + My.Settings.ShiftArrowStepSize <= CurMax Then CurPos += My.Settings.ShiftArrowStepSize
                     ToolStripStatusLabelStatus.Text = "(Shift-Right) " & My.Settings.ShiftArrowStepSize & " Steps Foward"
                 Else
@@ -120,12 +118,12 @@ Partial Public Class FormMain
                 TimerPlay.Stop()
                 Redraw(False, True)
                 Return True
-            Case Keys.Left, Keys.LButton Or Keys.MButton Or Keys.Space Or Keys.Shift, Keys.LButton Or Keys.MButton Or Keys.Space Or Keys.Control
+            Case Keys.Left, Keys.Left Or Keys.Shift, Keys.Left Or Keys.Control
                 CurStep = -1
-                If keyData = (Keys.LButton Or Keys.MButton Or Keys.Space Or Keys.Control) Then
+                If keyData = (Keys.Left Or Keys.Control) Then
                     If CurPos - My.Settings.CtrlArrowStepSize >= 0 Then CurPos -= My.Settings.CtrlArrowStepSize
                     ToolStripStatusLabelStatus.Text = "(Ctrl-Left) " & My.Settings.CtrlArrowStepSize & " Steps Backward"
-                ElseIf keyData = (Keys.LButton Or Keys.MButton Or Keys.Space Or Keys.Shift) Then
+                ElseIf keyData = (Keys.Left Or Keys.Shift) Then
                     If CurPos - My.Settings.ShiftArrowStepSize >= 0 Then CurPos -= My.Settings.ShiftArrowStepSize
                     ToolStripStatusLabelStatus.Text = "(Shift-Left) " & My.Settings.ShiftArrowStepSize & " Steps Backward"
                 Else
@@ -153,7 +151,7 @@ Partial Public Class FormMain
     End Function
 
     'Event that happens when the doWork part of background worker is called.
-    'Do NOT MODIFY Form1 object inside this method
+    'Do NOT MODIFY FormMain object inside this method
     Private Sub BGWorker1_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BGWorker1.DoWork
         ' Nothing is loaded without a valid image. RunWorkerCompleted repeats the check, so
         ' ShowImages is skipped as well.
@@ -174,7 +172,7 @@ Partial Public Class FormMain
 
         If Not imInfo.Valid Then Return
 
-        For i As Integer = 1 To 6
+        For i As Integer = 1 To MaxChannels
             ' Only checked channels whose range button shows ImageIndex 3 get their range reset
             ' after loading. The arrays are 0-based, so channel i maps to element i-1.
             If cCheckChannel(i - 1).Checked And cButtonRange(i - 1).ImageIndex = 3 Then
@@ -468,23 +466,23 @@ Partial Public Class FormMain
         If CheckBoxCrop.Checked Then
             CheckBoxCrop.ImageIndex = 6
             CurCrop.Enabled = True
-            imCh1.MouseFunction = 1
-            imCh2.MouseFunction = 1
-            imCh3.MouseFunction = 1
-            imCh4.MouseFunction = 1
-            imCh5.MouseFunction = 1
-            imCh6.MouseFunction = 1
-            imX.MouseFunction = 1
+            imCh1.MouseFunction = IPC_SET_IMAGE_SELECT_RECT
+            imCh2.MouseFunction = IPC_SET_IMAGE_SELECT_RECT
+            imCh3.MouseFunction = IPC_SET_IMAGE_SELECT_RECT
+            imCh4.MouseFunction = IPC_SET_IMAGE_SELECT_RECT
+            imCh5.MouseFunction = IPC_SET_IMAGE_SELECT_RECT
+            imCh6.MouseFunction = IPC_SET_IMAGE_SELECT_RECT
+            imX.MouseFunction = IPC_SET_IMAGE_SELECT_RECT
         Else
             CheckBoxCrop.ImageIndex = 7
             CurCrop.Enabled = False
-            imCh1.MouseFunction = 1
-            imCh2.MouseFunction = 1
-            imCh3.MouseFunction = 1
-            imCh4.MouseFunction = 1
-            imCh5.MouseFunction = 1
-            imCh6.MouseFunction = 1
-            imX.MouseFunction = 1
+            imCh1.MouseFunction = IPC_SET_IMAGE_SELECT_RECT
+            imCh2.MouseFunction = IPC_SET_IMAGE_SELECT_RECT
+            imCh3.MouseFunction = IPC_SET_IMAGE_SELECT_RECT
+            imCh4.MouseFunction = IPC_SET_IMAGE_SELECT_RECT
+            imCh5.MouseFunction = IPC_SET_IMAGE_SELECT_RECT
+            imCh6.MouseFunction = IPC_SET_IMAGE_SELECT_RECT
+            imX.MouseFunction = IPC_SET_IMAGE_SELECT_RECT
         End If
         ' CheckTool must run after CurCrop.Enabled is set, because it reads that flag. It then
         ' sets MouseFunction again, overriding the values assigned in both branches above.
@@ -510,19 +508,19 @@ Partial Public Class FormMain
         Redraw(True)
     End Sub
     ''' <summary>
-    ''' MouseFunction is 1 only when no tool is selected and crop is off; otherwise it is 0. imXS is
-    ''' unloaded and a full redraw made on every call.
+    ''' MouseFunction is IPC_SET_IMAGE_SELECT_RECT only when no tool is selected and crop is off;
+    ''' otherwise it is 0. imXS is unloaded and a full redraw made on every call.
     ''' </summary>
     Private Sub CheckTool()
         imXS.Unload()
         If (CurTool = "none") And (Not CurCrop.Enabled) Then
-            imCh1.MouseFunction = 1
-            imCh2.MouseFunction = 1
-            imCh3.MouseFunction = 1
-            imCh4.MouseFunction = 1
-            imCh5.MouseFunction = 1
-            imCh6.MouseFunction = 1
-            imX.MouseFunction = 1
+            imCh1.MouseFunction = IPC_SET_IMAGE_SELECT_RECT
+            imCh2.MouseFunction = IPC_SET_IMAGE_SELECT_RECT
+            imCh3.MouseFunction = IPC_SET_IMAGE_SELECT_RECT
+            imCh4.MouseFunction = IPC_SET_IMAGE_SELECT_RECT
+            imCh5.MouseFunction = IPC_SET_IMAGE_SELECT_RECT
+            imCh6.MouseFunction = IPC_SET_IMAGE_SELECT_RECT
+            imX.MouseFunction = IPC_SET_IMAGE_SELECT_RECT
         Else
             imCh1.MouseFunction = 0
             imCh2.MouseFunction = 0

@@ -87,7 +87,7 @@ Partial Public Class FormMain
 
             UpdateGridView(dt, imInfo.Name & " (Counts)")
             If bClipboard Then
-                Clipboard.SetText(text.ToString)
+                Clipboard.SetText(text)
             End If
             ChartCount.Visible = True
         Else
@@ -141,7 +141,7 @@ Partial Public Class FormMain
 
             UpdateGridView(dt, imInfo.Name & " (Area)")
             If bClipboard Then
-                Clipboard.SetText(text.ToString)
+                Clipboard.SetText(text)
             End If
             ChartArea.Visible = True
         Else
@@ -228,7 +228,7 @@ Partial Public Class FormMain
             imXTemp.LoadImage16(imAreaMask, sm, sn, True)
             ' The mask is stretched to the displayed image size before overlaying. CShort limits
             ' both sizes to 32767.
-            imXTemp.OpResizeEx(CShort(sx), CShort(sy), 0, False)
+            imXTemp.OpResizeEx(CShort(sx), CShort(sy), ResampleType.PG_RESAMPLE_NEAREST, False)
             imAreaMask = imXTemp.GetImage16
             ' 24-bit images use the byte overlay; any other depth uses the 16-bit overlay.
             If im.ImageBitsPerPixel = 24 Then
@@ -371,8 +371,8 @@ Partial Public Class FormMain
     Private Sub DrawBrushArea(xx As Integer, yy As Integer, Optional Remove As Boolean = False)
         Dim zx As Double = 512 / imInfo.Dimension(1).NumberOfElements
         Dim zy As Double = 512 / imInfo.Dimension(2).NumberOfElements
-        Dim x As Double = (CType(xx * zx, Double))
-        Dim y As Double = (CType(yy * zy, Double))
+        Dim x As Double = xx * zx
+        Dim y As Double = yy * zy
 
         ' White adds to the area and black erases it. DrawArea counts mask values above 128 as
         ' covered.
@@ -383,10 +383,10 @@ Partial Public Class FormMain
         ' Brush size is in screen pixels. Dividing by CurZoom converts it to image pixels, and
         ' multiplying by zx or zy converts it to mask pixels. Size 20 at zoom 2 on a 1024-wide
         ' image gives a 5-pixel ellipse.
-        Dim r As Double = CType(CType(NumericUpDownBrushSize.Value, Double) / CurZoom / 2 * zx, Double)
-        Dim s As Double = CType(CType(NumericUpDownBrushSize.Value, Double) / CurZoom * zx, Double)
-        Dim rt As Double = CType(CType(NumericUpDownBrushSize.Value, Double) / CurZoom / 2 * zy, Double)
-        Dim st As Double = CType(CType(NumericUpDownBrushSize.Value, Double) / CurZoom * zy, Double)
+        Dim r As Double = CType(NumericUpDownBrushSize.Value, Double) / CurZoom / 2 * zx
+        Dim s As Double = CType(NumericUpDownBrushSize.Value, Double) / CurZoom * zx
+        Dim rt As Double = CType(NumericUpDownBrushSize.Value, Double) / CurZoom / 2 * zy
+        Dim st As Double = CType(NumericUpDownBrushSize.Value, Double) / CurZoom * zy
         Dim rect As Rectangle = New Rectangle(CType(x - r, Integer), CType(y - rt, Integer), CType(s, Integer), CType(st, Integer))
         Dim mDC As Long = imXS.GetImageDC
         Dim g As Graphics = Graphics.FromHdc(CType(mDC, IntPtr))
@@ -489,7 +489,7 @@ Partial Public Class FormMain
         Redraw(True, False)
     End Sub
 
-    Private Sub Form1_Closing(sender As Object, e As CancelEventArgs) Handles Me.Closing
+    Private Sub FormMain_Closing(sender As Object, e As CancelEventArgs) Handles Me.Closing
         ' Stopped first, so no playback tick runs during shutdown.
         TimerPlay.Stop()
 

@@ -1,7 +1,7 @@
 Partial Public Class FormMain
     Inherits System.Windows.Forms.Form
 
-    Private Sub Form1_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
+    Private Sub FormMain_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
         MeasureList = New List(Of MeasureType)
 
         ToolStripM.Renderer = New TSCustomRenderer
@@ -143,7 +143,7 @@ Partial Public Class FormMain
         TabControl2.TabPages.Remove(TabPageMeasure)
     End Sub
 
-    Private Sub Form1_Resize(sender As Object, e As System.EventArgs) Handles Me.Resize
+    Private Sub FormMain_Resize(sender As Object, e As System.EventArgs) Handles Me.Resize
         ShowImChannels()
 
         ' Redrawing only happens with a valid image and CurStep at 0.

@@ -13,7 +13,6 @@ Partial Public Class FormMain
     ''' </summary>
     Private Sub LoadImages(Optional ByVal bFromMemory As Boolean = False)
         Dim vbChecked() As CheckBox = {CheckBoxChannel1, CheckBoxChannel2, CheckBoxChannel3, CheckBoxChannel4, CheckBoxChannel5, CheckBoxChannel6}
-        Dim vbButtonRanges() As Button = {ButtonRange1, ButtonRange2, ButtonRange3, ButtonRange4, ButtonRange5, ButtonRange6}
         Dim i As Integer
         Dim xsize As Long, YSize As Long
 
@@ -26,7 +25,7 @@ Partial Public Class FormMain
                     xsize = imInfo.Dimension(1).NumberOfElements
                     YSize = imInfo.Dimension(2).NumberOfElements
 
-                    For i = 1 To 6
+                    For i = 1 To MaxChannels
                         If vbChecked(i - 1).Checked Then
                             DoLoadImageCI(i, CurPos)
                         End If
@@ -50,14 +49,14 @@ Partial Public Class FormMain
                     xsize = imInfo.Dimension(1).NumberOfElements
                     YSize = imInfo.Dimension(2).NumberOfElements
                     If CheckBoxProjectionZ.Checked And bStack And numZ > 1 Then
-                        For i = 1 To 6
+                        For i = 1 To MaxChannels
                             If vbChecked(i - 1).Checked Then
                                 If RadioButtonProjMax.Checked Then DoLoadImageExportProjectionMax(i, imInfo.Channel(i).Resolution, xsize, YSize, CurPos, numZ)
                                 If RadioButtonProjVar.Checked Then DoLoadImageExportProjectionVar(i, imInfo.Channel(i).Resolution, xsize, YSize, CurPos, numZ)
                             End If
                         Next
                     Else
-                        For i = 1 To 6
+                        For i = 1 To MaxChannels
                             If vbChecked(i - 1).Checked Then
                                 DoLoadImageExport(i, imInfo.Channel(i).Resolution, xsize, YSize, CurPos, CurZ)
                             End If
@@ -69,14 +68,14 @@ Partial Public Class FormMain
                     xsize = imInfo.Dimension(1).NumberOfElements
                     YSize = imInfo.Dimension(2).NumberOfElements
                     If CheckBoxProjectionZ.Checked And bStack And numZ > 1 Then
-                        For i = 1 To 6
+                        For i = 1 To MaxChannels
                             If vbChecked(i - 1).Checked Then
                                 If RadioButtonProjMax.Checked Then DoLoadImageICSProjectionMax(i, imInfo.Channel(i).Resolution, xsize, YSize, CurPos, numZ)
                                 If RadioButtonProjVar.Checked Then DoLoadImageICSProjectionVar(i, imInfo.Channel(i).Resolution, xsize, YSize, CurPos, numZ)
                             End If
                         Next
                     Else
-                        For i = 1 To 6
+                        For i = 1 To MaxChannels
                             If vbChecked(i - 1).Checked Then
                                 DoLoadImageICS(i, imInfo.Channel(i).Resolution, xsize, YSize, CurPos, CurZ)
                             End If
@@ -87,14 +86,14 @@ Partial Public Class FormMain
                     xsize = imInfo.Dimension(1).NumberOfElements
                     YSize = imInfo.Dimension(2).NumberOfElements
                     If CheckBoxProjectionZ.Checked And bStack And numZ > 1 Then
-                        For i = 1 To 6
+                        For i = 1 To MaxChannels
                             If vbChecked(i - 1).Checked Then
                                 If RadioButtonProjMax.Checked Then DoLoadImageProjectionMax(i, imInfo.Channel(i).Resolution, xsize, YSize, CurPos, numZ)
                                 If RadioButtonProjVar.Checked Then DoLoadImageProjectionVar(i, imInfo.Channel(i).Resolution, xsize, YSize, CurPos, numZ)
                             End If
                         Next
                     Else
-                        For i = 1 To 6
+                        For i = 1 To MaxChannels
                             If vbChecked(i - 1).Checked Then
                                 DoLoadImage(i, imInfo.Channel(i).Resolution, xsize, YSize, CurPos, CurZ)
                             End If
@@ -150,7 +149,7 @@ Partial Public Class FormMain
 
             ' The global range only ever widens. It takes the lowest minimum and highest maximum
             ' seen across loads, so later images never shrink it.
-            For i = 1 To 6
+            For i = 1 To MaxChannels
                 If imChanMin(i) <= imChanGlobalMin(i) Then imChanGlobalMin(i) = imChanMin(i)
                 If imChanMax(i) >= imChanGlobalMax(i) Then imChanGlobalMax(i) = imChanMax(i)
             Next
@@ -160,37 +159,37 @@ Partial Public Class FormMain
         ' or 16-bit path is chosen from channel 1's resolution for every channel.
         For ch As Long = 1 To imInfo.Channels
             If imInfo.Channel(1).Resolution = 8 Then
-                Select Case ch - 1
-                    Case 0
+                Select Case ch
+                    Case 1
                         ' For byte arrays the element count equals the byte count that BlockCopy
                         ' expects.
                         Buffer.BlockCopy(imSChannel1, 0, imChannel1, 0, imChannel1.Length)
-                    Case 1
-                        Buffer.BlockCopy(imSChannel2, 0, imChannel2, 0, imChannel2.Length)
                     Case 2
-                        Buffer.BlockCopy(imSChannel3, 0, imChannel3, 0, imChannel3.Length)
+                        Buffer.BlockCopy(imSChannel2, 0, imChannel2, 0, imChannel2.Length)
                     Case 3
-                        Buffer.BlockCopy(imSChannel4, 0, imChannel4, 0, imChannel4.Length)
+                        Buffer.BlockCopy(imSChannel3, 0, imChannel3, 0, imChannel3.Length)
                     Case 4
-                        Buffer.BlockCopy(imSChannel5, 0, imChannel5, 0, imChannel5.Length)
+                        Buffer.BlockCopy(imSChannel4, 0, imChannel4, 0, imChannel4.Length)
                     Case 5
+                        Buffer.BlockCopy(imSChannel5, 0, imChannel5, 0, imChannel5.Length)
+                    Case 6
                         Buffer.BlockCopy(imSChannel6, 0, imChannel6, 0, imChannel6.Length)
                 End Select
             Else
-                Select Case ch - 1
-                    Case 0
+                Select Case ch
+                    Case 1
                         ' BlockCopy counts bytes, so 16-bit arrays need Length * 2. For example,
                         ' 512 x 512 = 262144 samples is 524288 bytes.
                         Buffer.BlockCopy(imS16Channel1, 0, im16Channel1, 0, im16Channel1.Length * 2)
-                    Case 1
-                        Buffer.BlockCopy(imS16Channel2, 0, im16Channel2, 0, im16Channel2.Length * 2)
                     Case 2
-                        Buffer.BlockCopy(imS16Channel3, 0, im16Channel3, 0, im16Channel3.Length * 2)
+                        Buffer.BlockCopy(imS16Channel2, 0, im16Channel2, 0, im16Channel2.Length * 2)
                     Case 3
-                        Buffer.BlockCopy(imS16Channel4, 0, im16Channel4, 0, im16Channel4.Length * 2)
+                        Buffer.BlockCopy(imS16Channel3, 0, im16Channel3, 0, im16Channel3.Length * 2)
                     Case 4
-                        Buffer.BlockCopy(imS16Channel5, 0, im16Channel5, 0, im16Channel5.Length * 2)
+                        Buffer.BlockCopy(imS16Channel4, 0, im16Channel4, 0, im16Channel4.Length * 2)
                     Case 5
+                        Buffer.BlockCopy(imS16Channel5, 0, im16Channel5, 0, im16Channel5.Length * 2)
+                    Case 6
                         Buffer.BlockCopy(imS16Channel6, 0, im16Channel6, 0, im16Channel6.Length * 2)
                 End Select
             End If
@@ -213,9 +212,9 @@ Partial Public Class FormMain
     ''' </summary>
     Private Sub MixRGB(red1 As Integer, green1 As Integer, blue1 As Integer, red2 As Integer, green2 As Integer, blue2 As Integer,
                        ByRef red3 As Integer, ByRef green3 As Integer, ByRef blue3 As Integer, maxRange As Integer)
-        red3 = Int(red1 + red2)
-        green3 = Int(green1 + green2)
-        blue3 = Int(blue1 + blue2)
+        red3 = red1 + red2
+        green3 = green1 + green2
+        blue3 = blue1 + blue2
         If red3 > maxRange Then red3 = maxRange
         If green3 > maxRange Then green3 = maxRange
         If blue3 > maxRange Then blue3 = maxRange
@@ -387,20 +386,18 @@ Partial Public Class FormMain
                 TreeView1.Nodes(0).ImageKey = "folder"
                 TreeView1.Nodes(0).SelectedImageKey = "folder"
 
-                Dim Document As New Xml.XmlDocument
-
                 directories = Directory.GetDirectories(CurFolder & "\reduced")
                 Array.Sort(directories)
 
                 For Each foundFile As String In directories
                     ' Each reduced subfolder is paired with the log file "<name>_P.log", and the
                     ' node's Tag keeps that path.
-                    filefound = CurFolder & "\log\" & Path.GetFileNameWithoutExtension(foundFile.ToString) & "_P.log"
-                    TreeView1.Nodes(0).Nodes.Add(New TreeNode(Path.GetFileNameWithoutExtension(foundFile.ToString)))
+                    filefound = CurFolder & "\log\" & Path.GetFileNameWithoutExtension(foundFile) & "_P.log"
+                    TreeView1.Nodes(0).Nodes.Add(New TreeNode(Path.GetFileNameWithoutExtension(foundFile)))
                     TreeView1.Nodes(0).Nodes(index).Tag = filefound
                     TreeView1.Nodes(0).Nodes(index).ImageKey = "image"
                     TreeView1.Nodes(0).Nodes(index).SelectedImageKey = "image"
-                    TreeView1.Nodes(0).Nodes(index).Name = CStr(4)
+                    TreeView1.Nodes(0).Nodes(index).Name = CStr(CurTypeTag.CI)
                     index += 1
 
                 Next
@@ -427,20 +424,18 @@ Partial Public Class FormMain
                 TreeView1.Nodes(0).ImageKey = "folder"
                 TreeView1.Nodes(0).SelectedImageKey = "folder"
 
-                Dim Document As New Xml.XmlDocument
-
                 ' This reuses the sorted top-level folder list read above. A subfolder is listed
                 ' only if it holds metadata\<name>.xml.
                 For Each foundFile As String In directories
-                    filefound = foundFile & "\metadata" & "\" & Path.GetFileNameWithoutExtension(foundFile.ToString) & ".xml"
+                    filefound = foundFile & "\metadata" & "\" & Path.GetFileNameWithoutExtension(foundFile) & ".xml"
                     ' InStr is case-sensitive here, so only the lower-case "environmentalgraph" is
                     ' excluded.
                     If IO.File.Exists(filefound) And InStr(filefound, "environmentalgraph") = 0 Then
-                        TreeView1.Nodes(0).Nodes.Add(New TreeNode(Path.GetFileNameWithoutExtension(foundFile.ToString)))
+                        TreeView1.Nodes(0).Nodes.Add(New TreeNode(Path.GetFileNameWithoutExtension(foundFile)))
                         TreeView1.Nodes(0).Nodes(index).Tag = filefound
                         TreeView1.Nodes(0).Nodes(index).ImageKey = "image"
                         TreeView1.Nodes(0).Nodes(index).SelectedImageKey = "image"
-                        TreeView1.Nodes(0).Nodes(index).Name = CStr(3)
+                        TreeView1.Nodes(0).Nodes(index).Name = CStr(CurTypeTag.LAS_X_Export)
                         index += 1
                     End If
                 Next
@@ -474,11 +469,11 @@ Partial Public Class FormMain
                     TreeView1.Nodes(0).SelectedImageKey = "folder"
                     Array.Sort(f)
                     For Each foundFile As String In f
-                        TreeView1.Nodes(0).Nodes.Add(New TreeNode(Path.GetFileNameWithoutExtension(foundFile.ToString)))
+                        TreeView1.Nodes(0).Nodes.Add(New TreeNode(Path.GetFileNameWithoutExtension(foundFile)))
                         TreeView1.Nodes(0).Nodes(index).Tag = foundFile
                         TreeView1.Nodes(0).Nodes(index).ImageKey = "image"
                         TreeView1.Nodes(0).Nodes(index).SelectedImageKey = "image"
-                        TreeView1.Nodes(0).Nodes(index).Name = CStr(8)
+                        TreeView1.Nodes(0).Nodes(index).Name = CStr(CurTypeTag.ImageFiles)
                         index += 1
                     Next
 

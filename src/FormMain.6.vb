@@ -27,12 +27,12 @@ Partial Public Class FormMain
         For Each Child As XmlNode In xmlElement
             ' Reference paths are URL-encoded, and UrlDecode also turns '+' into a space.
             Dim xmlName As String = WebUtility.UrlDecode((Child.Attributes.GetNamedItem("File").Value))
-            Dim xmlNName As String = Path.GetFileNameWithoutExtension(xmlName.ToString())
+            Dim xmlNName As String = Path.GetFileNameWithoutExtension(xmlName)
             ' Names are lowercased before they are matched, as in TreeAddLIF.
             If LCase(xmlNName) <> "iomanagerconfiguation" And InStr(LCase(xmlNName), "environmentalgraph") = 0 Then
                 ' i only advances when a node is added, so Nodes(i) is the node just added.
                 tvNode.Nodes.Add(New TreeNode(xmlNName))
-                If Path.GetExtension(xmlName.ToString()) = ".xlcf" Then
+                If Path.GetExtension(xmlName) = ".xlcf" Then
                     tvNode.Nodes(i).ImageKey = "images"
                     tvNode.Nodes(i).SelectedImageKey = "images"
 
@@ -44,10 +44,10 @@ Partial Public Class FormMain
                     j = 0
                     For Each Child2 As XmlNode In xmlElement2
                         Dim xmlName2 As String = WebUtility.UrlDecode((Child2.Attributes.GetNamedItem("File").Value))
-                        Dim xmlNName2 As String = Path.GetFileNameWithoutExtension(xmlName2.ToString())
+                        Dim xmlNName2 As String = Path.GetFileNameWithoutExtension(xmlName2)
                         If LCase(xmlNName2) <> "iomanagerconfiguation" And InStr(LCase(xmlNName2), "environmentalgraph") = 0 Then
                             tvNode.Nodes(i).Nodes.Add(New TreeNode(xmlNName2))
-                            If Path.GetExtension(xmlName2.ToString()) = ".xlcf" Then
+                            If Path.GetExtension(xmlName2) = ".xlcf" Then
                                 tvNode.Nodes(i).Nodes(j).ImageKey = "images"
                                 tvNode.Nodes(i).Nodes(j).SelectedImageKey = "images"
 
@@ -61,7 +61,7 @@ Partial Public Class FormMain
                                 Dim k As Integer = 0
                                 For Each Child3 As XmlNode In xmlElement3
                                     Dim xmlName3 As String = WebUtility.UrlDecode((Child3.Attributes.GetNamedItem("File").Value))
-                                    Dim xmlNName3 As String = Path.GetFileNameWithoutExtension(xmlName3.ToString())
+                                    Dim xmlNName3 As String = Path.GetFileNameWithoutExtension(xmlName3)
                                     If LCase(xmlNName3) <> "iomanagerconfiguation" And InStr(LCase(xmlNName3), "environmentalgraph") = 0 Then
                                         tvNode.Nodes(i).Nodes(j).Nodes.Add(New TreeNode(xmlNName3))
                                         ' Nested metadata sits under folders named after the
@@ -70,7 +70,7 @@ Partial Public Class FormMain
                                         tvNode.Nodes(i).Nodes(j).Nodes(k).Tag = Path.GetDirectoryName(sFile) & "\" & tvNode.Nodes(i).Text & "\" & tvNode.Nodes(i).Nodes(j).Text & "\metadata\" & Path.GetFileName(xmlName3)
                                         tvNode.Nodes(i).Nodes(j).Nodes(k).ImageKey = "image"
                                         tvNode.Nodes(i).Nodes(j).Nodes(k).SelectedImageKey = "film"
-                                        tvNode.Nodes(i).Nodes(j).Nodes(k).Name = 1
+                                        tvNode.Nodes(i).Nodes(j).Nodes(k).Name = CStr(CurTypeTag.XLEF)
                                         k = k + 1
                                     End If
                                 Next
@@ -79,7 +79,7 @@ Partial Public Class FormMain
                                 tvNode.Nodes(i).Nodes(j).Tag = Path.GetDirectoryName(sFile) & "\" & tvNode.Nodes(i).Text & "\metadata\" & Path.GetFileName(xmlName2)
                                 tvNode.Nodes(i).Nodes(j).ImageKey = "image"
                                 tvNode.Nodes(i).Nodes(j).SelectedImageKey = "film"
-                                tvNode.Nodes(i).Nodes(j).Name = 1
+                                tvNode.Nodes(i).Nodes(j).Name = CStr(CurTypeTag.XLEF)
                                 j = j + 1
                             End If
                         End If
@@ -88,7 +88,7 @@ Partial Public Class FormMain
                     tvNode.Nodes(i).Tag = Path.GetDirectoryName(sFile) & "\metadata\" & Path.GetFileName(xmlName)
                     tvNode.Nodes(i).ImageKey = "image"
                     tvNode.Nodes(i).SelectedImageKey = "image"
-                    tvNode.Nodes(i).Name = 1
+                    tvNode.Nodes(i).Name = CStr(CurTypeTag.XLEF)
                 End If
                 i = i + 1
             End If
@@ -204,7 +204,7 @@ Partial Public Class FormMain
                                                 ' Name marks the node kind. LIF images get "2|" plus
                                                 ' the source path and keep the element's XML in Tag,
                                                 ' while XLEF images get "1" and a metadata file path.
-                                                tvNode.Nodes(i).Nodes(j).Nodes(k).Nodes(l).Name = 2 & "|" & sFile
+                                                tvNode.Nodes(i).Nodes(j).Nodes(k).Nodes(l).Name = CurTypeTag.LIF & "|" & sFile
                                                 IDCount += 1
                                                 l = l + 1
                                             End If
@@ -215,7 +215,7 @@ Partial Public Class FormMain
                                             tvNode.Nodes(i).Nodes(j).Nodes(k).Tag = Child3.InnerXml
                                             tvNode.Nodes(i).Nodes(j).Nodes(k).ImageKey = "image"
                                             tvNode.Nodes(i).Nodes(j).Nodes(k).SelectedImageKey = "film"
-                                            tvNode.Nodes(i).Nodes(j).Nodes(k).Name = 2 & "|" & sFile
+                                            tvNode.Nodes(i).Nodes(j).Nodes(k).Name = CurTypeTag.LIF & "|" & sFile
                                             IDCount += 1
                                             k = k + 1
                                         Else
@@ -232,7 +232,7 @@ Partial Public Class FormMain
 
                                     tvNode.Nodes(i).Nodes(j).ImageKey = "image"
                                     tvNode.Nodes(i).Nodes(j).SelectedImageKey = "film"
-                                    tvNode.Nodes(i).Nodes(j).Name = 2 & "|" & sFile
+                                    tvNode.Nodes(i).Nodes(j).Name = CurTypeTag.LIF & "|" & sFile
                                     IDCount += 1
                                     j = j + 1
                                 Else
@@ -248,7 +248,7 @@ Partial Public Class FormMain
 
                         tvNode.Nodes(i).ImageKey = "image"
                         tvNode.Nodes(i).SelectedImageKey = "film"
-                        tvNode.Nodes(i).Name = 2 & "|" & sFile
+                        tvNode.Nodes(i).Name = CurTypeTag.LIF & "|" & sFile
                         IDCount += 1
                     End If
                     i = i + 1
@@ -257,8 +257,8 @@ Partial Public Class FormMain
 
             'write  ID + file position
             If LIFilesCount < 0 OrElse LIFilesCount > mBlockLIF.GetUpperBound(0) OrElse
-               LIFilesCount > mBlockID.GetUpperBound(0) OrElse LIFilesCount > mBlockSize.GetUpperBound(0) OrElse
-               IDCount > mBlockID.GetUpperBound(1) OrElse IDCount > mBlockSize.GetUpperBound(1) Then
+               LIFilesCount > mBlockID.GetUpperBound(0) OrElse LIFilesCount > mBlockOffset.GetUpperBound(0) OrElse
+               IDCount > mBlockID.GetUpperBound(1) OrElse IDCount > mBlockOffset.GetUpperBound(1) Then
                 MsgBox("Error in LIF File")
                 Exit Sub
             End If
@@ -306,9 +306,8 @@ Partial Public Class FormMain
                 ItemID = New String(Bin.ReadChars(StringLength))
 
                 mBlockID(LIFilesCount, i) = ItemID
-                ' This stores the offset where the block's data begins, not its size. GetLIFMemPos
-                ' returns this offset for the matching ID.
-                mBlockSize(LIFilesCount, i) = Bin.BaseStream.Position
+                ' GetLIFMemPos returns this offset for the matching ID.
+                mBlockOffset(LIFilesCount, i) = Bin.BaseStream.Position
 
                 If ItemLength < 0 Then
                     MsgBox("Error in LIF File")
@@ -346,12 +345,12 @@ Partial Public Class FormMain
             Exit Function
         End If
 
-        GetLIFMemPos = mBlockSize(LIFFilePOS, idx)
+        GetLIFMemPos = mBlockOffset(LIFFilePOS, idx)
     End Function
-    Private Function GetLIFFilePos(ByVal sID As String)
+    Private Function GetLIFFilePos(ByVal sFile As String)
 
         ' Paths are compared exactly and case-sensitively, and the first matching row wins.
-        Dim idx As Integer = Array.FindIndex(mBlockLIF, Function(s) s = sID)
+        Dim idx As Integer = Array.FindIndex(mBlockLIF, Function(s) s = sFile)
 
         If idx = -1 Then
             MsgBox("Error Reading LIF File")

@@ -91,7 +91,7 @@ Module ModuleMain
     Public imChanMin(7) As UInt16
     Public imChanGlobalMax(7) As UShort
     Public imChanGlobalMin(7) As UShort
-    Public LUT(6) As String
+    Public LUT(MaxChannels) As String
 
     ' different channels, BGR color coded BGR1 - set of 3 channels (RGB)
     ' imChannelX - 1-byte
@@ -261,7 +261,7 @@ Module ModuleMain
 
         ' This probe creates and deletes a file in the data folder. Storage goes beside the data
         ' only when that works and the setting does not force the application path.
-        If IsPathWritable(sQueryParentFolder) And Not CBool(My.Settings.ForceUseAppPathForDataStorage) Then
+        If IsPathWritable(sQueryParentFolder) And Not My.Settings.ForceUseAppPathForDataStorage Then
             Select Case CurType
                 Case CurTypeTag.CI
                     Directory.CreateDirectory(sQueryParentFolder & "\db")
@@ -375,5 +375,5 @@ Module ModuleMain
     ''' This is 201 by 3001 entries, indexed by block and then item.
     ''' </summary>
     Public mBlockID(200, 3000) As String
-    Public mBlockSize(200, 3000) As Long
+    Public mBlockOffset(200, 3000) As Long
 End Module
