@@ -24,13 +24,13 @@ Partial Public Class FormMain
             rstype = ResampleType.prLowQuality_Fast
         End If
 
-        ' Full image size, taken from dimensions 1 and 2. It is kept in NewCropSizeX/Y so each
+        ' Full image size, taken from dimensions 1 and 2. It is kept in FullSizeX/Y so each
         ' pane can start again from it.
         Dim CropX As Int64 = imInfo.Dimension(1).NumberOfElements
         Dim CropY As Int64 = imInfo.Dimension(2).NumberOfElements
 
-        Dim NewCropSizeX As Int64 = CropX
-        Dim NewCropSizeY As Int64 = CropY
+        Dim FullSizeX As Int64 = CropX
+        Dim FullSizeY As Int64 = CropY
 
         If CurCrop.Enabled = True Then
             CropX = CurCrop.Size.Width
@@ -115,8 +115,8 @@ Partial Public Class FormMain
             If cb(1).Checked = True Then
                 ' Restores the crop size, because fitting the previous pane reused CropX and CropY
                 ' as its target size. The same per-pane steps as channel 1 follow.
-                CropX = NewCropSizeX
-                CropY = NewCropSizeY
+                CropX = FullSizeX
+                CropY = FullSizeY
                 If CurCrop.Enabled = True Then
                     CropX = CurCrop.Size.Width
                     CropY = CurCrop.Size.Height
@@ -167,8 +167,8 @@ Partial Public Class FormMain
             End If
 
             If cb(2).Checked = True Then
-                CropX = NewCropSizeX
-                CropY = NewCropSizeY
+                CropX = FullSizeX
+                CropY = FullSizeY
                 If CurCrop.Enabled = True Then
                     CropX = CurCrop.Size.Width
                     CropY = CurCrop.Size.Height
@@ -219,8 +219,8 @@ Partial Public Class FormMain
             End If
 
             If cb(3).Checked = True Then
-                CropX = NewCropSizeX
-                CropY = NewCropSizeY
+                CropX = FullSizeX
+                CropY = FullSizeY
                 If CurCrop.Enabled = True Then
                     CropX = CurCrop.Size.Width
                     CropY = CurCrop.Size.Height
@@ -272,8 +272,8 @@ Partial Public Class FormMain
             End If
 
             If cb(4).Checked = True Then
-                CropX = NewCropSizeX
-                CropY = NewCropSizeY
+                CropX = FullSizeX
+                CropY = FullSizeY
                 If CurCrop.Enabled = True Then
                     CropX = CurCrop.Size.Width
                     CropY = CurCrop.Size.Height
@@ -326,8 +326,8 @@ Partial Public Class FormMain
             End If
 
             If cb(5).Checked = True Then
-                CropX = NewCropSizeX
-                CropY = NewCropSizeY
+                CropX = FullSizeX
+                CropY = FullSizeY
                 If CurCrop.Enabled = True Then
                     CropX = CurCrop.Size.Width
                     CropY = CurCrop.Size.Height
@@ -380,8 +380,8 @@ Partial Public Class FormMain
 
             imX.Unload()
         Else 'Overlay
-            CropX = NewCropSizeX
-            CropY = NewCropSizeY
+            CropX = FullSizeX
+            CropY = FullSizeY
             imX.RedrawEnabled = False
             If imInfo.Channel(1).Resolution = 8 Then
                 If CurCrop.Enabled = True Then
@@ -464,7 +464,7 @@ Partial Public Class FormMain
         Dim NewChannels As Int64 = 0
         ' Index 0 is unused. Slots 1 to NewChannels hold channel numbers in checking order, so
         ' panes fill left to right, then top to bottom.
-        Dim NewChannels_Channel(6) As Int64
+        Dim NewChannels_Channel(MaxChannels) As Int64
         Dim r1, r2 As Rectangle
         Dim cb() As CheckBox = {CheckBoxChannel1, CheckBoxChannel2, CheckBoxChannel3, CheckBoxChannel4, CheckBoxChannel5, CheckBoxChannel6}
 
@@ -675,7 +675,7 @@ Partial Public Class FormMain
     ''' <summary>
     ''' The file name is cleared so no earlier name is offered.
     ''' </summary>
-    Private Sub TestToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles mnuExportImageToTiff.Click
+    Private Sub mnuExportImageToTiff_Click(sender As System.Object, e As System.EventArgs) Handles mnuExportImageToTiff.Click
         SaveFileDialog1.FileName = ""
         SaveFileDialog1.ShowDialog()
     End Sub

@@ -14,7 +14,6 @@ Partial Public Class FormMain
         ' Index k here pairs with LUT(k + 1), im16Channel(k + 1) and im16BGR(k + 1).
         Dim aCheckbox = New CheckBox() {CheckBoxChannel1, CheckBoxChannel2, CheckBoxChannel3, CheckBoxChannel4, CheckBoxChannel5, CheckBoxChannel6}
 
-        Dim timerx As Stopwatch = New Stopwatch()
         ' Ranges cover pixel indices 0 to im16Channel1.Length - 1. Every channel, and a third of
         ' im16Overlay and of each im16BGR array, must be at least this long. The ranges do not
         ' overlap, so no two workers write the same overlay element.
@@ -22,9 +21,9 @@ Partial Public Class FormMain
 
         ' True until some ticked channel has filled the overlay. The channel that clears it writes
         ' over the old contents, and every later channel blends.
-        Dim started As Boolean = True
+        Dim bFirstChannel As Boolean = True
         If aCheckbox(0).Checked Then
-            started = False
+            bFirstChannel = False
             ' Parallel.ForEach returns only after all ranges finish. Each channel's pass is
             ' therefore complete before the next pass reads im16Overlay.
             Parallel.ForEach(parts,
@@ -52,8 +51,8 @@ Partial Public Class FormMain
         ' Channels 2 to 6 repeat this pattern. They fill if nothing earlier was ticked, and
         ' otherwise blend.
         If aCheckbox(1).Checked Then
-            If started Then
-                started = False
+            If bFirstChannel Then
+                bFirstChannel = False
                 Parallel.ForEach(parts,
                 Sub(range, loopState)
                     For i As Integer = range.Item1 To range.Item2 - 1
@@ -103,8 +102,8 @@ Partial Public Class FormMain
         End If
 
         If aCheckbox(2).Checked Then
-            If started Then
-                started = False
+            If bFirstChannel Then
+                bFirstChannel = False
                 Parallel.ForEach(parts,
                 Sub(range, loopState)
                     For i As Integer = range.Item1 To range.Item2 - 1
@@ -145,8 +144,8 @@ Partial Public Class FormMain
         End If
 
         If aCheckbox(3).Checked Then
-            If started Then
-                started = False
+            If bFirstChannel Then
+                bFirstChannel = False
                 Parallel.ForEach(parts,
                 Sub(range, loopState)
                     For i As Integer = range.Item1 To range.Item2 - 1
@@ -187,8 +186,8 @@ Partial Public Class FormMain
 
 
         If aCheckbox(4).Checked Then
-            If started Then
-                started = False
+            If bFirstChannel Then
+                bFirstChannel = False
                 Parallel.ForEach(parts,
                 Sub(range, loopState)
                     For i As Integer = range.Item1 To range.Item2 - 1
@@ -228,8 +227,8 @@ Partial Public Class FormMain
         End If
 
         If aCheckbox(5).Checked Then
-            If started Then
-                started = False
+            If bFirstChannel Then
+                bFirstChannel = False
 
 
                 Parallel.ForEach(parts,

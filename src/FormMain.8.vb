@@ -13,7 +13,6 @@ Partial Public Class FormMain
     Private Sub opOverlayColor8()
         Dim cb As CheckBox() = New CheckBox() {CheckBoxChannel1, CheckBoxChannel2, CheckBoxChannel3, CheckBoxChannel4, CheckBoxChannel5, CheckBoxChannel6}
 
-        Dim swatch As New Stopwatch
 
         ' Splits the pixel indexes 0 to imChannel1.Length - 1 into ranges for the parallel loops.
         ' Every channel array must have at least that many pixels, and imOverlay and each imBGRn
@@ -23,11 +22,11 @@ Partial Public Class FormMain
 
         ' Stays True until the first checked channel has been written. That channel copies its
         ' values instead of mixing, so stale overlay data never gets blended in.
-        Dim bSingleLoop As Boolean
-        bSingleLoop = True
+        Dim bFirstChannel As Boolean
+        bFirstChannel = True
 
         If cb(0).Checked Then
-            bSingleLoop = False
+            bFirstChannel = False
             ' Each range writes only the three bytes of its own pixels, so the ranges need no
             ' locking. ForEach returns only when every range is done, so the next channel always
             ' reads a finished overlay.
@@ -50,8 +49,8 @@ Partial Public Class FormMain
         End If
 
         If cb(1).Checked Then
-            If bSingleLoop Then
-                bSingleLoop = False
+            If bFirstChannel Then
+                bFirstChannel = False
                 Threading.Tasks.Parallel.ForEach(rangePartitioner, Sub(ByVal range As Tuple(Of Integer, Integer), ByVal LoopState As ParallelLoopState)
                                                                        For idx = range.Item1 To range.Item2 - 1
                                                                            If LUT(2) = "Gray" Then
@@ -74,19 +73,18 @@ Partial Public Class FormMain
                                                                        For idx = range.Item1 To range.Item2 - 1
                                                                            If LUT(2) = "Gray" Then
                                                                                ' The overlay and channel are passed in R, G, B byte
-                                                                               ' order (offsets +2, +1, 0). The outputs come back
-                                                                               ' in the order R, B, G.
-                                                                               MixRGB(imOverlay(3 * idx + 2), imOverlay(3 * idx + 1), imOverlay(3 * idx), imChannel2(idx), imChannel2(idx), imChannel2(idx), R, B, G, 255)
+                                                                               ' order (offsets +2, +1, 0), and so are the outputs.
+                                                                               MixRGB(imOverlay(3 * idx + 2), imOverlay(3 * idx + 1), imOverlay(3 * idx), imChannel2(idx), imChannel2(idx), imChannel2(idx), R, G, B, 255)
                                                                            Else
-                                                                               MixRGB(imOverlay(3 * idx + 2), imOverlay(3 * idx + 1), imOverlay(3 * idx), imBGR2(3 * idx + 2), imBGR2(3 * idx + 1), imBGR2(3 * idx), R, B, G, 255)
+                                                                               MixRGB(imOverlay(3 * idx + 2), imOverlay(3 * idx + 1), imOverlay(3 * idx), imBGR2(3 * idx + 2), imBGR2(3 * idx + 1), imBGR2(3 * idx), R, G, B, 255)
                                                                            End If
                                                                            ' The third output goes to byte 3*idx, the second to
                                                                            ' 3*idx+1 and the first to 3*idx+2. If the argument
                                                                            ' order above changes, these stores must change with
                                                                            ' it. CByte raises OverflowException for any result
                                                                            ' outside 0 to 255.
-                                                                           imOverlay(3 * idx) = CByte(G)
-                                                                           imOverlay(3 * idx + 1) = CByte(B)
+                                                                           imOverlay(3 * idx) = CByte(B)
+                                                                           imOverlay(3 * idx + 1) = CByte(G)
                                                                            imOverlay(3 * idx + 2) = CByte(R)
                                                                        Next idx
                                                                    End Sub)
@@ -94,8 +92,8 @@ Partial Public Class FormMain
         End If
 
         If cb(2).Checked Then
-            If bSingleLoop Then
-                bSingleLoop = False
+            If bFirstChannel Then
+                bFirstChannel = False
                 Threading.Tasks.Parallel.ForEach(rangePartitioner, Sub(ByVal range As Tuple(Of Integer, Integer), ByVal LoopState As ParallelLoopState)
                                                                        For idx = range.Item1 To range.Item2 - 1
                                                                            If LUT(3) = "Gray" Then
@@ -114,12 +112,12 @@ Partial Public Class FormMain
                                                                        Dim R As Integer, G As Integer, B As Integer
                                                                        For idx = range.Item1 To range.Item2 - 1
                                                                            If LUT(3) = "Gray" Then
-                                                                               MixRGB(imOverlay(3 * idx + 2), imOverlay(3 * idx + 1), imOverlay(3 * idx), imChannel3(idx), imChannel3(idx), imChannel3(idx), R, B, G, 255)
+                                                                               MixRGB(imOverlay(3 * idx + 2), imOverlay(3 * idx + 1), imOverlay(3 * idx), imChannel3(idx), imChannel3(idx), imChannel3(idx), R, G, B, 255)
                                                                            Else
-                                                                               MixRGB(imOverlay(3 * idx + 2), imOverlay(3 * idx + 1), imOverlay(3 * idx), imBGR3(3 * idx + 2), imBGR3(3 * idx + 1), imBGR3(3 * idx), R, B, G, 255)
+                                                                               MixRGB(imOverlay(3 * idx + 2), imOverlay(3 * idx + 1), imOverlay(3 * idx), imBGR3(3 * idx + 2), imBGR3(3 * idx + 1), imBGR3(3 * idx), R, G, B, 255)
                                                                            End If
-                                                                           imOverlay(3 * idx) = CByte(G)
-                                                                           imOverlay(3 * idx + 1) = CByte(B)
+                                                                           imOverlay(3 * idx) = CByte(B)
+                                                                           imOverlay(3 * idx + 1) = CByte(G)
                                                                            imOverlay(3 * idx + 2) = CByte(R)
                                                                        Next idx
                                                                    End Sub)
@@ -127,8 +125,8 @@ Partial Public Class FormMain
         End If
 
         If cb(3).Checked Then
-            If bSingleLoop Then
-                bSingleLoop = False
+            If bFirstChannel Then
+                bFirstChannel = False
                 Threading.Tasks.Parallel.ForEach(rangePartitioner, Sub(ByVal range As Tuple(Of Integer, Integer), ByVal LoopState As ParallelLoopState)
                                                                        For idx = range.Item1 To range.Item2 - 1
                                                                            If LUT(4) = "Gray" Then
@@ -147,12 +145,12 @@ Partial Public Class FormMain
                                                                        Dim R As Integer, G As Integer, B As Integer
                                                                        For idx = range.Item1 To range.Item2 - 1
                                                                            If LUT(4) = "Gray" Then
-                                                                               MixRGB(imOverlay(3 * idx + 2), imOverlay(3 * idx + 1), imOverlay(3 * idx), imChannel4(idx), imChannel4(idx), imChannel4(idx), R, B, G, 255)
+                                                                               MixRGB(imOverlay(3 * idx + 2), imOverlay(3 * idx + 1), imOverlay(3 * idx), imChannel4(idx), imChannel4(idx), imChannel4(idx), R, G, B, 255)
                                                                            Else
-                                                                               MixRGB(imOverlay(3 * idx + 2), imOverlay(3 * idx + 1), imOverlay(3 * idx), imBGR4(3 * idx + 2), imBGR4(3 * idx + 1), imBGR4(3 * idx), R, B, G, 255)
+                                                                               MixRGB(imOverlay(3 * idx + 2), imOverlay(3 * idx + 1), imOverlay(3 * idx), imBGR4(3 * idx + 2), imBGR4(3 * idx + 1), imBGR4(3 * idx), R, G, B, 255)
                                                                            End If
-                                                                           imOverlay(3 * idx) = CByte(G)
-                                                                           imOverlay(3 * idx + 1) = CByte(B)
+                                                                           imOverlay(3 * idx) = CByte(B)
+                                                                           imOverlay(3 * idx + 1) = CByte(G)
                                                                            imOverlay(3 * idx + 2) = CByte(R)
                                                                        Next idx
                                                                    End Sub)
@@ -160,8 +158,8 @@ Partial Public Class FormMain
         End If
 
         If cb(4).Checked Then
-            If bSingleLoop Then
-                bSingleLoop = False
+            If bFirstChannel Then
+                bFirstChannel = False
                 Threading.Tasks.Parallel.ForEach(rangePartitioner, Sub(ByVal range As Tuple(Of Integer, Integer), ByVal LoopState As ParallelLoopState)
                                                                        For idx = range.Item1 To range.Item2 - 1
                                                                            If LUT(5) = "Gray" Then
@@ -180,12 +178,12 @@ Partial Public Class FormMain
                                                                        Dim R As Integer, G As Integer, B As Integer
                                                                        For idx = range.Item1 To range.Item2 - 1
                                                                            If LUT(5) = "Gray" Then
-                                                                               MixRGB(imOverlay(3 * idx + 2), imOverlay(3 * idx + 1), imOverlay(3 * idx), imChannel5(idx), imChannel5(idx), imChannel5(idx), R, B, G, 255)
+                                                                               MixRGB(imOverlay(3 * idx + 2), imOverlay(3 * idx + 1), imOverlay(3 * idx), imChannel5(idx), imChannel5(idx), imChannel5(idx), R, G, B, 255)
                                                                            Else
-                                                                               MixRGB(imOverlay(3 * idx + 2), imOverlay(3 * idx + 1), imOverlay(3 * idx), imBGR5(3 * idx + 2), imBGR5(3 * idx + 1), imBGR5(3 * idx), R, B, G, 255)
+                                                                               MixRGB(imOverlay(3 * idx + 2), imOverlay(3 * idx + 1), imOverlay(3 * idx), imBGR5(3 * idx + 2), imBGR5(3 * idx + 1), imBGR5(3 * idx), R, G, B, 255)
                                                                            End If
-                                                                           imOverlay(3 * idx) = CByte(G)
-                                                                           imOverlay(3 * idx + 1) = CByte(B)
+                                                                           imOverlay(3 * idx) = CByte(B)
+                                                                           imOverlay(3 * idx + 1) = CByte(G)
                                                                            imOverlay(3 * idx + 2) = CByte(R)
                                                                        Next idx
                                                                    End Sub)
@@ -193,8 +191,8 @@ Partial Public Class FormMain
         End If
 
         If cb(5).Checked Then
-            If bSingleLoop Then
-                bSingleLoop = False
+            If bFirstChannel Then
+                bFirstChannel = False
                 Threading.Tasks.Parallel.ForEach(rangePartitioner, Sub(ByVal range As Tuple(Of Integer, Integer), ByVal LoopState As ParallelLoopState)
                                                                        For idx = range.Item1 To range.Item2 - 1
                                                                            If LUT(6) = "Gray" Then
@@ -213,12 +211,12 @@ Partial Public Class FormMain
                                                                        Dim R As Integer, G As Integer, B As Integer
                                                                        For idx = range.Item1 To range.Item2 - 1
                                                                            If LUT(6) = "Gray" Then
-                                                                               MixRGB(imOverlay(3 * idx + 2), imOverlay(3 * idx + 1), imOverlay(3 * idx), imChannel6(idx), imChannel6(idx), imChannel6(idx), R, B, G, 255)
+                                                                               MixRGB(imOverlay(3 * idx + 2), imOverlay(3 * idx + 1), imOverlay(3 * idx), imChannel6(idx), imChannel6(idx), imChannel6(idx), R, G, B, 255)
                                                                            Else
-                                                                               MixRGB(imOverlay(3 * idx + 2), imOverlay(3 * idx + 1), imOverlay(3 * idx), imBGR6(3 * idx + 2), imBGR6(3 * idx + 1), imBGR6(3 * idx), R, B, G, 255)
+                                                                               MixRGB(imOverlay(3 * idx + 2), imOverlay(3 * idx + 1), imOverlay(3 * idx), imBGR6(3 * idx + 2), imBGR6(3 * idx + 1), imBGR6(3 * idx), R, G, B, 255)
                                                                            End If
-                                                                           imOverlay(3 * idx) = CByte(G)
-                                                                           imOverlay(3 * idx + 1) = CByte(B)
+                                                                           imOverlay(3 * idx) = CByte(B)
+                                                                           imOverlay(3 * idx + 1) = CByte(G)
                                                                            imOverlay(3 * idx + 2) = CByte(R)
                                                                        Next idx
                                                                    End Sub)
@@ -227,7 +225,7 @@ Partial Public Class FormMain
     End Sub
 
 
-    Private Sub OriginalHotToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles OriginalToolStripMenuItem.Click
+    Private Sub OriginalToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles OriginalToolStripMenuItem.Click
         Dim nIndex As Integer
         ' Reads the channel number from the last character of the name of the control that opened
         ' the context menu. That name must end in a digit from 1 to 6, or the conversion or the
@@ -253,16 +251,16 @@ Partial Public Class FormMain
             Case Else
                 b.Color = Color.Red
         End Select
-        Dim LowerSize As Int64
+        Dim brushEnd As Int64
         ' The circle is centred on Maximum\2 with a radius of Value\2. For example, Maximum 100
-        ' and Value 30 give LowerSize 65 and UpperSize 35, so the rectangle is (35, 35, 30, 30).
+        ' and Value 30 give brushEnd 65 and brushStart 35, so the rectangle is (35, 35, 30, 30).
         ' An odd Value such as 31 also draws 30 across.
-        LowerSize = Convert.ToInt64(NumericUpDownBrushSize.Maximum) \ 2 + Convert.ToInt64(NumericUpDownBrushSize.Value) \ 2
-        Dim UpperSize As Int64
-        UpperSize = Convert.ToInt64(NumericUpDownBrushSize.Maximum) \ 2 - Convert.ToInt64(NumericUpDownBrushSize.Value) \ 2
+        brushEnd = Convert.ToInt64(NumericUpDownBrushSize.Maximum) \ 2 + Convert.ToInt64(NumericUpDownBrushSize.Value) \ 2
+        Dim brushStart As Int64
+        brushStart = Convert.ToInt64(NumericUpDownBrushSize.Maximum) \ 2 - Convert.ToInt64(NumericUpDownBrushSize.Value) \ 2
         ' The centre sits at Maximum\2 pixels, so the preview is centred only when the picture box
         ' is about Maximum pixels across.
-        Dim rect As New Rectangle(UpperSize, UpperSize, LowerSize - UpperSize, LowerSize - UpperSize)
+        Dim rect As New Rectangle(brushStart, brushStart, brushEnd - brushStart, brushEnd - brushStart)
         ' Clears the box first so that a smaller circle does not leave the larger one behind it.
         e.Graphics.Clear(SystemColors.AppWorkspace)
         e.Graphics.FillEllipse(b, rect)
@@ -377,21 +375,19 @@ Partial Public Class FormMain
     ''' </summary>
     Private Sub ResetRange(nIndex As Integer)
         Dim rb As ZzzzRangeBar() = New ZzzzRangeBar() {RangeBar1, RangeBar2, RangeBar3, RangeBar4, RangeBar5, RangeBar6}
-        Dim bt As Button() = New Button() {ButtonRange1, ButtonRange2, ButtonRange3, ButtonRange4, ButtonRange5, ButtonRange6}
-        Dim cb As CheckBox() = New CheckBox() {CheckBoxChannel1, CheckBoxChannel2, CheckBoxChannel3, CheckBoxChannel4, CheckBoxChannel5, CheckBoxChannel6}
 
         ' The full span 0 to Max is set first, and the range is pulled inside the global limits
         ' before the totals shrink to those limits.
         rb(nIndex - 1).TotalMaximum = imInfo.Channel(nIndex).Max
         rb(nIndex - 1).TotalMinimum = 0
         If rb(nIndex - 1).RangeMaximum > imChanGlobalMax(nIndex) Then
-            rb(nIndex - 1).RangeMaximum = CInt(imChanGlobalMax(nIndex))
+            rb(nIndex - 1).RangeMaximum = imChanGlobalMax(nIndex)
         End If
         If rb(nIndex - 1).RangeMinimum < imChanGlobalMin(nIndex) Then
-            rb(nIndex - 1).RangeMinimum = CInt(imChanGlobalMin(nIndex))
+            rb(nIndex - 1).RangeMinimum = imChanGlobalMin(nIndex)
         End If
-        rb(nIndex - 1).TotalMaximum = CInt(imChanGlobalMax(nIndex))
-        rb(nIndex - 1).TotalMinimum = CInt(imChanGlobalMin(nIndex))
+        rb(nIndex - 1).TotalMaximum = imChanGlobalMax(nIndex)
+        rb(nIndex - 1).TotalMinimum = imChanGlobalMin(nIndex)
         ' DivisionNum is 100 in the narrowed view and 10 in the full view.
         rb(nIndex - 1).DivisionNum = 100
     End Sub
@@ -419,13 +415,13 @@ Partial Public Class FormMain
                 ' The selected range is clamped into the global limits before the totals are
                 ' narrowed, so the range stays inside the new totals.
                 If rb(nIndex - 1).RangeMaximum > imChanGlobalMax(nIndex) Then
-                    rb(nIndex - 1).RangeMaximum = CInt(imChanGlobalMax(nIndex))
+                    rb(nIndex - 1).RangeMaximum = imChanGlobalMax(nIndex)
                 End If
                 If rb(nIndex - 1).RangeMinimum < imChanGlobalMin(nIndex) Then
-                    rb(nIndex - 1).RangeMinimum = CInt(imChanGlobalMin(nIndex))
+                    rb(nIndex - 1).RangeMinimum = imChanGlobalMin(nIndex)
                 End If
-                rb(nIndex - 1).TotalMaximum = CInt(imChanGlobalMax(nIndex))
-                rb(nIndex - 1).TotalMinimum = CInt(imChanGlobalMin(nIndex))
+                rb(nIndex - 1).TotalMaximum = imChanGlobalMax(nIndex)
+                rb(nIndex - 1).TotalMinimum = imChanGlobalMin(nIndex)
                 rb(nIndex - 1).DivisionNum = 100
                 bt(nIndex - 1).ImageIndex = 3
             Else

@@ -22,7 +22,7 @@ Partial Public Class FormMain
         ' determin zoomfactor for interpolated display
         Dim resample As ResampleType
         ' Bicubic or nearest applies to the manual zoom and to export sizing; the automatic fit
-        ' further down passes 0 rather than this value.
+        ' further down passes PG_RESAMPLE_NEAREST rather than this value.
         If CheckBoxZoomInterpolation.Checked Then
             resample = ResampleType.PG_RESAMPLE_BICUBIC
         Else
@@ -46,7 +46,6 @@ Partial Public Class FormMain
             cwse = w
             chse = h
 
-            Dim PasteX, PasteY As Long
             ' Cleared once per pass, before the first DrawArea call below.
             AreaOK = False
             ' Show channel 1
@@ -167,7 +166,7 @@ Partial Public Class FormMain
                                     ch = 2 * (imCh1.Height \ 2)
                                     cw = 2 * (imCh1.Height * imCh1.ImageWidth / imCh1.ImageHeight \ 2)
                                 End If
-                                imCh1.OpResizeEx(CShort(cw), CShort(ch), 0, False)
+                                imCh1.OpResizeEx(CShort(cw), CShort(ch), ResampleType.PG_RESAMPLE_NEAREST, False)
                             End If
                         Else
                             ' Export sizing: the width is eW as given, and the height follows the
@@ -288,7 +287,7 @@ Partial Public Class FormMain
                                     ch = 2 * (imCh2.Height \ 2)
                                     cw = 2 * (imCh2.Height * imCh2.ImageWidth / imCh2.ImageHeight \ 2)
                                 End If
-                                imCh2.OpResizeEx(CShort(cw), CShort(ch), 0, False)
+                                imCh2.OpResizeEx(CShort(cw), CShort(ch), ResampleType.PG_RESAMPLE_NEAREST, False)
                             End If
                         Else
                             cw = eW
@@ -393,7 +392,7 @@ Partial Public Class FormMain
                                     ch = 2 * (imCh3.Height \ 2)
                                     cw = 2 * (imCh3.Height * imCh3.ImageWidth / imCh3.ImageHeight \ 2)
                                 End If
-                                imCh3.OpResizeEx(CShort(cw), CShort(ch), 0, False)
+                                imCh3.OpResizeEx(CShort(cw), CShort(ch), ResampleType.PG_RESAMPLE_NEAREST, False)
                             End If
                         Else
                             cw = eW
@@ -498,7 +497,7 @@ Partial Public Class FormMain
                                     ch = 2 * (imCh4.Height \ 2)
                                     cw = 2 * (imCh4.Height * imCh4.ImageWidth / imCh4.ImageHeight \ 2)
                                 End If
-                                imCh4.OpResizeEx(CShort(cw), CShort(ch), 0, False)
+                                imCh4.OpResizeEx(CShort(cw), CShort(ch), ResampleType.PG_RESAMPLE_NEAREST, False)
                             End If
                         Else
                             cw = eW
@@ -604,7 +603,7 @@ Partial Public Class FormMain
                                     ch = 2 * (imCh5.Height \ 2)
                                     cw = 2 * (imCh5.Height * imCh5.ImageWidth / imCh5.ImageHeight \ 2)
                                 End If
-                                imCh5.OpResizeEx(CShort(cw), CShort(ch), 0, False)
+                                imCh5.OpResizeEx(CShort(cw), CShort(ch), ResampleType.PG_RESAMPLE_NEAREST, False)
                             End If
                         Else
                             cw = eW
@@ -709,7 +708,7 @@ Partial Public Class FormMain
                                     ch = 2 * (imCh6.Height \ 2)
                                     cw = 2 * (imCh6.Height * imCh6.ImageWidth / imCh6.ImageHeight \ 2)
                                 End If
-                                imCh6.OpResizeEx(CShort(cw), CShort(ch), 0, False)
+                                imCh6.OpResizeEx(CShort(cw), CShort(ch), ResampleType.PG_RESAMPLE_NEAREST, False)
                             End If
                         Else
                             cw = eW
@@ -787,7 +786,7 @@ Partial Public Class FormMain
                                 ch = 2 * (imX.Height \ 2)
                                 cw = 2 * (imX.Height * imX.ImageWidth / imX.ImageHeight \ 2)
                             End If
-                            imX.OpResizeEx(CShort(cw), CShort(ch), 0, False)
+                            imX.OpResizeEx(CShort(cw), CShort(ch), ResampleType.PG_RESAMPLE_NEAREST, False)
                         End If
                     Else
                         cw = eW
