@@ -189,51 +189,51 @@ Partial Public Class FormMain
                 imInfo.Channel(3).Color = GetChannelColor(imInfo.Channel(3).LUTName)
               End If
 
-              Dim s6() As String = Split(xMag, ";"), Dim6 As Integer
+              Dim s6() As String = Split(xMag, ";"), iDim As Integer
 
-              Dim6 = 0
-              Dim6 += 1
-              imInfo.Dimension(Dim6).DimID = 1
-              imInfo.Dimension(Dim6).BytesInc = CLng(imInfo.Channel(1).Resolution / 8)
-              imInfo.Dimension(Dim6).NumberOfElements = imWidth
+              iDim = 0
+              iDim += 1
+              imInfo.Dimension(iDim).DimID = 1
+              imInfo.Dimension(iDim).BytesInc = CLng(imInfo.Channel(1).Resolution / 8)
+              imInfo.Dimension(iDim).NumberOfElements = imWidth
               If s6.Length > 2 Then
-                imInfo.Dimension(Dim6).Length = CDbl(imWidth * s6(9) * 0.001)
+                imInfo.Dimension(iDim).Length = CDbl(imWidth * s6(9) * 0.001)
               Else
-                imInfo.Dimension(Dim6).Length = CDbl(imWidth * 1 * 0.001)
+                imInfo.Dimension(iDim).Length = imWidth * 1 * 0.001
               End If
-              imInfo.Dimension(Dim6).Unit = "m"
+              imInfo.Dimension(iDim).Unit = "m"
 
-              Dim6 += 1
-              imInfo.Dimension(Dim6).DimID = 2
-              imInfo.Dimension(Dim6).BytesInc = CLng(imWidth * imInfo.Channel(1).Resolution / 8)
-              imInfo.Dimension(Dim6).NumberOfElements = imHeight
+              iDim += 1
+              imInfo.Dimension(iDim).DimID = 2
+              imInfo.Dimension(iDim).BytesInc = CLng(imWidth * imInfo.Channel(1).Resolution / 8)
+              imInfo.Dimension(iDim).NumberOfElements = imHeight
               If s6.Length > 2 Then
-                imInfo.Dimension(Dim6).Length = CDbl(imHeight * s6(10) * 0.001)
+                imInfo.Dimension(iDim).Length = CDbl(imHeight * s6(10) * 0.001)
               Else
-                imInfo.Dimension(Dim6).Length = CDbl(imHeight * 1 * 0.001)
+                imInfo.Dimension(iDim).Length = imHeight * 1 * 0.001
               End If
-              imInfo.Dimension(Dim6).Unit = "m"
+              imInfo.Dimension(iDim).Unit = "m"
 
-              Dim6 += 1
-              imInfo.Dimension(Dim6).DimID = 3
-              imInfo.Dimension(Dim6).BytesInc = CLng(imWidth * imHeight * imInfo.Channel(1).Resolution / 8)
-              imInfo.Dimension(Dim6).NumberOfElements = zStack
+              iDim += 1
+              imInfo.Dimension(iDim).DimID = 3
+              imInfo.Dimension(iDim).BytesInc = CLng(imWidth * imHeight * imInfo.Channel(1).Resolution / 8)
+              imInfo.Dimension(iDim).NumberOfElements = zStack
               If s6.Length > 2 Then
-                imInfo.Dimension(Dim6).Length = CDbl(zStack * s6(11) * 0.001)
+                imInfo.Dimension(iDim).Length = CDbl(zStack * s6(11) * 0.001)
               Else
-                imInfo.Dimension(Dim6).Length = CDbl(zStack * 4 * 0.001)
+                imInfo.Dimension(iDim).Length = zStack * 4 * 0.001
               End If
-              imInfo.Dimension(Dim6).Unit = "m"
+              imInfo.Dimension(iDim).Unit = "m"
               If zStack > 1 Then
                 bStack = True
-                numZ = imInfo.Dimension(Dim6).NumberOfElements
-                imInfo.DimensionZ = Dim6
+                numZ = imInfo.Dimension(iDim).NumberOfElements
+                imInfo.DimensionZ = iDim
               End If
 
               If zStack > 1 Then
-                imInfo.Dimensions = Dim6
+                imInfo.Dimensions = iDim
               Else
-                imInfo.Dimensions = Dim6 - 1
+                imInfo.Dimensions = iDim - 1
               End If
               imInfo.Memory.File = nodeFile
               imInfo.Memory.Size = CLng(imWidth * imHeight * zStack * imInfo.Channel(1).Resolution / 8 * imInfo.Channels)
@@ -288,19 +288,19 @@ Partial Public Class FormMain
               y += 1
               imInfo.Dimension(y).DimID = 1 ' Columns
               imInfo.Dimension(y).NumberOfElements = zPages
-              imInfo.Dimension(y).Length = CDbl(zPages * 7.4 / lMag * 0.000001) 'Size X of CCD camera = 7.4 microns
+              imInfo.Dimension(y).Length = zPages * 7.4 / lMag * 0.000001 'Size X of CCD camera = 7.4 microns
               imInfo.Dimension(y).Unit = "m"
 
               y += 1
               imInfo.Dimension(y).DimID = 2 ' Rows
               imInfo.Dimension(y).NumberOfElements = cPages
-              imInfo.Dimension(y).Length = CDbl(cPages * 7.4 / lMag * 0.000001) 'Size Y of CCD camera = 7.4 microns
+              imInfo.Dimension(y).Length = cPages * 7.4 / lMag * 0.000001 'Size Y of CCD camera = 7.4 microns
               imInfo.Dimension(y).Unit = "m"
 
               y += 1
               imInfo.Dimension(y).DimID = 4 ' Time
               imInfo.Dimension(y).NumberOfElements = tPages
-              imInfo.Dimension(y).Length = CDbl(60 * 60 * 72)
+              imInfo.Dimension(y).Length = 60 * 60 * 72
               imInfo.Dimension(y).Unit = "s"
 
               imInfo.DimensionTime = y
@@ -392,9 +392,9 @@ Partial Public Class FormMain
               ReDim imInfo.RelativeTimeStampMinutes(imInfo.Dimension(imInfo.DimensionTime).NumberOfElements)
               ReDim imInfo.RelativeTimeStampHours(imInfo.Dimension(imInfo.DimensionTime).NumberOfElements)
               xNode = xDoc.SelectSingleNode("/Data/Image/TimeStampList")
-              Dim HEXessccsoTimestamp() As String = Split(xNode.InnerText, " ")
+              Dim hexTimeStamps() As String = Split(xNode.InnerText, " ")
               For z = 0 To imInfo.Dimension(imInfo.DimensionTime).NumberOfElements - 1
-                imInfo.TimeStamp(z) = DateTime.FromFileTime(Convert.ToInt64(HEXessccsoTimestamp(z * imInfo.Channels), 16))
+                imInfo.TimeStamp(z) = DateTime.FromFileTime(Convert.ToInt64(hexTimeStamps(z * imInfo.Channels), 16))
                 If z > 0 Then
                   imInfo.RelativeTimeStampSeconds(z) = imInfo.TimeStamp(z).Subtract(imInfo.TimeStamp(0)).TotalMilliseconds / 1000
                   imInfo.RelativeTimeStampMinutes(z) = imInfo.RelativeTimeStampSeconds(z) / 60
@@ -573,10 +573,10 @@ Partial Public Class FormMain
             ReDim imInfo.RelativeTimeStampHours(imInfo.Dimension(imInfo.DimensionTime).NumberOfElements)
             xNode = xDoc.SelectSingleNode("/container/Data/Image/TimeStampList")
             If Not IsNothing(xNode) Then
-              Dim HEXessccsoTimestamp() As String = Split(xNode.InnerText, " ")
-              If HEXessccsoTimestamp.Length > 1 Then 'Because old LAS X Numbers
+              Dim hexTimeStamps() As String = Split(xNode.InnerText, " ")
+              If hexTimeStamps.Length > 1 Then 'Because old LAS X Numbers
                 For z = 0 To imInfo.Dimension(imInfo.DimensionTime).NumberOfElements - 1
-                  imInfo.TimeStamp(z) = DateTime.FromFileTime(Convert.ToInt64(HEXessccsoTimestamp(z * imInfo.Channels), 16))
+                  imInfo.TimeStamp(z) = DateTime.FromFileTime(Convert.ToInt64(hexTimeStamps(z * imInfo.Channels), 16))
                   If z > 0 Then
                     imInfo.RelativeTimeStampSeconds(z) = imInfo.TimeStamp(z).Subtract(imInfo.TimeStamp(0)).TotalMilliseconds / 1000
                     imInfo.RelativeTimeStampMinutes(z) = imInfo.RelativeTimeStampSeconds(z) / 60
@@ -661,7 +661,7 @@ Partial Public Class FormMain
         RangeBar6.TotalMaximum = CInt(imInfo.Channel(6).Max)
         RangeBar6.RangeMaximum = CInt(GetSettingNumber("Ch6max", imInfo.Channel(6).Max))
 
-        For iChan = 1 To 6
+        For iChan = 1 To MaxChannels
           imChanGlobalMin(iChan) = 0
           imChanGlobalMax(iChan) = 0
         Next iChan

@@ -131,17 +131,17 @@ L0:
          ' clears it and any frames left from an earlier run, so the numbered sequence holds only
          ' this export's frames.
          Kill(Path.GetTempPath & "ffmpegTemp*.tif")
-         Dim sFirstFrame As Integer
-         Dim sLastFrame As Integer
+         Dim nFirstFrame As Integer
+         Dim nLastFrame As Integer
          If RadioButtonMovieFull.Checked Then
-            sFirstFrame = 0
+            nFirstFrame = 0
             ' A full export covers time indices 0 to count-1.
-            sLastFrame = imInfo.Dimension(imInfo.DimensionTime).NumberOfElements - 1
+            nLastFrame = imInfo.Dimension(imInfo.DimensionTime).NumberOfElements - 1
          Else
-            sFirstFrame = NumericUpDownExportMovie1.Value
-            sLastFrame = NumericUpDownExportMovie2.Value
+            nFirstFrame = NumericUpDownExportMovie1.Value
+            nLastFrame = NumericUpDownExportMovie2.Value
          End If
-         For i = sFirstFrame To sLastFrame
+         For i = nFirstFrame To nLastFrame
             AddToMovieLog("Writing Frame: " & i)
             Application.DoEvents()
             CurPos = i
@@ -172,7 +172,7 @@ L0:
          If CancelExportMovie = False Then
             ' Frame files are numbered by their time index, so ffmpeg needs the first index as its
             ' start number to find the first file.
-            MovieCreate(sVideoFile, Me.cmbProfile.Text, Me.cmbPreset.Text, Me.cmbTune.Text, Path.GetTempPath() & "ffmpegTemp%04d.tif", NumericUpDownMovieFPS.Value, sFirstFrame)
+            MovieCreate(sVideoFile, Me.cmbProfile.Text, Me.cmbPreset.Text, Me.cmbTune.Text, Path.GetTempPath() & "ffmpegTemp%04d.tif", NumericUpDownMovieFPS.Value, nFirstFrame)
          End If
          AddToMovieLog("-----")
       End If
@@ -456,7 +456,6 @@ L0:
 
    Private Sub ML(sCommand As String)
       Dim sReply As String
-      sReply = ""
       sReply = Matlab.Execute(sCommand)
       If Len(sReply) > 0 Then
          ' The literal "\n" in MATLAB replies is turned into line breaks.
@@ -492,7 +491,7 @@ L0:
       End If
    End Sub
 
-   Private Sub ToolStripMenuItemROISet_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripMenuItemSetROI.Click
+   Private Sub ToolStripMenuItemSetROI_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripMenuItemSetROI.Click
       SetROI()
    End Sub
 

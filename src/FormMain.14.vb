@@ -5,9 +5,7 @@ Imports System.Runtime.InteropServices
 Partial Public Class FormMain
     Inherits System.Windows.Forms.Form
 
-    'Required by the Windows Form Designer
-
-    Private Sub ToolStripComboBoxROIheight_TextChanged(sender As Object, e As EventArgs) _
+    Private Sub ToolStripComboBoxRoiHeight_TextChanged(sender As Object, e As EventArgs) _
         Handles ToolStripComboBoxRoiHeight.TextChanged
         If (IsNumeric(ToolStripComboBoxRoiHeight.Text)) Then
             SetROI()
@@ -166,7 +164,7 @@ Partial Public Class FormMain
         ToolStripButtonMHandler(PolyImageProLib.ObjectModeType.FreeShapeMode)
     End Sub
 
-    Private Sub mnuExportAllImages_Click(sender As Object, e As EventArgs) Handles mnuExportAllImagesToTiff.Click
+    Private Sub mnuExportAllImagesToTiff_Click(sender As Object, e As EventArgs) Handles mnuExportAllImagesToTiff.Click
         Dim rs As DialogResult = FolderBrowserDialogExportAll.ShowDialog()
         ' A cancelled folder dialog leaves CurExport unchanged.
         If rs <> DialogResult.OK Then Return

@@ -33,7 +33,7 @@ Partial Public Class FormMain
     ''' </summary>
     Private Sub ImMouseDown(imBox As AxPolyImageProLib.AxImageBox2, e As AxPolyImageProLib._IImageBox2Events_MouseDownEvent)
         If imBox.ImageIsValid Then
-            If CurTool = "area" And e.button = 1 Then
+            If CurTool = "area" And e.button = PolyImageProMouseButton.LeftMouseButton Then
                 mDown = True
                 Dim p As Point = ImagePixel(e.x, e.y)
                 DrawBrush(e.x, e.y, RadioButtonARemove.Checked)
@@ -64,7 +64,7 @@ Partial Public Class FormMain
     ''' </summary>
     Private Sub ImMouseUp(imBox As AxPolyImageProLib.AxImageBox2, e As AxPolyImageProLib._IImageBox2Events_MouseUpEvent)
         If imBox.ImageIsValid Then
-            If CurTool = "count" And e.button = 1 Then
+            If CurTool = "count" And e.button = PolyImageProMouseButton.LeftMouseButton Then
                 ' Spots are stored in image pixels of the full frame, as DrawSpots reads them.
                 Dim p As Point = ImagePixel(e.x, e.y)
                 If RadioButtonCRemove.Checked Then
