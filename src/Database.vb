@@ -59,7 +59,6 @@ Module Database
                 cn.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & ToolsDatabase
                 cn.Open()
                 CreateTables(sDatabase)
-                ToolsDatabase = sDatabase
 
             Catch ex As System.Runtime.InteropServices.COMException
                 ' On failure the path is cleared and the shared connection stays closed.
@@ -222,24 +221,18 @@ Module Database
         Optional ByVal sLineWidth As Integer = 1, Optional ByVal sTextSize As Integer = 12,
         Optional ByVal sValue As String = "N/A") As Integer
 
-        Dim _X1, _X2, _Y1, _Y2 As Integer
-        _X1 = X1
-        _Y1 = Y1
-        _X2 = X2
-        _Y2 = Y2
-
-        If _X1 > _X2 Then SwapWith(_X1, _X2)
-        If _Y1 > _Y2 Then SwapWith(_Y1, _Y2)
+        If X1 > X2 Then SwapWith(X1, X2)
+        If Y1 > Y2 Then SwapWith(Y1, Y2)
 
         ' OleDb placeholders are positional and the parameter names are ignored. The parameters
         ' must be added in ? order: sType first, then sValue.
-        Dim oleDBCmd As New OleDbCommand("Insert Into Measure (Nr,sType,sColor,sLineWidth,sTextSize,X1,Y1,X2,Y2,sValue) Values(" & nr & ",?," & sColor & "," & sLineWidth & "," & sTextSize & "," & _X1 & "," & _Y1 & "," & _X2 & "," & _Y2 & ",?)", cn)
+        Dim oleDBCmd As New OleDbCommand("Insert Into Measure (Nr,sType,sColor,sLineWidth,sTextSize,X1,Y1,X2,Y2,sValue) Values(" & nr & ",?," & sColor & "," & sLineWidth & "," & sTextSize & "," & X1 & "," & Y1 & "," & X2 & "," & Y2 & ",?)", cn)
         oleDBCmd.Parameters.AddWithValue("@sType", If(sType, ""))
         oleDBCmd.Parameters.AddWithValue("@sValue", If(sValue, ""))
         oleDBCmd.ExecuteNonQuery()
         oleDBCmd.Parameters.Clear()
         'Find the id to return
-        oleDBCmd.CommandText = "Select id from Measure where Nr=" & nr & " And X1=" & _X1 & " And Y1=" & _Y1 & " And X2=" & _X2 & " And Y2=" & _Y2
+        oleDBCmd.CommandText = "Select id from Measure where Nr=" & nr & " And X1=" & X1 & " And Y1=" & Y1 & " And X2=" & X2 & " And Y2=" & Y2
         Dim oDR As OleDbDataReader = oleDBCmd.ExecuteReader
         If oDR.Read Then
             InsertM = oDR("id")
@@ -388,7 +381,7 @@ Module Database
     Public Function GetSpotsXY(ByVal nr As Integer, ByVal sClass As Integer, ByRef xyList() As Point) As Integer
         Dim oleDBCmd As OleDbCommand
         Dim oDR As OleDbDataReader
-        Dim nAantal, nLen As Integer
+        Dim nAantal As Integer
         Dim i As Integer
         oleDBCmd = New OleDbCommand("Select count(*) As Tel From imSpots where Nr=" & nr & " And sClass=" & sClass, cn)
         oDR = oleDBCmd.ExecuteReader()
@@ -397,7 +390,6 @@ Module Database
         nAantal = oDR.GetInt32(0)
         oDR.Close()
         If nAantal > 0 Then
-            nLen = nAantal
             ' The array is sized from the count query before the rows are read. ReDim replaces the
             ' caller's array, since xyList is ByRef.
             ReDim xyList(nAantal - 1)
@@ -410,7 +402,7 @@ Module Database
                 xyList(i).Y = oDR("y")
             Next
             oDR.Close()
-            GetSpotsXY = nLen
+            GetSpotsXY = nAantal
         Else
             GetSpotsXY = 0
         End If
@@ -424,15 +416,15 @@ Module Database
     Public Function CountSpots(ByVal nr As Integer, ByVal sClass As Integer) As Integer
         Dim oleDBCmd As OleDbCommand
         Dim oDR As OleDbDataReader
-        Dim nDBIndex As Integer
+        Dim nCount As Integer
         oleDBCmd = New OleDbCommand("Select count(*) As Tel From imSpots where Nr=" & nr & " And sClass=" & sClass, cn)
         oDR = oleDBCmd.ExecuteReader()
 
         oDR.Read()
-        nDBIndex = oDR.GetInt32(0)
+        nCount = oDR.GetInt32(0)
         oDR.Close()
-        If nDBIndex > 0 Then
-            CountSpots = nDBIndex
+        If nCount > 0 Then
+            CountSpots = nCount
         Else
             CountSpots = 0
         End If
@@ -484,7 +476,7 @@ Module Database
     Public Function GetAccSpotsXY(ByVal nr As Integer, ByVal sClass As Integer, ByRef xyList() As Point) As Integer
         Dim oleDBCmd As OleDbCommand
         Dim oDR As OleDbDataReader
-        Dim nAantal, nLen As Integer
+        Dim nAantal As Integer
         Dim i As Integer
         ' Every frame up to and including nr: the running total, as in CountAccSpots.
         oleDBCmd = New OleDbCommand("Select count(*) As Tel From imSpots where Nr<=" & nr & " And sClass=" & sClass, cn)
@@ -494,7 +486,6 @@ Module Database
         nAantal = oDR.GetInt32(0)
         oDR.Close()
         If nAantal > 0 Then
-            nLen = nAantal
             ReDim xyList(nAantal - 1)
             oleDBCmd.CommandText = "Select x, y From imSpots where Nr<=" & nr & " And sClass=" & sClass
             oDR = oleDBCmd.ExecuteReader()
@@ -505,7 +496,7 @@ Module Database
                 xyList(i).Y = oDR("y")
             Next
             oDR.Close()
-            GetAccSpotsXY = nLen
+            GetAccSpotsXY = nAantal
         Else
             GetAccSpotsXY = 0
         End If
@@ -516,16 +507,16 @@ Module Database
     Public Function CountAccSpots(ByVal nr As Integer, ByVal sClass As Integer) As Integer
         Dim oleDBCmd As OleDbCommand
         Dim oDR As OleDbDataReader
-        Dim nDBIndex As Integer
+        Dim nCount As Integer
         ' Running count over frames 0..nr for one class.
         oleDBCmd = New OleDbCommand("Select count(*) As Tel From imSpots where Nr<=" & nr & " And sClass=" & sClass, cn)
         oDR = oleDBCmd.ExecuteReader()
 
         oDR.Read()
-        nDBIndex = oDR.GetInt32(0)
+        nCount = oDR.GetInt32(0)
         oDR.Close()
-        If nDBIndex > 0 Then
-            CountAccSpots = nDBIndex
+        If nCount > 0 Then
+            CountAccSpots = nCount
         Else
             CountAccSpots = 0
         End If
@@ -537,15 +528,15 @@ Module Database
     Public Function CountAllSpots(ByVal nr As Integer) As Integer
         Dim oleDBCmd As OleDbCommand
         Dim oDR As OleDbDataReader
-        Dim nDBIndex As Integer
+        Dim nCount As Integer
         oleDBCmd = New OleDbCommand("Select count(*) As Tel From imSpots where Nr=" & nr, cn)
         oDR = oleDBCmd.ExecuteReader()
 
         oDR.Read()
-        nDBIndex = oDR.GetInt32(0)
+        nCount = oDR.GetInt32(0)
         oDR.Close()
-        If nDBIndex > 0 Then
-            CountAllSpots = nDBIndex
+        If nCount > 0 Then
+            CountAllSpots = nCount
         Else
             CountAllSpots = 0
         End If
@@ -568,10 +559,10 @@ Module Database
         If nAantal = 0 Then
             oleDBCmd.CommandText = "Insert Into SettingsNumber (sName, sValue) Values(?, ?)"
             oleDBCmd.Parameters.AddWithValue("@sName", If(sSetting, ""))
-            oleDBCmd.Parameters.AddWithValue("@sValue", CDbl(sNewValue))
+            oleDBCmd.Parameters.AddWithValue("@sValue", sNewValue)
         Else
             oleDBCmd.CommandText = "Update SettingsNumber Set sValue = ? Where sName=?"
-            oleDBCmd.Parameters.AddWithValue("@sValue", CDbl(sNewValue))
+            oleDBCmd.Parameters.AddWithValue("@sValue", sNewValue)
             oleDBCmd.Parameters.AddWithValue("@sName", If(sSetting, ""))
         End If
         oleDBCmd.ExecuteNonQuery()

@@ -165,7 +165,7 @@ Module ModuleICS
         Dim t, t3 As String
         Dim argCount As Long
         Dim p As Long
-        Dim Q1, Q2 As String
+        Dim sSeparator, sTerminator As String
         Dim streamReaderICS As StreamReader
 
         ' The arrays are 1-based, with room up to index 10. Re-dimensioning clears anything from
@@ -182,13 +182,11 @@ Module ModuleICS
 
 
         Using (streamReaderICS)
-            Q1 = " "    'quotations 1 
-            Q2 = " "     'quotations 2 
             ' The first two characters of the file set the field separator and the line terminator
             ' for all that follows. SaveICS writes a tab and a line feed first so that a reader
             ' picks up these two. An empty or one-character file makes Convert.ToChar(-1) throw.
-            Q1 = Convert.ToChar(streamReaderICS.Read)
-            Q2 = Convert.ToChar(streamReaderICS.Read)
+            sSeparator = Convert.ToChar(streamReaderICS.Read)
+            sTerminator = Convert.ToChar(streamReaderICS.Read)
 
             'Read line by line of text to populate section with format "line text"
             Do While Not (streamReaderICS.EndOfStream)
@@ -204,12 +202,11 @@ Module ModuleICS
                 ' pp(1), the keyword in pp(2) and the values from pp(3) on. For
                 ' "layout<tab>order<tab>x<tab>y<LF>" this gives pp(2) = "order", pp(3) = "x" and
                 ' pp(4) = "y".
-                Do While Not (t = Q2 Or streamReaderICS.EndOfStream Or p = 10000)
+                Do While Not (t = sTerminator Or streamReaderICS.EndOfStream Or p = 10000)
                     p = p + 1
-                    t = " "
                     t = Convert.ToChar(streamReaderICS.Read)
 
-                    If t = Q1 Or t = Q2 Then
+                    If t = sSeparator Or t = sTerminator Then
                         argCount = argCount + 1
                         pp(argCount) = t3
                         t3 = ""
@@ -233,8 +230,8 @@ Module ModuleICS
                         sICSInfo.Parameters = 0
                         For ch = 1 To 6
                             ' In Visual Basic an absent token equals "", so the count stops at the
-                            ' first missing value. The jump goes straight to the next line.
-                            If pp(2 + ch) = "" Then GoTo 222
+                            ' first missing value. The loop stops there.
+                            If pp(2 + ch) = "" Then Exit For
                             sICSInfo.Parameters += 1
                             sICSInfo.Order(ch) = pp(2 + ch)
                         Next ch
@@ -291,7 +288,7 @@ Module ModuleICS
 
                     Case "byte_order"
                         For ch = 1 To 6
-                            If pp(2 + ch) = "" Then GoTo 222
+                            If pp(2 + ch) = "" Then Exit For
                             sICSInfo.ByteOrder(ch) = pp(2 + ch)
                         Next ch
 
@@ -366,7 +363,6 @@ Module ModuleICS
 
                         End Select
                 End Select
-222:
             Loop
 
         End Using
