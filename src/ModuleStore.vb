@@ -28,20 +28,20 @@ Module ModuleStore
     ''' absent.
     ''' </summary>
     Public Sub DoLoadImageICS(Channel As Long, Resolution As Integer, w As Long, h As Long, CurPos As Long, Optional CurZ As Long = 0)
-        Dim fnIDS As String, imSize4 As Long, y As Long, v As Single, vFactor As Single
-        Dim imageNumElements As Integer, imFileNumFrames As Integer
+        Dim fnIDS As String, planePixels As Long, y As Long, v As Single, vFactor As Single
+        Dim timeBlockBytes As Integer, channelBlockBytes As Integer
         Dim imTemp16() As UInt16
 
         fnIDS = imInfo.FileNameIDS
         ' This is the byte size of one whole time point: all channels and all z-slices. It is held
         ' as Integer, so CInt throws OverflowException once a time point passes 2147483647 bytes.
-        imageNumElements = CInt(w * h * imInfo.Channels * (Resolution \ 8) * imInfo.Dimension(3).NumberOfElements)
+        timeBlockBytes = CInt(w * h * imInfo.Channels * (Resolution \ 8) * imInfo.Dimension(3).NumberOfElements)
         ' This is the byte size of one channel's full z-stack within a time point. It is the
         ' stride between channels.
-        imFileNumFrames = CInt(w * h * (Resolution \ 8) * imInfo.Dimension(3).NumberOfElements)
+        channelBlockBytes = CInt(w * h * (Resolution \ 8) * imInfo.Dimension(3).NumberOfElements)
 
-        imSize4 = w * h
-        ReDim imTemp16(CInt(imSize4 - 1))
+        planePixels = w * h
+        ReDim imTemp16(CInt(planePixels - 1))
 
         ' FloatPixelValueFactor maps float intensities onto the 0..65535 range of the 16-bit
         ' buffers. Only the 32-bit path uses it.
@@ -57,9 +57,9 @@ Module ModuleStore
                     ' is 524288 bytes, a channel block is 5242880 bytes and a time block is
                     ' 10485760 bytes. Channel 2, CurPos 1, CurZ 3 then starts at 1572864 + 5242880
                     ' + 10485760 = 17301504.
-                    .BaseStream.Position = (CurZ * imSize4 * (Resolution \ 8)) + ((Channel - 1) * imFileNumFrames) + (CurPos * imageNumElements)
+                    .BaseStream.Position = (CurZ * planePixels * (Resolution \ 8)) + ((Channel - 1) * channelBlockBytes) + (CurPos * timeBlockBytes)
 
-                    For y = 0 To imSize4 - 1
+                    For y = 0 To planePixels - 1
 
                         ' BinaryReader reads each Single as a little-endian IEEE float. It throws
                         ' EndOfStreamException if the file ends before w*h samples have been read.
@@ -105,7 +105,7 @@ Module ModuleStore
         Using fs As New System.IO.FileStream(fnIDS, IO.FileMode.Open, IO.FileAccess.Read)
 
             With New System.IO.BinaryReader(fs)
-                .BaseStream.Position = (CurZ * imSize4 * (Resolution \ 8)) + ((Channel - 1) * imFileNumFrames) + (CurPos * imageNumElements)
+                .BaseStream.Position = (CurZ * planePixels * (Resolution \ 8)) + ((Channel - 1) * channelBlockBytes) + (CurPos * timeBlockBytes)
                 ' ReadBytes returns a new array, which replaces imReadInBytes. If the file ends
                 ' first, the array is shorter than requested, and every later read that sizes
                 ' itself from imReadInBytes.Count then asks for fewer bytes.
@@ -161,16 +161,16 @@ Module ModuleStore
     ''' of an ICS file. The file is reopened for each slice.
     ''' </summary>
     Public Sub DoLoadImageICSProjectionMax(Channel As Long, Resolution As Integer, w As Long, h As Long, CurPos As Long, Optional numZ As Long = 0)
-        Dim fnIDS As String, zSlice As Long, imSize4 As Long, y As Long, v As Single, vFactor As Single
-        Dim imageNumElements As Integer, imFileNumFrames As Integer
+        Dim fnIDS As String, zSlice As Long, planePixels As Long, y As Long, v As Single, vFactor As Single
+        Dim timeBlockBytes As Integer, channelBlockBytes As Integer
         Dim imTemp16() As UInt16, imProjTemp16() As UInt16, imProjTemp() As Byte
 
         fnIDS = imInfo.FileNameIDS
-        imageNumElements = CInt(w * h * imInfo.Channels * (Resolution \ 8) * imInfo.Dimension(3).NumberOfElements)
-        imFileNumFrames = CInt(w * h * (Resolution \ 8) * imInfo.Dimension(3).NumberOfElements)
+        timeBlockBytes = CInt(w * h * imInfo.Channels * (Resolution \ 8) * imInfo.Dimension(3).NumberOfElements)
+        channelBlockBytes = CInt(w * h * (Resolution \ 8) * imInfo.Dimension(3).NumberOfElements)
 
-        imSize4 = w * h
-        ReDim imTemp16(CInt(imSize4 - 1))
+        planePixels = w * h
+        ReDim imTemp16(CInt(planePixels - 1))
 
         vFactor = My.Settings.FloatPixelValueFactor
 
@@ -178,11 +178,11 @@ Module ModuleStore
         ' buffer not in use gets a two-element placeholder. This relies on every channel having
         ' channel 1's bit depth.
         If imInfo.Channel(1).Resolution = 8 Then
-            ReDim imProjTemp(CInt(imSize4 - 1))
+            ReDim imProjTemp(CInt(planePixels - 1))
             ReDim imProjTemp16(1)
         Else
             ReDim imProjTemp(1)
-            ReDim imProjTemp16(CInt(imSize4 - 1))
+            ReDim imProjTemp16(CInt(planePixels - 1))
         End If
 
         ' With the default numZ of 0 the loop never runs. The zero-filled projection buffer is
@@ -195,9 +195,9 @@ Module ModuleStore
                 Using fs As New System.IO.FileStream(fnIDS, IO.FileMode.Open, IO.FileAccess.Read)
 
                     With New System.IO.BinaryReader(fs)
-                        .BaseStream.Position = (zSlice * imSize4 * (Resolution \ 8)) + ((Channel - 1) * imFileNumFrames) + (CurPos * imageNumElements)
+                        .BaseStream.Position = (zSlice * planePixels * (Resolution \ 8)) + ((Channel - 1) * channelBlockBytes) + (CurPos * timeBlockBytes)
 
-                        For y = 0 To imSize4 - 1
+                        For y = 0 To planePixels - 1
 
                             v = .ReadSingle * vFactor
                             If v < 0 Then v = 0
@@ -214,7 +214,7 @@ Module ModuleStore
                 Using fs As New System.IO.FileStream(fnIDS, IO.FileMode.Open, IO.FileAccess.Read)
 
                     With New System.IO.BinaryReader(fs)
-                        .BaseStream.Position = (zSlice * imSize4 * (Resolution \ 8)) + ((Channel - 1) * imFileNumFrames) + (CurPos * imageNumElements)
+                        .BaseStream.Position = (zSlice * planePixels * (Resolution \ 8)) + ((Channel - 1) * channelBlockBytes) + (CurPos * timeBlockBytes)
                         imReadInBytes = .ReadBytes(imReadInBytes.Count)
                     End With
                 End Using
@@ -354,15 +354,13 @@ Module ModuleStore
     ''' stored per dimension and per channel rather than from w and h.
     ''' </summary>
     Public Sub DoLoadImage(Channel As Long, Resolution As Integer, w As Long, h As Long, CurPos As Long, Optional CurZ As Long = 0)
-        Dim fn As String, framewidth As Integer, numZFrames As Integer
+        Dim fn As String, timeStrideBytes As Integer, zStrideBytes As Integer
         Dim channeloffset As Integer, channeltag As Integer
         Dim tempbuffer8() As Byte, tempbuffer12() As Byte
 
         fn = imInfo.Memory.File
-        framewidth = imInfo.Dimension(imInfo.DimensionTime).BytesInc
-        ' numZFrames holds the z-dimension stride in bytes, not a slice count. It is multiplied by
-        ' the slice index below.
-        numZFrames = imInfo.Dimension(imInfo.DimensionZ).BytesInc
+        timeStrideBytes = imInfo.Dimension(imInfo.DimensionTime).BytesInc
+        zStrideBytes = imInfo.Dimension(imInfo.DimensionZ).BytesInc
         channeloffset = imInfo.Channel(Channel).BytesInc
         channeltag = imInfo.Channel(Channel).ChannelTag
 
@@ -378,7 +376,7 @@ Module ModuleStore
                     ' Offset = header offset + channel offset + time index * time stride + slice
                     ' index * z stride. With offset 512, channel offset 0, time stride 2097152, z
                     ' stride 262144, CurPos 2 and CurZ 1, reading starts at 4456960.
-                    .BaseStream.Position = imInfo.Memory.Offset + channeloffset + (CurPos * framewidth) + (CurZ * numZFrames)
+                    .BaseStream.Position = imInfo.Memory.Offset + channeloffset + (CurPos * timeStrideBytes) + (CurZ * zStrideBytes)
                     imReadInBytes = .ReadBytes(imReadInBytes.Count)
                 End With
             End Using
@@ -391,7 +389,7 @@ Module ModuleStore
                 Using fs As New System.IO.FileStream(fn, IO.FileMode.Open, IO.FileAccess.Read)
 
                     With New System.IO.BinaryReader(fs)
-                        .BaseStream.Position = imInfo.Memory.Offset + channeloffset + (CurPos * framewidth) + (CurZ * numZFrames)
+                        .BaseStream.Position = imInfo.Memory.Offset + channeloffset + (CurPos * timeStrideBytes) + (CurZ * zStrideBytes)
 
                         ' Each pixel is stored as three consecutive bytes, and ChannelTag picks
                         ' which one belongs to this channel. For tag 2, the pixel at x comes from
@@ -399,7 +397,7 @@ Module ModuleStore
                         ' fewer than 3 bytes and the index throws.
                         For x = 0 To (imInfo.Dimension(1).NumberOfElements * imInfo.Dimension(2).NumberOfElements - 1)
                             tempbuffer8 = .ReadBytes(3)
-                            imReadInBytes(CInt(x)) = tempbuffer8(CInt(channeltag) - 1)
+                            imReadInBytes(CInt(x)) = tempbuffer8(channeltag - 1)
                         Next
 
                     End With
@@ -410,7 +408,7 @@ Module ModuleStore
                 Using fs As New System.IO.FileStream(fn, IO.FileMode.Open, IO.FileAccess.Read)
 
                     With New System.IO.BinaryReader(fs)
-                        .BaseStream.Position = imInfo.Memory.Offset + channeloffset + (CurPos * framewidth) + (CurZ * numZFrames)
+                        .BaseStream.Position = imInfo.Memory.Offset + channeloffset + (CurPos * timeStrideBytes) + (CurZ * zStrideBytes)
 
                         For x = 0 To (imInfo.Dimension(1).NumberOfElements * imInfo.Dimension(2).NumberOfElements - 1)
                             ' Each pixel is stored as three consecutive 2-byte samples, making 6
@@ -418,8 +416,8 @@ Module ModuleStore
                             ' written to positions 2*x and 2*x+1. The sample's byte order is
                             ' preserved.
                             tempbuffer12 = .ReadBytes(6)
-                            imReadInBytes(CInt(2 * x)) = tempbuffer12(CInt(2 * (channeltag - 1)))
-                            imReadInBytes(CInt(2 * x + 1)) = tempbuffer12(CInt(2 * (channeltag - 1)) + 1)
+                            imReadInBytes(CInt(2 * x)) = tempbuffer12(2 * (channeltag - 1))
+                            imReadInBytes(CInt(2 * x + 1)) = tempbuffer12(2 * (channeltag - 1) + 1)
 
                         Next
 
@@ -592,13 +590,13 @@ Module ModuleStore
     ''' ChannelTag handling as DoLoadImage.
     ''' </summary>
     Public Sub DoLoadImageProjectionMax(Channel As Long, Resolution As Integer, w As Long, h As Long, CurPos As Long, Optional numZ As Long = 0)
-        Dim fn As String, framewidth As Integer, numZFrames As Integer
+        Dim fn As String, timeStrideBytes As Integer, zStrideBytes As Integer
         Dim channeloffset As Integer, channeltag As Integer, zSlice As Long
         Dim tempbuffer8() As Byte, tempbuffer12() As Byte, imProjTemp16() As UInt16, imProjTemp() As Byte
 
         fn = imInfo.Memory.File
-        framewidth = imInfo.Dimension(imInfo.DimensionTime).BytesInc
-        numZFrames = imInfo.Dimension(imInfo.DimensionZ).BytesInc
+        timeStrideBytes = imInfo.Dimension(imInfo.DimensionTime).BytesInc
+        zStrideBytes = imInfo.Dimension(imInfo.DimensionZ).BytesInc
         channeloffset = imInfo.Channel(Channel).BytesInc
         channeltag = imInfo.Channel(Channel).ChannelTag
 
@@ -623,7 +621,7 @@ Module ModuleStore
                 Using fs As New System.IO.FileStream(fn, IO.FileMode.Open, IO.FileAccess.Read)
 
                     With New System.IO.BinaryReader(fs)
-                        .BaseStream.Position = imInfo.Memory.Offset + channeloffset + (CurPos * framewidth) + (zSlice * numZFrames)
+                        .BaseStream.Position = imInfo.Memory.Offset + channeloffset + (CurPos * timeStrideBytes) + (zSlice * zStrideBytes)
                         imReadInBytes = .ReadBytes(imReadInBytes.Count)
                     End With
                 End Using
@@ -632,11 +630,11 @@ Module ModuleStore
                     Using fs As New System.IO.FileStream(fn, IO.FileMode.Open, IO.FileAccess.Read)
 
                         With New System.IO.BinaryReader(fs)
-                            .BaseStream.Position = imInfo.Memory.Offset + channeloffset + (CurPos * framewidth) + (zSlice * numZFrames)
+                            .BaseStream.Position = imInfo.Memory.Offset + channeloffset + (CurPos * timeStrideBytes) + (zSlice * zStrideBytes)
 
                             For x = 0 To (imInfo.Dimension(1).NumberOfElements * imInfo.Dimension(2).NumberOfElements - 1)
                                 tempbuffer8 = .ReadBytes(3)
-                                imReadInBytes(CInt(x)) = tempbuffer8(CInt(channeltag) - 1)
+                                imReadInBytes(CInt(x)) = tempbuffer8(channeltag - 1)
                             Next
                         End With
                     End Using
@@ -644,12 +642,12 @@ Module ModuleStore
                     Using fs As New System.IO.FileStream(fn, IO.FileMode.Open, IO.FileAccess.Read)
 
                         With New System.IO.BinaryReader(fs)
-                            .BaseStream.Position = imInfo.Memory.Offset + channeloffset + (CurPos * framewidth) + (zSlice * numZFrames)
+                            .BaseStream.Position = imInfo.Memory.Offset + channeloffset + (CurPos * timeStrideBytes) + (zSlice * zStrideBytes)
 
                             For x = 0 To (imInfo.Dimension(1).NumberOfElements * imInfo.Dimension(2).NumberOfElements - 1)
                                 tempbuffer12 = .ReadBytes(6)
-                                imReadInBytes(CInt(2 * x)) = tempbuffer12(CInt(2 * (channeltag - 1)))
-                                imReadInBytes(CInt(2 * x + 1)) = tempbuffer12(CInt(2 * (channeltag - 1)) + 1)
+                                imReadInBytes(CInt(2 * x)) = tempbuffer12(2 * (channeltag - 1))
+                                imReadInBytes(CInt(2 * x + 1)) = tempbuffer12(2 * (channeltag - 1) + 1)
 
                             Next
 
@@ -745,22 +743,17 @@ Module ModuleStore
     ''' integer mean, and a high value is taken to mean sharp focus.
     ''' </summary>
     Public Sub DoLoadImageProjectionVar(Channel As Long, Resolution As Integer, w As Long, h As Long, CurPos As Long, Optional numZ As Long = 0)
-        Dim fn As String, framewidth As Integer, numZFrames As Integer
+        Dim fn As String, timeStrideBytes As Integer, zStrideBytes As Integer
         Dim channeloffset As Integer, channeltag As Integer, zSlice As Long
-        Dim tempbuffer8() As Byte, tempbuffer12() As Byte, lw As Long, lh As Long
+        Dim tempbuffer8() As Byte, tempbuffer12() As Byte
         Dim imProjTemp16() As UInt16, imProjTemp() As Byte, imVarTemp16() As UInt16
-        Dim sw As Stopwatch
         fn = imInfo.Memory.File
-        framewidth = imInfo.Dimension(imInfo.DimensionTime).BytesInc
-        numZFrames = imInfo.Dimension(imInfo.DimensionZ).BytesInc
+        timeStrideBytes = imInfo.Dimension(imInfo.DimensionTime).BytesInc
+        zStrideBytes = imInfo.Dimension(imInfo.DimensionZ).BytesInc
         channeloffset = imInfo.Channel(Channel).BytesInc
-        ' The Long copies keep the index arithmetic in 64-bit until CInt narrows each index. CInt
-        ' throws OverflowException if an index passes Integer.MaxValue.
-        lw = w
-        lh = h
         ' imVarTemp16 holds, per pixel, the largest spread seen so far. It is what later slices
         ' are compared against.
-        ReDim imVarTemp16(CInt(lw * lh - 1))
+        ReDim imVarTemp16(CInt(w * h - 1))
         channeltag = imInfo.Channel(Channel).ChannelTag
 
         ReDim tempbuffer8(2)
@@ -769,22 +762,20 @@ Module ModuleStore
         ' Buffers are sized by channel 1's resolution; the placeholder for the other depth has two
         ' elements.
         If imInfo.Channel(1).Resolution = 8 Then
-            ReDim imProjTemp(CInt(lw * lh - 1))
+            ReDim imProjTemp(CInt(w * h - 1))
             ReDim imProjTemp16(1)
         Else
             ReDim imProjTemp(1)
-            ReDim imProjTemp16(CInt(lw * lh - 1))
+            ReDim imProjTemp16(CInt(w * h - 1))
         End If
 
-        sw = New Stopwatch
-        sw.Start()
         For zSlice = 0 To numZ - 1
 
             If channeltag = 0 Then
                 Using fs As New System.IO.FileStream(fn, IO.FileMode.Open, IO.FileAccess.Read)
 
                     With New System.IO.BinaryReader(fs)
-                        .BaseStream.Position = imInfo.Memory.Offset + channeloffset + (CurPos * framewidth) + (zSlice * numZFrames)
+                        .BaseStream.Position = imInfo.Memory.Offset + channeloffset + (CurPos * timeStrideBytes) + (zSlice * zStrideBytes)
                         imReadInBytes = .ReadBytes(imReadInBytes.Count)
                     End With
                 End Using
@@ -793,11 +784,11 @@ Module ModuleStore
                     Using fs As New System.IO.FileStream(fn, IO.FileMode.Open, IO.FileAccess.Read)
 
                         With New System.IO.BinaryReader(fs)
-                            .BaseStream.Position = imInfo.Memory.Offset + channeloffset + (CurPos * framewidth) + (zSlice * numZFrames)
+                            .BaseStream.Position = imInfo.Memory.Offset + channeloffset + (CurPos * timeStrideBytes) + (zSlice * zStrideBytes)
 
                             For x = 0 To (imInfo.Dimension(1).NumberOfElements * imInfo.Dimension(2).NumberOfElements - 1)
                                 tempbuffer8 = .ReadBytes(3)
-                                imReadInBytes(CInt(x)) = tempbuffer8(CInt(channeltag) - 1)
+                                imReadInBytes(CInt(x)) = tempbuffer8(channeltag - 1)
                             Next
                         End With
                     End Using
@@ -805,12 +796,12 @@ Module ModuleStore
                     Using fs As New System.IO.FileStream(fn, IO.FileMode.Open, IO.FileAccess.Read)
 
                         With New System.IO.BinaryReader(fs)
-                            .BaseStream.Position = imInfo.Memory.Offset + channeloffset + (CurPos * framewidth) + (zSlice * numZFrames)
+                            .BaseStream.Position = imInfo.Memory.Offset + channeloffset + (CurPos * timeStrideBytes) + (zSlice * zStrideBytes)
 
                             For x = 0 To (imInfo.Dimension(1).NumberOfElements * imInfo.Dimension(2).NumberOfElements - 1)
                                 tempbuffer12 = .ReadBytes(6)
-                                imReadInBytes(CInt(2 * x)) = tempbuffer12(CInt(2 * (channeltag - 1)))
-                                imReadInBytes(CInt(2 * x + 1)) = tempbuffer12(CInt(2 * (channeltag - 1)) + 1)
+                                imReadInBytes(CInt(2 * x)) = tempbuffer12(2 * (channeltag - 1))
+                                imReadInBytes(CInt(2 * x + 1)) = tempbuffer12(2 * (channeltag - 1) + 1)
 
                             Next
 
@@ -827,16 +818,16 @@ Module ModuleStore
                 ' go to the shared imTemp16 and imVarTemp16, so reads never see values written in
                 ' the same pass.
                 Buffer.BlockCopy(imReadInBytes, 0, imProjTemp16, 0, imReadInBytes.Count)
-                ' Parallel.For's upper bound is exclusive, so ww runs from 1 to lw-2 and c from 1
-                ' to lh-2. Pixels outside that range are never written and keep what the output
+                ' Parallel.For's upper bound is exclusive, so ww runs from 1 to w-2 and c from 1
+                ' to h-2. Pixels outside that range are never written and keep what the output
                 ' buffer held before.
-                Parallel.For(1, CInt(lw - 1), Sub(ww As Integer)
-                                                  For c As Integer = 1 To CInt(lh - 2)
+                Parallel.For(1, CInt(w - 1), Sub(ww As Integer)
+                                                  For c As Integer = 1 To CInt(h - 2)
                                                       ' Each ww handles one column, and every p written
                                                       ' belongs to that column only. Parallel columns
                                                       ' therefore never write the same element.
-                                                      Dim p As Integer = CInt(ww + c * lw)
-                                                      Dim px As UShort() = {imProjTemp16(p - lw - 1), imProjTemp16(p - lw), imProjTemp16(p - lw + 1), imProjTemp16(p - 1), imProjTemp16(p), imProjTemp16(p + 1), imProjTemp16(p + lw - 1), imProjTemp16(p + lw), imProjTemp16(p + lw + 1)}
+                                                      Dim p As Integer = CInt(ww + c * w)
+                                                      Dim px As UShort() = {imProjTemp16(p - w - 1), imProjTemp16(p - w), imProjTemp16(p - w + 1), imProjTemp16(p - 1), imProjTemp16(p), imProjTemp16(p + 1), imProjTemp16(p + w - 1), imProjTemp16(p + w), imProjTemp16(p + w + 1)}
                                                       Dim avg As UShort = (px(0) + px(1) + px(2) + px(3) + px(4) + px(5) + px(6) + px(7) + px(8)) \ 9
                                                       Dim variance As UShort = (px(0) - avg) * (px(0) - avg) + (px(1) - avg) * (px(1) - avg) + (px(2) - avg) * (px(2) - avg) + (px(3) - avg) * (px(3) - avg) + (px(4) - avg) * (px(4) - avg) + (px(5) - avg) * (px(5) - avg) + (px(6) - avg) * (px(6) - avg) + (px(7) - avg) * (px(7) - avg) + (px(8) - avg) * (px(8) - avg)
                                                       ' On slice 0 every visited pixel is written
@@ -853,10 +844,10 @@ Module ModuleStore
             Else
                 ' The 8-bit path reads the slice in place from imReadInBytes and writes results
                 ' into imProjTemp.
-                Parallel.For(1, CInt(lw - 1), Sub(ww As Integer)
-                                                  For c As Integer = 1 To CInt(lh - 2)
-                                                      Dim p As Integer = CInt(ww + c * lw)
-                                                      Dim px As UShort() = {imReadInBytes(p - lw - 1), imReadInBytes(p - lw), imReadInBytes(p - lw + 1), imReadInBytes(p - 1), imReadInBytes(p), imReadInBytes(p + 1), imReadInBytes(p + lw - 1), imReadInBytes(p + lw), imReadInBytes(p + lw + 1)}
+                Parallel.For(1, CInt(w - 1), Sub(ww As Integer)
+                                                  For c As Integer = 1 To CInt(h - 2)
+                                                      Dim p As Integer = CInt(ww + c * w)
+                                                      Dim px As UShort() = {imReadInBytes(p - w - 1), imReadInBytes(p - w), imReadInBytes(p - w + 1), imReadInBytes(p - 1), imReadInBytes(p), imReadInBytes(p + 1), imReadInBytes(p + w - 1), imReadInBytes(p + w), imReadInBytes(p + w + 1)}
                                                       Dim avg As UShort = (px(0) + px(1) + px(2) + px(3) + px(4) + px(5) + px(6) + px(7) + px(8)) \ 9
                                                       Dim variance As UShort = (px(0) - avg) * (px(0) - avg) + (px(1) - avg) * (px(1) - avg) + (px(2) - avg) * (px(2) - avg) + (px(3) - avg) * (px(3) - avg) + (px(4) - avg) * (px(4) - avg) + (px(5) - avg) * (px(5) - avg) + (px(6) - avg) * (px(6) - avg) + (px(7) - avg) * (px(7) - avg) + (px(8) - avg) * (px(8) - avg)
                                                       If iZ = 0 OrElse variance > imVarTemp16(p) Then
@@ -867,8 +858,6 @@ Module ModuleStore
                                               End Sub)
             End If
         Next
-        ' The stopwatch measures only the slice loop, not the final copy into the channel buffer.
-        sw.Stop()
 
         If Resolution = 8 Then
 
@@ -1234,7 +1223,7 @@ Module ModuleStore
     Public Sub DoLoadImageFFProjectionVar()
         Dim imfs As PolyImageProLib.ImageBox2, z As Integer, w As Integer, h As Integer
         Dim f As String
-        Dim bufferSch1() As Byte, bufferTch1() As UInt16, bufferSch2() As Byte, bufferTch2() As UInt16, bufferSch3() As Byte, bufferTch3() As UInt16, imTempMask() As UInt16, imTempMask2() As UInt16, imTempMask3() As UInt16
+        Dim bufferSch1() As Byte, bufferTch1() As UInt16, bufferSch2() As Byte, bufferTch2() As UInt16, bufferSch3() As Byte, bufferTch3() As UInt16, imVarTempCh1() As UInt16, imVarTempCh2() As UInt16, imVarTempCh3() As UInt16
 
         f = imInfo.Memory.File
 
@@ -1242,11 +1231,11 @@ Module ModuleStore
 
         w = CInt(imInfo.Dimension(1).NumberOfElements)
         h = CInt(imInfo.Dimension(2).NumberOfElements)
-        ' imTempMask holds the best spread seen so far per pixel of channel 1; channels 2 and 3
-        ' keep theirs in imTempMask2 and imTempMask3, so each channel picks its own pages.
-        ReDim imTempMask(w * h - 1)
-        ReDim imTempMask2(w * h - 1)
-        ReDim imTempMask3(w * h - 1)
+        ' imVarTempCh1 holds the best spread seen so far per pixel of channel 1; channels 2 and 3
+        ' keep theirs in imVarTempCh2 and imVarTempCh3, so each channel picks its own pages.
+        ReDim imVarTempCh1(w * h - 1)
+        ReDim imVarTempCh2(w * h - 1)
+        ReDim imVarTempCh3(w * h - 1)
 
         ' Channel 1's resolution sizes all output buffers; the unused depth gets two-element
         ' placeholders.
@@ -1317,11 +1306,11 @@ Module ModuleStore
                                                Dim avg As UShort = (px(0) + px(1) + px(2) + px(3) + px(4) + px(5) + px(6) + px(7) + px(8)) \ 9
                                                Dim variance As UShort = (px(0) - avg) * (px(0) - avg) + (px(1) - avg) * (px(1) - avg) + (px(2) - avg) * (px(2) - avg) + (px(3) - avg) * (px(3) - avg) + (px(4) - avg) * (px(4) - avg) + (px(5) - avg) * (px(5) - avg) + (px(6) - avg) * (px(6) - avg) + (px(7) - avg) * (px(7) - avg) + (px(8) - avg) * (px(8) - avg)
                                                ' Page 0 writes every visited pixel, which
-                                               ' initialises imTempMask. Later pages win only with
+                                               ' initialises imVarTempCh1. Later pages win only with
                                                ' a strictly larger spread, so ties keep the earlier
                                                ' page.
-                                               If iZ = 0 OrElse variance > imTempMask(p) Then
-                                                   imTempMask(p) = variance
+                                               If iZ = 0 OrElse variance > imVarTempCh1(p) Then
+                                                   imVarTempCh1(p) = variance
                                                    bufferSch1(p) = CByte(px(4))
                                                End If
                                            Next
@@ -1335,8 +1324,8 @@ Module ModuleStore
                                                Dim px As UShort() = {imTemp16(p - w - 1), imTemp16(p - w), imTemp16(p - w + 1), imTemp16(p - 1), imTemp16(p), imTemp16(p + 1), imTemp16(p + w - 1), imTemp16(p + w), imTemp16(p + w + 1)}
                                                Dim avg As UShort = (px(0) + px(1) + px(2) + px(3) + px(4) + px(5) + px(6) + px(7) + px(8)) \ 9
                                                Dim variance As UShort = (px(0) - avg) * (px(0) - avg) + (px(1) - avg) * (px(1) - avg) + (px(2) - avg) * (px(2) - avg) + (px(3) - avg) * (px(3) - avg) + (px(4) - avg) * (px(4) - avg) + (px(5) - avg) * (px(5) - avg) + (px(6) - avg) * (px(6) - avg) + (px(7) - avg) * (px(7) - avg) + (px(8) - avg) * (px(8) - avg)
-                                               If iZ = 0 OrElse variance > imTempMask(p) Then
-                                                   imTempMask(p) = variance
+                                               If iZ = 0 OrElse variance > imVarTempCh1(p) Then
+                                                   imVarTempCh1(p) = variance
                                                    bufferTch1(p) = px(4)
                                                End If
                                            Next
@@ -1353,8 +1342,8 @@ Module ModuleStore
                                                    Dim px As UShort() = {imReadInBytes(p - w - 1), imReadInBytes(p - w), imReadInBytes(p - w + 1), imReadInBytes(p - 1), imReadInBytes(p), imReadInBytes(p + 1), imReadInBytes(p + w - 1), imReadInBytes(p + w), imReadInBytes(p + w + 1)}
                                                    Dim avg As UShort = (px(0) + px(1) + px(2) + px(3) + px(4) + px(5) + px(6) + px(7) + px(8)) \ 9
                                                    Dim variance As UShort = (px(0) - avg) * (px(0) - avg) + (px(1) - avg) * (px(1) - avg) + (px(2) - avg) * (px(2) - avg) + (px(3) - avg) * (px(3) - avg) + (px(4) - avg) * (px(4) - avg) + (px(5) - avg) * (px(5) - avg) + (px(6) - avg) * (px(6) - avg) + (px(7) - avg) * (px(7) - avg) + (px(8) - avg) * (px(8) - avg)
-                                                   If iZ = 0 OrElse variance > imTempMask2(p) Then
-                                                       imTempMask2(p) = variance
+                                                   If iZ = 0 OrElse variance > imVarTempCh2(p) Then
+                                                       imVarTempCh2(p) = variance
                                                        bufferSch2(p) = CByte(px(4))
                                                    End If
                                                Next
@@ -1367,8 +1356,8 @@ Module ModuleStore
                                                    Dim px As UShort() = {imTemp16(p - w - 1), imTemp16(p - w), imTemp16(p - w + 1), imTemp16(p - 1), imTemp16(p), imTemp16(p + 1), imTemp16(p + w - 1), imTemp16(p + w), imTemp16(p + w + 1)}
                                                    Dim avg As UShort = (px(0) + px(1) + px(2) + px(3) + px(4) + px(5) + px(6) + px(7) + px(8)) \ 9
                                                    Dim variance As UShort = (px(0) - avg) * (px(0) - avg) + (px(1) - avg) * (px(1) - avg) + (px(2) - avg) * (px(2) - avg) + (px(3) - avg) * (px(3) - avg) + (px(4) - avg) * (px(4) - avg) + (px(5) - avg) * (px(5) - avg) + (px(6) - avg) * (px(6) - avg) + (px(7) - avg) * (px(7) - avg) + (px(8) - avg) * (px(8) - avg)
-                                                   If iZ = 0 OrElse variance > imTempMask2(p) Then
-                                                       imTempMask2(p) = variance
+                                                   If iZ = 0 OrElse variance > imVarTempCh2(p) Then
+                                                       imVarTempCh2(p) = variance
                                                        bufferTch2(p) = px(4)
                                                    End If
                                                Next
@@ -1382,8 +1371,8 @@ Module ModuleStore
                                                    Dim px As UShort() = {imReadInBytes(p - w - 1), imReadInBytes(p - w), imReadInBytes(p - w + 1), imReadInBytes(p - 1), imReadInBytes(p), imReadInBytes(p + 1), imReadInBytes(p + w - 1), imReadInBytes(p + w), imReadInBytes(p + w + 1)}
                                                    Dim avg As UShort = (px(0) + px(1) + px(2) + px(3) + px(4) + px(5) + px(6) + px(7) + px(8)) \ 9
                                                    Dim variance As UShort = (px(0) - avg) * (px(0) - avg) + (px(1) - avg) * (px(1) - avg) + (px(2) - avg) * (px(2) - avg) + (px(3) - avg) * (px(3) - avg) + (px(4) - avg) * (px(4) - avg) + (px(5) - avg) * (px(5) - avg) + (px(6) - avg) * (px(6) - avg) + (px(7) - avg) * (px(7) - avg) + (px(8) - avg) * (px(8) - avg)
-                                                   If iZ = 0 OrElse variance > imTempMask3(p) Then
-                                                       imTempMask3(p) = variance
+                                                   If iZ = 0 OrElse variance > imVarTempCh3(p) Then
+                                                       imVarTempCh3(p) = variance
                                                        bufferSch3(p) = CByte(px(4))
                                                    End If
                                                Next
@@ -1396,8 +1385,8 @@ Module ModuleStore
                                                    Dim px As UShort() = {imTemp16(p - w - 1), imTemp16(p - w), imTemp16(p - w + 1), imTemp16(p - 1), imTemp16(p), imTemp16(p + 1), imTemp16(p + w - 1), imTemp16(p + w), imTemp16(p + w + 1)}
                                                    Dim avg As UShort = (px(0) + px(1) + px(2) + px(3) + px(4) + px(5) + px(6) + px(7) + px(8)) \ 9
                                                    Dim variance As UShort = (px(0) - avg) * (px(0) - avg) + (px(1) - avg) * (px(1) - avg) + (px(2) - avg) * (px(2) - avg) + (px(3) - avg) * (px(3) - avg) + (px(4) - avg) * (px(4) - avg) + (px(5) - avg) * (px(5) - avg) + (px(6) - avg) * (px(6) - avg) + (px(7) - avg) * (px(7) - avg) + (px(8) - avg) * (px(8) - avg)
-                                                   If iZ = 0 OrElse variance > imTempMask3(p) Then
-                                                       imTempMask3(p) = variance
+                                                   If iZ = 0 OrElse variance > imVarTempCh3(p) Then
+                                                       imVarTempCh3(p) = variance
                                                        bufferTch3(p) = px(4)
                                                    End If
                                                Next
@@ -1813,22 +1802,20 @@ Module ModuleStore
     ''' </summary>
     Public Sub DoLoadImageExportProjectionVar(Channel As Long, Resolution As Integer, w As Long, h As Long, CurPos As Long, Optional numZ As Long = 0)
         Dim fn As String, zSlice As Long
-        Dim imProjTemp16() As UInt16, imProjTemp() As Byte, imVarTemp16() As UInt16, fTemp As String, lw As Long, lh As Long
+        Dim imProjTemp16() As UInt16, imProjTemp() As Byte, imVarTemp16() As UInt16, fTemp As String
         Dim imfs As PolyImageProLib.ImageBox2, f As String
 
-        lw = w
-        lh = h
         fn = imInfo.Memory.File
         imfs = New ImageBox2
         ' imVarTemp16 records the best spread per pixel seen so far. It is allocated fresh and
         ' zero-filled on every call.
-        ReDim imVarTemp16(CInt(lw * lh - 1))
+        ReDim imVarTemp16(CInt(w * h - 1))
         If imInfo.Channel(1).Resolution = 8 Then
-            ReDim imProjTemp(CInt(lw * lh - 1))
+            ReDim imProjTemp(CInt(w * h - 1))
             ReDim imProjTemp16(1)
         Else
             ReDim imProjTemp(1)
-            ReDim imProjTemp16(CInt(lw * lh - 1))
+            ReDim imProjTemp16(CInt(w * h - 1))
         End If
 
         For zSlice = 0 To numZ - 1
@@ -1908,12 +1895,12 @@ Module ModuleStore
             ' slice's index.
             Dim iZ As Integer = CInt(zSlice)
             If Resolution <> 8 Then
-                ' The upper bound is exclusive: ww runs from 1 to lw-2 and c from 1 to lh-2.
+                ' The upper bound is exclusive: ww runs from 1 to w-2 and c from 1 to h-2.
                 ' Pixels outside that range keep the earlier contents of the output buffer.
-                Parallel.For(1, CInt(lw - 1), Sub(ww As Integer)
-                                                  For c As Integer = 1 To CInt(lh - 2)
-                                                      Dim p As Integer = CInt(ww + c * lw)
-                                                      Dim px As UShort() = {imProjTemp16(p - lw - 1), imProjTemp16(p - lw), imProjTemp16(p - lw + 1), imProjTemp16(p - 1), imProjTemp16(p), imProjTemp16(p + 1), imProjTemp16(p + lw - 1), imProjTemp16(p + lw), imProjTemp16(p + lw + 1)}
+                Parallel.For(1, CInt(w - 1), Sub(ww As Integer)
+                                                  For c As Integer = 1 To CInt(h - 2)
+                                                      Dim p As Integer = CInt(ww + c * w)
+                                                      Dim px As UShort() = {imProjTemp16(p - w - 1), imProjTemp16(p - w), imProjTemp16(p - w + 1), imProjTemp16(p - 1), imProjTemp16(p), imProjTemp16(p + 1), imProjTemp16(p + w - 1), imProjTemp16(p + w), imProjTemp16(p + w + 1)}
                                                       Dim avg As UShort = (px(0) + px(1) + px(2) + px(3) + px(4) + px(5) + px(6) + px(7) + px(8)) \ 9
                                                       Dim variance As UShort = (px(0) - avg) * (px(0) - avg) + (px(1) - avg) * (px(1) - avg) + (px(2) - avg) * (px(2) - avg) + (px(3) - avg) * (px(3) - avg) + (px(4) - avg) * (px(4) - avg) + (px(5) - avg) * (px(5) - avg) + (px(6) - avg) * (px(6) - avg) + (px(7) - avg) * (px(7) - avg) + (px(8) - avg) * (px(8) - avg)
                                                       ' Slice 0 writes every visited pixel. Later slices
@@ -1928,10 +1915,10 @@ Module ModuleStore
                                                   Next
                                               End Sub)
             Else
-                Parallel.For(1, CInt(lw - 1), Sub(ww As Integer)
-                                                  For c As Integer = 1 To CInt(lh - 2)
-                                                      Dim p As Integer = CInt(ww + c * lw)
-                                                      Dim px As UShort() = {imProjTemp(p - lw - 1), imProjTemp(p - lw), imProjTemp(p - lw + 1), imProjTemp(p - 1), imProjTemp(p), imProjTemp(p + 1), imProjTemp(p + lw - 1), imProjTemp(p + lw), imProjTemp(p + lw + 1)}
+                Parallel.For(1, CInt(w - 1), Sub(ww As Integer)
+                                                  For c As Integer = 1 To CInt(h - 2)
+                                                      Dim p As Integer = CInt(ww + c * w)
+                                                      Dim px As UShort() = {imProjTemp(p - w - 1), imProjTemp(p - w), imProjTemp(p - w + 1), imProjTemp(p - 1), imProjTemp(p), imProjTemp(p + 1), imProjTemp(p + w - 1), imProjTemp(p + w), imProjTemp(p + w + 1)}
                                                       Dim avg As UShort = (px(0) + px(1) + px(2) + px(3) + px(4) + px(5) + px(6) + px(7) + px(8)) \ 9
                                                       Dim variance As UShort = (px(0) - avg) * (px(0) - avg) + (px(1) - avg) * (px(1) - avg) + (px(2) - avg) * (px(2) - avg) + (px(3) - avg) * (px(3) - avg) + (px(4) - avg) * (px(4) - avg) + (px(5) - avg) * (px(5) - avg) + (px(6) - avg) * (px(6) - avg) + (px(7) - avg) * (px(7) - avg) + (px(8) - avg) * (px(8) - avg)
                                                       If iZ = 0 OrElse variance > imVarTemp16(p) Then
