@@ -292,22 +292,22 @@ Partial Public Class FormMain
         FormDataGridView.Show()
     End Sub
     Private Sub ButtonRange1_Click(sender As Object, e As EventArgs) Handles ButtonRange1.Click
-        RangeBar1_MouseDoubleClick(sender, e)
+        RangeBarMouseDoubleClick(1)
     End Sub
     Private Sub ButtonRange2_Click(sender As Object, e As EventArgs) Handles ButtonRange2.Click
-        RangeBar2_MouseDoubleClick(sender, e)
+        RangeBarMouseDoubleClick(2)
     End Sub
     Private Sub ButtonRange3_Click(sender As Object, e As EventArgs) Handles ButtonRange3.Click
-        RangeBar3_MouseDoubleClick(sender, e)
+        RangeBarMouseDoubleClick(3)
     End Sub
     Private Sub ButtonRange4_Click(sender As Object, e As EventArgs) Handles ButtonRange4.Click
-        RangeBar4_MouseDoubleClick(sender, e)
+        RangeBarMouseDoubleClick(4)
     End Sub
     Private Sub ButtonRange5_Click(sender As Object, e As EventArgs) Handles ButtonRange5.Click
-        RangeBar5_MouseDoubleClick(sender, e)
+        RangeBarMouseDoubleClick(5)
     End Sub
     Private Sub ButtonRange6_Click(sender As Object, e As EventArgs) Handles ButtonRange6.Click
-        RangeBar6_MouseDoubleClick(sender, e)
+        RangeBarMouseDoubleClick(6)
     End Sub
     Private Sub ButtonRemoveAreaAll_Click(sender As Object, e As EventArgs) Handles ButtonRemoveAreaAll.Click
         Dim ch1Str As String = DataStoragePath & "Area_" & imInfo.ParentName & "_" & imInfo.Name & "\" & "*.tif"

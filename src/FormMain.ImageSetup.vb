@@ -49,7 +49,8 @@ Partial Public Class FormMain
     ''' Sizes the arrays that the loaders fill for the selected image's width and height. Channel
     ''' 1's resolution picks the set: 8-bit gives one byte per pixel in imSChannel1-6, anything
     ''' wider two bytes in imS16Channel1-6 (32-bit ICS data is converted to 16-bit on loading).
-    ''' The loaders read imReadInBytes.Count bytes a plane, so it is sized to one plane too.
+    ''' The loaders read imReadInBytes.Count bytes a plane, so it is sized to one plane too, and
+    ''' for 16-bit data imTemp16, the Z projections' scratch plane.
     ''' </summary>
     Private Sub SetMemory()
         Dim w As Long = imInfo.Dimension(1).NumberOfElements
@@ -59,6 +60,7 @@ Partial Public Class FormMain
             ReDim imReadInBytes(CInt(w * h - 1))
         Else
             ReDim imReadInBytes(CInt(w * h * 2 - 1))
+            ReDim imTemp16(CInt(w * h - 1))
         End If
 
         For ch As Long = 1 To imInfo.Channels

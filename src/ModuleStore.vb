@@ -666,8 +666,8 @@ Module ModuleStore
             Else
                 If Resolution <> 8 Then
 
-                    ' The 16-bit path uses the module-level imTemp16 as scratch, so it must
-                    ' already hold w*h elements. It is overwritten on every slice.
+                    ' The 16-bit path uses the module-level imTemp16, which SetMemory sizes to
+                    ' w*h elements, as scratch. It is overwritten on every slice.
                     Buffer.BlockCopy(imReadInBytes, 0, imTemp16, 0, imReadInBytes.Count)
                     Dim rangePartitioner = Partitioner.[Create](0, imTemp16.Length)
 
@@ -878,8 +878,8 @@ Module ModuleStore
 
             End Select
         Else
-            ' The 16-bit result comes from the module-level imTemp16, which must hold w*h
-            ' elements.
+            ' The 16-bit result comes from the module-level imTemp16, which SetMemory sizes to
+            ' w*h elements.
             Select Case Channel
 
                 Case 1
@@ -1074,8 +1074,8 @@ Module ModuleStore
                                                            End Sub)
 
                     Else
-                        ' The 16-bit merge goes through the module-level imTemp16, which must hold
-                        ' w*h elements.
+                        ' The 16-bit merge goes through the module-level imTemp16, which SetMemory
+                        ' sizes to w*h elements.
                         Buffer.BlockCopy(imS16Channel1, 0, imTemp16, 0, imTemp16.Count * 2)
                         Dim rangePartitioner As OrderablePartitioner(Of Tuple(Of Integer, Integer)) = Partitioner.Create(0, imTemp16.Length)
 

@@ -171,6 +171,31 @@ Public Class DisplayTests
                    Wait(f)
                    Dim expected = Enumerable.Range(0, 8).Select(Function(i) Math.Max(Math.Max(10 + i, 100 - 10 * i), 50 + 5 * i)).ToArray()
                    AssertShown(f, expected, imSChannel1, imChannel1)
+
+                   ' A 16-bit LIF stack of 4x3 pixels, three slices, projected as after a fresh start.
+                   Dim slices = {Enumerable.Repeat(1000US, 12).ToArray(), Enumerable.Repeat(1000US, 12).ToArray(), Enumerable.Repeat(1100US, 12).ToArray()}
+                   slices(1)(0) = 1060
+                   slices(1)(5) = 1010
+                   slices(2)(3) = 900
+                   Dim xml = "<LMSDataContainerHeader Version=""2""><Element Name=""stack""><Data/><Memory Size=""0"" MemoryBlockID=""MemBlock_0""/>" &
+                       "<Children><Element Name=""Series1""><Data><Image><ImageDescription><Channels>" &
+                       "<ChannelDescription Resolution=""16"" Min=""0"" Max=""65535"" LUTName=""Gray"" ChannelTag=""0"" BytesInc=""0""/></Channels><Dimensions>" &
+                       "<DimensionDescription DimID=""1"" NumberOfElements=""4"" Length=""4e-6"" Unit=""m"" BytesInc=""2""/>" &
+                       "<DimensionDescription DimID=""2"" NumberOfElements=""3"" Length=""3e-6"" Unit=""m"" BytesInc=""8""/>" &
+                       "<DimensionDescription DimID=""3"" NumberOfElements=""3"" Length=""3e-6"" Unit=""m"" BytesInc=""24""/>" &
+                       "</Dimensions></ImageDescription><TimeStampList/></Image></Data><Memory Size=""72"" MemoryBlockID=""MemBlock_1""/><Children/></Element></Children></Element></LMSDataContainerHeader>"
+                   WriteLif(d & "/stack.lif", xml, Tuple.Create("MemBlock_0", New Byte() {}), Tuple.Create("MemBlock_1", slices.SelectMany(AddressOf Bytes16).ToArray()))
+                   imTemp16 = Nothing
+                   f = OpenFile(d & "/stack.lif")
+                   f.RadioButtonProjMax.Checked = True
+                   Wait(f)
+                   f.CheckBoxProjectionZ.Checked = True
+                   Wait(f)
+                   AssertShown(f, Enumerable.Range(0, 12).Select(Function(i) CInt(slices.Max(Function(s) s(i)))).ToArray(), imS16Channel1, im16Channel1)
+                   ' Variance keeps, per inner pixel, the slice whose neighbourhood spreads most.
+                   f.RadioButtonProjVar.Checked = True
+                   Wait(f)
+                   Assert.Equal({1010, 1100}, {CInt(imS16Channel1(5)), CInt(imS16Channel1(6))})
                End Sub)
     End Sub
 
@@ -392,6 +417,11 @@ Public Class DisplayTests
                    ' The kept range is what the image is shown with: 110 and above is white.
                    Assert.Equal(255, CInt(imChannel1(4)))
                    Assert.Equal(CInt(Int(50 / 110 * 255)), CInt(imChannel1(1)))
+                   ' The range button narrows the bar to the values seen and back, as a double click does.
+                   f.ButtonRange1.PerformClick()
+                   Assert.Equal({0, 230, 3}, {f.RangeBar1.TotalMinimum, f.RangeBar1.TotalMaximum, f.ButtonRange1.ImageIndex})
+                   f.ButtonRange1.PerformClick()
+                   Assert.Equal({0, 255, 2}, {f.RangeBar1.TotalMinimum, f.RangeBar1.TotalMaximum, f.ButtonRange1.ImageIndex})
                End Sub)
     End Sub
 
